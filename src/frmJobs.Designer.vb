@@ -1,0 +1,55 @@
+Partial Class frmJobs
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents popSoR As System.Windows.Forms.ContextMenu
+    Friend WithEvents mnusAddRate As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusFindAllRate As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusTotThisRate As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem2 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem3 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusPasteSite As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusCutSite As System.Windows.Forms.MenuItem
+    Friend WithEvents tmrAutoSave As System.Windows.Forms.Timer
+    Friend WithEvents MenuItem4 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusSaveJob As System.Windows.Forms.MenuItem
+    Friend WithEvents mnumFile As System.Windows.Forms.MenuItem
+    Friend WithEvents popSites As System.Windows.Forms.ContextMenu
+    Friend WithEvents mnumRates As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusAddJobRate As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusPriceJobRate As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusDelRate As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem6 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnumTools As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusJobDetails As System.Windows.Forms.MenuItem
+    Friend WithEvents mnussJobDetailsEdit As System.Windows.Forms.MenuItem
+    Friend WithEvents mnussJobDetailsView As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuJSRItemSeparator As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusEditJSRItem As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusDelJSRItem As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusEditJSRItem2 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuJSRItemSeparator2 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusRptTenderByRate As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuJSRItemSeparator3 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusShowJSRs As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusCompareRates As System.Windows.Forms.MenuItem
+    Friend WithEvents popFindAll As System.Windows.Forms.ContextMenu
+    Friend WithEvents HelpProvider1 As System.Windows.Forms.HelpProvider
+    Friend WithEvents mnusRankedSummary As System.Windows.Forms.MenuItem
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents mnusPriceJSRItem As System.Windows.Forms.MenuItem
+    Friend WithEvents lblSum3 As System.Windows.Forms.Label
+    Friend WithEvents lblSum2 As System.Windows.Forms.Label
+    Friend WithEvents lblSum1 As System.Windows.Forms.Label
+    Friend WithEvents lblSum4 As System.Windows.Forms.Label
+    Friend WithEvents lblSum5 As System.Windows.Forms.Label
+    Friend WithEvents pnlSumBoxes As System.Windows.Forms.Panel
+    Friend WithEvents mnusDeleteSite As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem5 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem7 As System.Windows.Forms.MenuItem
+    Friend WithEvents ImgLstToolbar As System.Windows.Forms.ImageList
+    Friend WithEvents mnusSortSite As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusEditProjectName As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem8 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem9 As System.Windows.Forms.MenuItem
+    Friend WithEvents mnusFindInThisNode As System.Windows.Forms.MenuItem
+End Class
