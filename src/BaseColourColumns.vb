@@ -14,19 +14,19 @@ Inherits System.Windows.Forms.DataGridTextBoxColumn
     ''' falls back to the named colour. For example, "-16776961" gives opaque blue. Later changes to
     ''' the settings show only in newly built columns.
     ''' </summary>
-    Protected Friend clrSeries As System.Drawing.Color = IIf(M_AppSett.GetSetting(SoRColors.SeriesFore) Is Nothing, System.Drawing.Color.Blue, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(SoRColors.SeriesFore))))
-    Protected Friend clrH As System.Drawing.Color = IIf(M_AppSett.GetSetting(SoRColors.HFore) Is Nothing, System.Drawing.Color.Red, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(SoRColors.HFore))))
-    Protected Friend clrSH As System.Drawing.Color = IIf(M_AppSett.GetSetting(SoRColors.SHFore) Is Nothing, System.Drawing.Color.Green, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(SoRColors.SHFore))))
-    Protected Friend clrRH As System.Drawing.Color = IIf(M_AppSett.GetSetting(SoRColors.RHFore) Is Nothing, System.Drawing.Color.Orange, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(SoRColors.RHFore))))
-    Protected Friend clrJSR As System.Drawing.Color = IIf(M_AppSett.GetSetting(SoRColors.RGFore) Is Nothing, System.Drawing.Color.Black, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(SoRColors.RGFore))))
-    Protected Friend clrOther As System.Drawing.Color = IIf(M_AppSett.GetSetting(SoRColors.OtherFore) Is Nothing, System.Drawing.Color.Black, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(SoRColors.OtherFore))))
+    Protected Friend clrSeries As System.Drawing.Color = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourSeries) Is Nothing, System.Drawing.Color.Blue, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourSeries))))
+    Protected Friend clrH As System.Drawing.Color = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourHeading) Is Nothing, System.Drawing.Color.Red, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourHeading))))
+    Protected Friend clrSH As System.Drawing.Color = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourSHeading) Is Nothing, System.Drawing.Color.Green, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourSHeading))))
+    Protected Friend clrRH As System.Drawing.Color = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourRHeading) Is Nothing, System.Drawing.Color.Orange, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourRHeading))))
+    Protected Friend clrJSR As System.Drawing.Color = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourJSR) Is Nothing, System.Drawing.Color.Black, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourJSR))))
+    Protected Friend clrOther As System.Drawing.Color = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourRate) Is Nothing, System.Drawing.Color.Black, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourRate))))
 
-    Protected Friend clrSeriesB As System.Drawing.Color = IIf(M_AppSett.GetSetting(SoRColors.SeriesBack) Is Nothing, System.Drawing.Color.White, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(SoRColors.SeriesBack))))
-    Protected Friend clrHB As System.Drawing.Color = IIf(M_AppSett.GetSetting(SoRColors.HBack) Is Nothing, System.Drawing.Color.White, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(SoRColors.HBack))))
-    Protected Friend clrSHB As System.Drawing.Color = IIf(M_AppSett.GetSetting(SoRColors.SHBack) Is Nothing, System.Drawing.Color.White, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(SoRColors.SHBack))))
-    Protected Friend clrRHB As System.Drawing.Color = IIf(M_AppSett.GetSetting(SoRColors.RHBack) Is Nothing, System.Drawing.Color.White, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(SoRColors.RHBack))))
-    Protected Friend clrJSRB As System.Drawing.Color = IIf(M_AppSett.GetSetting(SoRColors.RGBack) Is Nothing, System.Drawing.Color.Yellow, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(SoRColors.RGBack))))
-    Protected Friend clrOtherB As System.Drawing.Color = IIf(M_AppSett.GetSetting(SoRColors.OtherBack) Is Nothing, System.Drawing.Color.White, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(SoRColors.OtherBack))))
+    Protected Friend clrSeriesB As System.Drawing.Color = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourSeriesB) Is Nothing, System.Drawing.Color.White, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourSeriesB))))
+    Protected Friend clrHB As System.Drawing.Color = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourHeadingB) Is Nothing, System.Drawing.Color.White, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourHeadingB))))
+    Protected Friend clrSHB As System.Drawing.Color = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourSHeadingB) Is Nothing, System.Drawing.Color.White, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourSHeadingB))))
+    Protected Friend clrRHB As System.Drawing.Color = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourRHeadingB) Is Nothing, System.Drawing.Color.White, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourRHeadingB))))
+    Protected Friend clrJSRB As System.Drawing.Color = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourJSRB) Is Nothing, System.Drawing.Color.Yellow, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourJSRB))))
+    Protected Friend clrOtherB As System.Drawing.Color = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourRateB) Is Nothing, System.Drawing.Color.White, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourRateB))))
 
     ''' <summary>
     ''' Brushes are built from the colour fields above, so they must stay declared after them.
@@ -49,10 +49,10 @@ Inherits System.Windows.Forms.DataGridTextBoxColumn
     ''' Valuation colours: "Under" brushes mark a quantity at or above its valuation, or with no
     ''' valuation; "Over" brushes mark a quantity below its valuation.
     ''' </summary>
-    Protected Friend clrVO As System.Drawing.Color = IIf(M_AppSett.GetSetting(SoRColors.Over) Is Nothing, System.Drawing.Color.Red, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(SoRColors.Over))))
-    Protected Friend clrVU As System.Drawing.Color = IIf(M_AppSett.GetSetting(SoRColors.Under) Is Nothing, System.Drawing.Color.Green, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(SoRColors.Under))))
-    Protected Friend clrVOB As System.Drawing.Color = IIf(M_AppSett.GetSetting(SoRColors.OverBack) Is Nothing, System.Drawing.Color.White, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(SoRColors.OverBack))))
-    Protected Friend clrVUB As System.Drawing.Color = IIf(M_AppSett.GetSetting(SoRColors.UnderBack) Is Nothing, System.Drawing.Color.White, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(SoRColors.UnderBack))))
+    Protected Friend clrVO As System.Drawing.Color = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourOverV) Is Nothing, System.Drawing.Color.Red, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourOverV))))
+    Protected Friend clrVU As System.Drawing.Color = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourUnderV) Is Nothing, System.Drawing.Color.Green, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourUnderV))))
+    Protected Friend clrVOB As System.Drawing.Color = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourOverVB) Is Nothing, System.Drawing.Color.White, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourOverVB))))
+    Protected Friend clrVUB As System.Drawing.Color = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourUnderVB) Is Nothing, System.Drawing.Color.White, System.Drawing.Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourUnderVB))))
     Protected Friend brVO As New System.Drawing.SolidBrush(clrVO)
     Protected Friend brVU As New System.Drawing.SolidBrush(clrVU)
     Protected Friend brVOB As New System.Drawing.SolidBrush(clrVOB)

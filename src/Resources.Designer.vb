@@ -4,6 +4,8 @@ Option Explicit On
 Imports System
 
 
+Namespace My
+
 '''<summary>
 '''  A strongly-typed resource class, for looking up localized strings, etc.
 '''</summary>
@@ -64,3 +66,5 @@ Friend Module Resources
         End Get
     End Property
 End Module
+
+End Namespace

@@ -172,5 +172,10 @@ Friend Enum TenSoRPrefs
     OpenFileColumnSizes = 206
     ImportFileColumnSizes = 207
 
+    ImportPath = 51
+    OldSortType = 52
+    NewRegKeyTimeFrom2007 = 53
+    RptSaveLastChoices = 54
+
 End Enum
 #End Region

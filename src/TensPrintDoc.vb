@@ -178,32 +178,32 @@ Public Class TensPrintDoc
             End If
             With Me.DefaultPageSettings.Margins
                 ' set default paper margins if none are saved, otherwise use the saved AppSettings values
-                If M_AppSett.GetSetting(ApplicationSettings.PriMarginLeft) Is Nothing Then
+                If M_AppSett.GetSetting(TenSoRPrefs.RptMarginsLeft) Is Nothing Then
                     .Left = CInt(MarginInit)
-                    M_AppSett.SaveSetting(ApplicationSettings.PriMarginLeft, MarginInit.ToString)
+                    M_AppSett.SaveSetting(TenSoRPrefs.RptMarginsLeft, MarginInit.ToString)
                 Else
-                    .Left = CInt(M_AppSett.GetSetting(ApplicationSettings.PriMarginLeft) * MarginConvert)
+                    .Left = CInt(M_AppSett.GetSetting(TenSoRPrefs.RptMarginsLeft) * MarginConvert)
                 End If
 
-                If M_AppSett.GetSetting(ApplicationSettings.PriMarginRight) Is Nothing Then
+                If M_AppSett.GetSetting(TenSoRPrefs.RptMarginsRight) Is Nothing Then
                     .Right = CInt(MarginInit)
-                    M_AppSett.SaveSetting(ApplicationSettings.PriMarginRight, MarginInit.ToString)
+                    M_AppSett.SaveSetting(TenSoRPrefs.RptMarginsRight, MarginInit.ToString)
                 Else
-                    .Right = CInt(M_AppSett.GetSetting(ApplicationSettings.PriMarginRight) * MarginConvert)
+                    .Right = CInt(M_AppSett.GetSetting(TenSoRPrefs.RptMarginsRight) * MarginConvert)
                 End If
 
-                If M_AppSett.GetSetting(ApplicationSettings.PriMarginTop) Is Nothing Then
+                If M_AppSett.GetSetting(TenSoRPrefs.RptMarginsTop) Is Nothing Then
                     .Top = CInt(MarginInit)
-                    M_AppSett.SaveSetting(ApplicationSettings.PriMarginTop, MarginInit.ToString)
+                    M_AppSett.SaveSetting(TenSoRPrefs.RptMarginsTop, MarginInit.ToString)
                 Else
-                    .Top = CInt(M_AppSett.GetSetting(ApplicationSettings.PriMarginTop) * MarginConvert)
+                    .Top = CInt(M_AppSett.GetSetting(TenSoRPrefs.RptMarginsTop) * MarginConvert)
                 End If
 
-                If M_AppSett.GetSetting(ApplicationSettings.PriMarginBottom) Is Nothing Then
+                If M_AppSett.GetSetting(TenSoRPrefs.RptMarginsBottom) Is Nothing Then
                     .Bottom = CInt(MarginInit)
-                    M_AppSett.SaveSetting(ApplicationSettings.PriMarginBottom, MarginInit.ToString)
+                    M_AppSett.SaveSetting(TenSoRPrefs.RptMarginsBottom, MarginInit.ToString)
                 Else
-                    .Bottom = CInt(M_AppSett.GetSetting(ApplicationSettings.PriMarginBottom) * MarginConvert)
+                    .Bottom = CInt(M_AppSett.GetSetting(TenSoRPrefs.RptMarginsBottom) * MarginConvert)
                 End If
             End With
         End With
@@ -308,3 +308,10 @@ Public Class TensPrintDoc
         BeenHereOnce = True
     End Sub
 End Class
+
+Friend Module PrintUnits
+    ''' <summary>Whether this machine's region measures in millimetres rather than inches.</summary>
+    Friend Function IsMetric() As Boolean
+        Return Globalization.RegionInfo.CurrentRegion.IsMetric
+    End Function
+End Module

@@ -19,7 +19,7 @@ Public Class frmAbout
 		Dim ac As New AppSettings(AppSettings.Config.PrivateFile)
 		' are we valid ?
 		Dim p As New ProdCode
-		p.PCode = ac.GetSetting(AppSettings.Setting.P1)
+		p.PCode = ac.GetSetting(TenSoRPrefs.License)
 		Dim expiry As Date = p.ExpiryDate
 		Dim usercount As Integer = p.UserCount
 		Dim department As Integer = p.Department

@@ -39,7 +39,7 @@ Partial Public Class frmCompareRates
   Private Sub frmCompareRates_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
     ' Val returns 0 for a missing or non-numeric setting. The value is overwritten once a
     ' contractor is confirmed.
-    tWhichContr = CInt(Val(M_AppSett.GetSetting(Cache.Setting)))
+    tWhichContr = CInt(Val(M_AppSett.GetSetting(TenSoRPrefs.WhichContrToShow)))
     SetupDataGrid()
   End Sub
 

@@ -35,17 +35,17 @@ Partial Public Class frmCustomImportDialog
         End If
 
         ' On first use the designer defaults are stored as the settings.
-        If M_AppSett.GetSetting(AppSettings.ImportFormFontSize) Is Nothing Then
-            M_AppSett.SaveSetting(AppSettings.ImportFormFontSize, vFontSize.Value)
+        If M_AppSett.GetSetting(TenSoRPrefs.OpenImportFontSize) Is Nothing Then
+            M_AppSett.SaveSetting(TenSoRPrefs.OpenImportFontSize, vFontSize.Value)
         Else
             ' The stored value must lie between 0 and 18, or the assignment throws.
-            vFontSize.Value = M_AppSett.GetSetting(AppSettings.ImportFormFontSize)
+            vFontSize.Value = M_AppSett.GetSetting(TenSoRPrefs.OpenImportFontSize)
         End If
 
-        If M_AppSett.GetSetting(AppSettings.ImportFormColumnWidths) Is Nothing Then
-            M_AppSett.SaveSetting(AppSettings.ImportFormColumnWidths, GetColumnWidthStringForSettings)
+        If M_AppSett.GetSetting(TenSoRPrefs.ImportFileColumnSizes) Is Nothing Then
+            M_AppSett.SaveSetting(TenSoRPrefs.ImportFileColumnSizes, GetColumnWidthStringForSettings)
         Else
-            SetColumnWidthsFromSetting(M_AppSett.GetSetting(AppSettings.ImportFormColumnWidths))
+            SetColumnWidthsFromSetting(M_AppSett.GetSetting(TenSoRPrefs.ImportFileColumnSizes))
         End If
 
 
@@ -53,7 +53,7 @@ Partial Public Class frmCustomImportDialog
         Dim [TO] As New ThreadObject
         [TO].lv = Me.lvFiles
         ' The first scan uses the saved import path, not the Tag.
-        [TO].SelPath = M_AppSett.GetSetting(AppSettings.ImportPath)
+        [TO].SelPath = M_AppSett.GetSetting(TenSoRPrefs.ImportPath)
 
         thr = New Thread(AddressOf ShowFiles)
         thr.Name = "ShowingFiles"
@@ -353,8 +353,8 @@ Partial Public Class frmCustomImportDialog
         Else
             Me.retFileName = New String() {"", ""}
         End If
-        M_AppSett.SaveSetting(AppSettings.ImportFormFontSize, vFontSize.Value)
-        M_AppSett.SaveSetting(AppSettings.ImportFormColumnWidths, GetColumnWidthStringForSettings)
+        M_AppSett.SaveSetting(TenSoRPrefs.OpenImportFontSize, vFontSize.Value)
+        M_AppSett.SaveSetting(TenSoRPrefs.ImportFileColumnSizes, GetColumnWidthStringForSettings)
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
@@ -362,8 +362,8 @@ Partial Public Class frmCustomImportDialog
             thrAbort = True
             thr.Join()
         End If
-        M_AppSett.SaveSetting(AppSettings.ImportFormFontSize, vFontSize.Value)
-        M_AppSett.SaveSetting(AppSettings.ImportFormColumnWidths, GetColumnWidthStringForSettings)
+        M_AppSett.SaveSetting(TenSoRPrefs.OpenImportFontSize, vFontSize.Value)
+        M_AppSett.SaveSetting(TenSoRPrefs.ImportFileColumnSizes, GetColumnWidthStringForSettings)
     End Sub
 
     Private Sub lvFiles_ColumnClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles lvFiles.ColumnClick

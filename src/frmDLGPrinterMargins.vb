@@ -31,10 +31,10 @@ Public Class frmDLGPrinterMargins
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
         ' Values are stored without their unit, so Load reads them back in whatever unit the
         ' regional setting gives at that time.
-        M_AppSett.SaveSetting(AppSettings.AppSetting.FOR_PrntMargin_L, udLeft.Value)
-        M_AppSett.SaveSetting(AppSettings.AppSetting.FOR_PrntMargin_R, udRight.Value)
-        M_AppSett.SaveSetting(AppSettings.AppSetting.FOR_PrntMargin_T, udTop.Value)
-        M_AppSett.SaveSetting(AppSettings.AppSetting.FOR_PrntMargin_B, udBottom.Value)
+        M_AppSett.SaveSetting(TenSoRPrefs.RptMarginsLeft, udLeft.Value)
+        M_AppSett.SaveSetting(TenSoRPrefs.RptMarginsRight, udRight.Value)
+        M_AppSett.SaveSetting(TenSoRPrefs.RptMarginsTop, udTop.Value)
+        M_AppSett.SaveSetting(TenSoRPrefs.RptMarginsBottom, udBottom.Value)
 
         Me.Close()
 
@@ -62,30 +62,30 @@ Public Class frmDLGPrinterMargins
         End If
 
         ' With no stored value the default is 25 mm or 1 inch.
-        If M_AppSett.GetSetting(AppSettings.AppSetting.FOR_PrntMargin_L) Is Nothing Then
+        If M_AppSett.GetSetting(TenSoRPrefs.RptMarginsLeft) Is Nothing Then
             udLeft.Value = CDec(IIf(bMetric, 25, 1))
         Else
             ' Stored values above Maximum are cut down to it, since assigning an out-of-range
             ' Value throws.
-            udLeft.Value = CDec(IIf(M_AppSett.GetSetting(AppSettings.AppSetting.FOR_PrntMargin_L) > udLeft.Maximum, udLeft.Maximum, M_AppSett.GetSetting(AppSettings.AppSetting.FOR_PrntMargin_L)))
+            udLeft.Value = CDec(IIf(M_AppSett.GetSetting(TenSoRPrefs.RptMarginsLeft) > udLeft.Maximum, udLeft.Maximum, M_AppSett.GetSetting(TenSoRPrefs.RptMarginsLeft)))
         End If
 
-        If M_AppSett.GetSetting(AppSettings.AppSetting.FOR_PrntMargin_R) Is Nothing Then
+        If M_AppSett.GetSetting(TenSoRPrefs.RptMarginsRight) Is Nothing Then
             udRight.Value = CDec(IIf(bMetric, 25, 1))
         Else
-            udRight.Value = CDec(IIf(M_AppSett.GetSetting(AppSettings.AppSetting.FOR_PrntMargin_R) > udRight.Maximum, udRight.Maximum, M_AppSett.GetSetting(AppSettings.AppSetting.FOR_PrntMargin_R)))
+            udRight.Value = CDec(IIf(M_AppSett.GetSetting(TenSoRPrefs.RptMarginsRight) > udRight.Maximum, udRight.Maximum, M_AppSett.GetSetting(TenSoRPrefs.RptMarginsRight)))
         End If
 
-        If M_AppSett.GetSetting(AppSettings.AppSetting.FOR_PrntMargin_T) Is Nothing Then
+        If M_AppSett.GetSetting(TenSoRPrefs.RptMarginsTop) Is Nothing Then
             udTop.Value = CDec(IIf(bMetric, 25, 1))
         Else
-            udTop.Value = CDec(IIf(M_AppSett.GetSetting(AppSettings.AppSetting.FOR_PrntMargin_T) > udTop.Maximum, udTop.Maximum, M_AppSett.GetSetting(AppSettings.AppSetting.FOR_PrntMargin_T)))
+            udTop.Value = CDec(IIf(M_AppSett.GetSetting(TenSoRPrefs.RptMarginsTop) > udTop.Maximum, udTop.Maximum, M_AppSett.GetSetting(TenSoRPrefs.RptMarginsTop)))
         End If
 
-        If M_AppSett.GetSetting(AppSettings.AppSetting.FOR_PrntMargin_B) Is Nothing Then
+        If M_AppSett.GetSetting(TenSoRPrefs.RptMarginsBottom) Is Nothing Then
             udBottom.Value = CDec(IIf(bMetric, 25, 1))
         Else
-            udBottom.Value = CDec(IIf(M_AppSett.GetSetting(AppSettings.AppSetting.FOR_PrntMargin_B) > udBottom.Maximum, udBottom.Maximum, M_AppSett.GetSetting(AppSettings.AppSetting.FOR_PrntMargin_B)))
+            udBottom.Value = CDec(IIf(M_AppSett.GetSetting(TenSoRPrefs.RptMarginsBottom) > udBottom.Maximum, udBottom.Maximum, M_AppSett.GetSetting(TenSoRPrefs.RptMarginsBottom)))
         End If
 
         DottedPen.DashStyle = Drawing2D.DashStyle.Dash

@@ -302,7 +302,7 @@ Partial Public Class frmJobs
                 ' of 58.
                 .Maximum = 13 + (myTenSorJobs.dsTenSoR.Tables("JobSheet").Rows.Count) + 5
                 .Value = 0
-                Dim myc As Integer = Val(M_AppSett.GetSetting(TenSoRPrefs.DefFavContr))
+                Dim myc As Integer = Val(M_AppSett.GetSetting(TenSoRPrefs.WhichContrToShow))
                 '-1 has favcontr pref not been set. Otherwise, a positive non-zero is fav contrs ID
                 'its zero if the user has deleted that contr after setting them as fav. In that case, we act like pref not been set.
                 If myc < 1 Then

@@ -275,7 +275,7 @@ Partial Public Class frmJobs
         Loop Until lblSum1.Text <> "Refreshing..."
 
         ' RateSumRoutine is skipped when the saved ContractorID setting already equals ContALL.
-        If Val(M_AppSett.GetSetting(AppSettings.ContractorID)) = ContALL Then
+        If Val(M_AppSett.GetSetting(TenSoRPrefs.WhichContrToShow)) = ContALL Then
             'Already done RateSum... no need to do it again
         Else
             RateSumRoutine(ContALL)
@@ -596,12 +596,12 @@ Partial Public Class frmJobs
 
             Dim ShouldBeTiled As Boolean = False
             ' A stored MdiTiled value of "True" makes the new window open maximized.
-            If M_AppSett.GetSetting(AppSettings.MdiTiled) IsNot Nothing AndAlso M_AppSett.GetSetting(AppSettings.MdiTiled) = "True" Then
+            If M_AppSett.GetSetting(TenSoRPrefs.LoadJobsMaxd) IsNot Nothing AndAlso M_AppSett.GetSetting(TenSoRPrefs.LoadJobsMaxd) = "True" Then
                 ShouldBeTiled = True
             End If
 
             '12 nov 2015 Summary Run BUGFIX
-            Dim CurrAudRow As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & M_AppSett.GetSetting(AppSettings.JobFile) & "'")
+            Dim CurrAudRow As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & M_AppSett.GetSetting(TenSoRPrefs.LastFileName) & "'")
 
             Dim MyFrmValuations As New frmValuations
             MyFrmValuations.iContID = CurrAudRow(0).Item("ContID")

@@ -9,7 +9,6 @@ Partial Public Class frmJobs
 
 #End Region
 #Region " Declarations "
-    Public Property JobSheetSort As String
 #End Region
 
     Public Overridable Sub dgJobSheet_CurrentCellChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dgJobSheet.CurrentCellChanged

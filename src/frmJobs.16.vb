@@ -19,8 +19,6 @@ Partial Public Class frmJobs
         ChooseCancel
     End Enum
 
-    'revealing the sort to the outside world
-    Public Property JobSheetSort() As String
 
 
     Friend Sub mnusRenameSite_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnusRenameSite.Click

@@ -82,7 +82,7 @@ Partial Public Class frmJobs
         Me.pnlSumBoxes = New System.Windows.Forms.Panel()
         Me.lblSum2 = New System.Windows.Forms.Label()
         Me.lblSum1 = New System.Windows.Forms.Label()
-        Me.txtDirectCodeEntry = New TenSoR.TextBoxHint()
+        Me.txtDirectCodeEntry = New TextBoxHint()
         Me.Panel1 = New System.Windows.Forms.Panel()
         CType(Me.dgJobSheet, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.pnlSumBoxes.SuspendLayout()

@@ -49,7 +49,7 @@ Partial Public Class frmJobs
         Label1.Height = 16
         ' Re-read on every enter, so a changed hint setting takes effect the next time the pointer
         ' enters the tree.
-        Label1Vis = M_AppSett.GetSetting(AppVars.stBaccSaved) = "True"
+        Label1Vis = M_AppSett.GetSetting(TenSoRPrefs.FlyoverLabel1) = "True"
         Label1.Visible = Label1Vis
     End Sub
     Friend Sub TreeView1_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles TreeView1.MouseLeave
@@ -76,21 +76,21 @@ Partial Public Class frmJobs
         mnusPasteSite.Enabled = frmMain.SitePasteAvailable
 
         ' A missing product code becomes an empty string before it is handed to ProdCode.
-        sLic = IIf(M_AppSett.GetSetting(AppVars.stProdCode) Is Nothing, String.Empty, M_AppSett.GetSetting(AppVars.stProdCode))
+        sLic = IIf(M_AppSett.GetSetting(TenSoRPrefs.License) Is Nothing, String.Empty, M_AppSett.GetSetting(TenSoRPrefs.License))
         Dim ctrc As New ProdCode With {.PCode = sLic}
         ContALL = ctrc.ContIDRestriction
         ctrc = Nothing
 
         ' The setting is in minutes, e.g. "5" gives 5 * 60 * 1000 = 300000 ms, the same as the
         ' default when unset.
-        tmrAutoSave.Interval = IIf(M_AppSett.GetSetting(AppVars.stAutoSaveMin) Is Nothing, 300000, Val(M_AppSett.GetSetting(AppVars.stAutoSaveMin)) * 60 * 1000)
+        tmrAutoSave.Interval = IIf(M_AppSett.GetSetting(TenSoRPrefs.AutoSaveInterval) Is Nothing, 300000, Val(M_AppSett.GetSetting(TenSoRPrefs.AutoSaveInterval)) * 60 * 1000)
         ' Auto-save is on only when the setting is exactly "True"; missing means off.
-        tmrAutoSave.Enabled = IIf(M_AppSett.GetSetting(AppVars.stAutoSaveAlwaysOn) Is Nothing, False, M_AppSett.GetSetting(AppVars.stAutoSaveAlwaysOn) = "True")
-        If M_AppSett.GetSetting(AppVars.stJobSFont) IsNot Nothing Then
-            dgJobSheet.Font = New Font(M_AppSett.GetSetting(AppVars.stJobSFont), CSng(M_AppSett.GetSetting(AppVars.stJobSFontsize)), CType(M_AppSett.GetSetting(AppVars.stJobSFontstyle), FontStyle), GraphicsUnit.Point)
+        tmrAutoSave.Enabled = IIf(M_AppSett.GetSetting(TenSoRPrefs.AutoSaveOn) Is Nothing, False, M_AppSett.GetSetting(TenSoRPrefs.AutoSaveOn) = "True")
+        If M_AppSett.GetSetting(TenSoRPrefs.JobsheetFontName) IsNot Nothing Then
+            dgJobSheet.Font = New Font(M_AppSett.GetSetting(TenSoRPrefs.JobsheetFontName), CSng(M_AppSett.GetSetting(TenSoRPrefs.JobsheetFontSize)), CType(M_AppSett.GetSetting(TenSoRPrefs.JobsheetFontStyle), FontStyle), GraphicsUnit.Point)
         End If
-        Me.tvSites.Sorted = IIf(M_AppSett.GetSetting(AppVars.stSortAlwaysOn) Is Nothing, False, M_AppSett.GetSetting(AppVars.stSortAlwaysOn) = "True")
-        mnusSortSite.Checked = IIf(M_AppSett.GetSetting(AppVars.stSortAlwaysOn) Is Nothing, False, M_AppSett.GetSetting(AppVars.stSortAlwaysOn) = "True")
+        Me.tvSites.Sorted = IIf(M_AppSett.GetSetting(TenSoRPrefs.SortSitesOn) Is Nothing, False, M_AppSett.GetSetting(TenSoRPrefs.SortSitesOn) = "True")
+        mnusSortSite.Checked = IIf(M_AppSett.GetSetting(TenSoRPrefs.SortSitesOn) Is Nothing, False, M_AppSett.GetSetting(TenSoRPrefs.SortSitesOn) = "True")
 
         If tmrAutoSave.Enabled Then
             tmrAutoSave.Start()
@@ -104,26 +104,26 @@ Partial Public Class frmJobs
         Me.Left = i
 
         'ORIGINAL SIZE VARIABLES
-        Me.Height = CInt(Val(M_AppSett.GetSetting(AppVars.stHeightJob)))
+        Me.Height = CInt(Val(M_AppSett.GetSetting(TenSoRPrefs.FormSizeJobsHeight)))
         ' Val turns a missing or non-numeric size into 0, so these minimums keep the form usable.
         If Me.Height < 100 Then
             Me.Height = 100
         End If
-        Me.Width = CInt(Val(M_AppSett.GetSetting(AppVars.stWidthJob)))
+        Me.Width = CInt(Val(M_AppSett.GetSetting(TenSoRPrefs.FormSizeJobsWidth)))
         If Me.Width < 200 Then
 
             Me.Width = 200
         End If
         ' CInt, unlike Val above, throws on non-numeric text.
-        dgJobSheet.Height = CInt(M_AppSett.GetSetting(AppVars.stHeightJobGrid))
+        dgJobSheet.Height = CInt(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetHeight))
         If dgJobSheet.Height < 50 Then
             dgJobSheet.Height = 50
         End If
-        tvSites.Width = CInt(M_AppSett.GetSetting(AppVars.stWidthJobSites))
+        tvSites.Width = CInt(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeSiteTreeWidth))
         If tvSites.Width < 25 Then
             tvSites.Width = 25
         End If
-        Panel1.Width = CInt(M_AppSett.GetSetting(AppVars.stWidthJobPanel))
+        Panel1.Width = CInt(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeSoRTreeWidth))
         If Panel1.Width < 25 Then
             Panel1.Width = 75
         End If
@@ -140,8 +140,8 @@ Partial Public Class frmJobs
             .Value = 1
             .Value += 1
 
-            myTenSorJobs.DataPath = M_AppSett.GetSetting(AppVars.stDataFilePath)
-            myTenSorJobs.JobFile = M_AppSett.GetSetting(AppVars.stJobFile)
+            myTenSorJobs.DataPath = M_AppSett.GetSetting(TenSoRPrefs.LastFilePath)
+            myTenSorJobs.JobFile = M_AppSett.GetSetting(TenSoRPrefs.LastFileName)
             ' On a missing file the form closes and returns before any loading starts.
             If Not AltPathsCheck() Then
                 MessageBox.Show("File no longer available. Please try another, or use the 'Open Job...' menu to locate available files.", "TenSoR - File Unavailable", MessageBoxButtons.OK)

@@ -169,7 +169,7 @@ Partial Public Class frmJobs
             Next
 
             If lstAbnormalities.Count > 0 Then
-                Dim sw As New System.IO.StreamWriter(myTenSorJobs.DataPath & M_AppSett.GetSetting(AppSettings.eKeys.JobPath) & ".log")
+                Dim sw As New System.IO.StreamWriter(myTenSorJobs.DataPath & M_AppSett.GetSetting(TenSoRPrefs.JobPath) & ".log")
 
                 sw.WriteLine("Table: " & pSecondaryDT.TableName)
                 For Each dcLog As DataColumn In myTenSorJobs.dsTenSoR.Tables(pSecondaryDT.TableName).Columns
@@ -226,7 +226,7 @@ Partial Public Class frmJobs
             myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Add("mCode", GetType(Double))
             ' The setting must be exactly "True" to pick "English". The same choice is repeated in
             ' ReLoadJobSheetStyles, and the two must stay in step.
-            Dim sRateDescColTitle As String = CStr(IIf(M_AppSett.GetSetting(AppSettings.eKeys.DisplayEnglish) = "True", "English", "Description"))
+            Dim sRateDescColTitle As String = CStr(IIf(M_AppSett.GetSetting(TenSoRPrefs.EnglishDescriptions) = "True", "English", "Description"))
             myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Add(sRateDescColTitle, GetType(String))
             myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Add("Unit", GetType(String))
 
@@ -402,7 +402,7 @@ Partial Public Class frmJobs
         dgTextColumn.TextBox.WordWrap = True
         ' A width setting below 15, or one Val cannot read (giving 0), falls back to the default.
         ' For example, "10" gives 95.
-        dgTextColumn.Width = IIf(Val(M_AppSett.GetSetting(AppSettings.eKeys.JobSheetSitesWidth)) < 15, 95, Val(M_AppSett.GetSetting(AppSettings.eKeys.JobSheetSitesWidth)))
+        dgTextColumn.Width = IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColSiteName)) < 15, 95, Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColSiteName)))
         AddHandler dgTextColumn.WidthChanged, AddressOf SiteNameWidthChange
         dgTableStyle.GridColumnStyles.Add(dgTextColumn)
 
@@ -416,10 +416,10 @@ Partial Public Class frmJobs
         dgTextColumn.Format = "0000000.###"
         dgTextColumn.ReadOnly = True
         dgTextColumn.TextBox.WordWrap = True
-        dgTextColumn.Width = IIf(Val(M_AppSett.GetSetting(AppSettings.eKeys.JobSheetRateCodeWidth)) < 15, 65, Val(M_AppSett.GetSetting(AppSettings.eKeys.JobSheetRateCodeWidth)))
+        dgTextColumn.Width = IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColRateCode)) < 15, 65, Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColRateCode)))
         dgTableStyle.GridColumnStyles.Add(dgTextColumn)
 
-        Dim mRateCodeColTitle As String = CStr(IIf(M_AppSett.GetSetting(AppSettings.eKeys.DisplayEnglish) = "True", "English", "Description"))
+        Dim mRateCodeColTitle As String = CStr(IIf(M_AppSett.GetSetting(TenSoRPrefs.EnglishDescriptions) = "True", "English", "Description"))
 
         ' Covers a call made after DisplayEnglish has changed, when the other description column
         ' was never added.
@@ -435,9 +435,9 @@ Partial Public Class frmJobs
         dgTextColumn.MappingName = mRateCodeColTitle 'TBL-Header "Description"
         dgTextColumn.TextBox.WordWrap = True
         If mRateCodeColTitle = "English" Then
-            dgTextColumn.Width = IIf(Val(M_AppSett.GetSetting(AppSettings.eKeys.JobSheetEnglishDescriptionWidth)) < 15, 250, Val(M_AppSett.GetSetting(AppSettings.eKeys.JobSheetEnglishDescriptionWidth)))
+            dgTextColumn.Width = IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColRateDescsE)) < 15, 250, Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColRateDescsE)))
         Else
-            dgTextColumn.Width = IIf(Val(M_AppSett.GetSetting(AppSettings.eKeys.JobSheetLocalDescriptionWidth)) < 15, 250, Val(M_AppSett.GetSetting(AppSettings.eKeys.JobSheetLocalDescriptionWidth)))
+            dgTextColumn.Width = IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColRateDescsC)) < 15, 250, Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColRateDescsC)))
         End If
         dgTableStyle.GridColumnStyles.Add(dgTextColumn)
 
@@ -447,7 +447,7 @@ Partial Public Class frmJobs
         dgTextColumn.HeaderText = "Unit"
         dgTextColumn.MappingName = "Unit"
         dgTextColumn.ReadOnly = True
-        dgTextColumn.Width = IIf(Val(M_AppSett.GetSetting(AppSettings.eKeys.JobSheetUnitWidth)) < 15, 65, Val(M_AppSett.GetSetting(AppSettings.eKeys.JobSheetUnitWidth)))
+        dgTextColumn.Width = IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColUnit)) < 15, 65, Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColUnit)))
         dgTableStyle.GridColumnStyles.Add(dgTextColumn)
 
         'This one is special is it is the crux of the Area/BQ task
@@ -459,7 +459,7 @@ Partial Public Class frmJobs
         dgTextColumn.NullText = String.Empty
         dgTextColumn.ReadOnly = False
         dgTextColumn.TextBox.WordWrap = True
-        dgTextColumn.Width = IIf(Val(M_AppSett.GetSetting(AppSettings.eKeys.JobSheetQuantityWidth)) < 15, 60, Val(M_AppSett.GetSetting(AppSettings.eKeys.JobSheetQuantityWidth)))
+        dgTextColumn.Width = IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColQuantity)) < 15, 60, Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColQuantity)))
         dgTableStyle.GridColumnStyles.Add(dgTextColumn)
         AddHandler dgTextColumn.TextBox.Enter, AddressOf Me.dgJobSheetTB_Enter
         AddHandler dgTextColumn.TextBox.TextChanged, AddressOf Me.dgJobSheetTB_TextChanged
@@ -472,7 +472,7 @@ Partial Public Class frmJobs
         dgTextColumn.ReadOnly = False
         dgTextColumn.TextBox.WordWrap = True
         dgTextColumn.TextBox.ScrollBars = ScrollBars.Vertical
-        dgTextColumn.Width = IIf(Val(M_AppSett.GetSetting(AppSettings.eKeys.JobSheetCommentsWidth)) < 15, 250, Val(M_AppSett.GetSetting(AppSettings.eKeys.JobSheetCommentsWidth)))
+        dgTextColumn.Width = IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColComments)) < 15, 250, Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColComments)))
         dgTableStyle.GridColumnStyles.Add(dgTextColumn)
         AddHandler dgTextColumn.TextBox.Enter, AddressOf Me.dgJobSheetTB_Enter
         AddHandler dgTextColumn.TextBox.TextChanged, AddressOf Me.dgJobSheetTB_TextChanged

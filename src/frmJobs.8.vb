@@ -31,7 +31,7 @@ Partial Public Class frmJobs
 	End Sub
 	Friend Overridable Sub UpdateSumBoxes()
 		' Val returns 0 for a non-numeric setting, so any value below 1 falls back to ContALL.
-		Dim intContALL As Integer = Val(M_AppSett.GetSetting(cApp_Settings.MeasureRow))
+		Dim intContALL As Integer = Val(M_AppSett.GetSetting(TenSoRPrefs.WhichContrToShow))
 		If intContALL < 1 Then intContALL = ContALL
 		RateSumRoutine(intContALL)
 	End Sub
@@ -72,7 +72,7 @@ Partial Public Class frmJobs
 		For i = 1 To pCol.Count
 			' Only the first row, taken in DD order, supplies CodeTo, even when several rows share
 			' the same CodeFrom.
-			drTBT = frmMain.myTenSor.dsTenSoR.Tables("TBTChanges").Select("CodeFrom=" & pCol.Item(i), "DD")
+			drTBT = frmMain.t.dsTenSoR.Tables("TBTChanges").Select("CodeFrom=" & pCol.Item(i), "DD")
 			If drTBT.GetLength(0) > 0 Then
 				drJS = myTenSorJobs.dsTenSoR.Tables("JobSheet").Select("Code=" & pCol.Item(i))
 				iTested = 0
@@ -96,7 +96,7 @@ Partial Public Class frmJobs
 	Friend Sub SetRateCodeVis()
 		Dim dr As DataRow
 		Dim iStart As Long = Now.Ticks
-		Dim bShowCode As Boolean = M_AppSett.GetSetting(cApp_Settings.ShowCodeForAllItems) = "True"
+		Dim bShowCode As Boolean = M_AppSett.GetSetting(TenSoRPrefs.SeeHeadingCodes) = "True"
 
 		For Each dr In myTenSorJobs.dsTenSoR.Tables("JobSheet").Rows
 			If dr.RowState <> DataRowState.Deleted Then
@@ -118,7 +118,7 @@ Partial Public Class frmJobs
 		Dim sPreviousRow As String = String.Empty
 		Dim iColWidth As Integer = dgJobSheet.TableStyles("JobSheet").GridColumnStyles("SiteName").Width
 		' When the setting is missing, the site name is shown in the Sno column by default.
-		Dim bShowSiteNameInSnoCol As Boolean = IIf(M_AppSett.GetSetting(cApp_Settings.ShowSNameInSnoCol) Is Nothing, True, M_AppSett.GetSetting(cApp_Settings.ShowSNameInSnoCol) = "True")
+		Dim bShowSiteNameInSnoCol As Boolean = IIf(M_AppSett.GetSetting(TenSoRPrefs.SubSiteNameShow) Is Nothing, True, M_AppSett.GetSetting(TenSoRPrefs.SubSiteNameShow) = "True")
 		Dim sFilter As String
         Dim sOrder As String
 

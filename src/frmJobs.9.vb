@@ -22,23 +22,23 @@ Partial Public Class frmJobs
 
             'set up Series Colour List
 
-            clrSeries = IIf(M_AppSett.GetSetting(clrCodeSeries) Is Nothing, Color.Blue, Color.FromArgb(Val(M_AppSett.GetSetting(clrCodeSeries))))
+            clrSeries = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourSeries) Is Nothing, Color.Blue, Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourSeries))))
             ' Each colour setting holds an ARGB integer as text, read with Val. A missing setting
             ' falls back to the fixed default colour.
-            clrH = IIf(M_AppSett.GetSetting(clrHCode) Is Nothing, Color.Red, Color.FromArgb(Val(M_AppSett.GetSetting(clrHCode))))
-            clrSH = IIf(M_AppSett.GetSetting(clrSHCode) Is Nothing, Color.Green, Color.FromArgb(Val(M_AppSett.GetSetting(clrSHCode))))
-            clrRH = IIf(M_AppSett.GetSetting(clrRHCode) Is Nothing, Color.Orange, Color.FromArgb(Val(M_AppSett.GetSetting(clrRHCode))))
-            clrOther = IIf(M_AppSett.GetSetting(clrOtherCode) Is Nothing, Color.Black, Color.FromArgb(Val(M_AppSett.GetSetting(clrOtherCode))))
+            clrH = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourHeading) Is Nothing, Color.Red, Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourHeading))))
+            clrSH = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourSHeading) Is Nothing, Color.Green, Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourSHeading))))
+            clrRH = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourRHeading) Is Nothing, Color.Orange, Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourRHeading))))
+            clrOther = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourRate) Is Nothing, Color.Black, Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourRate))))
             'set up Series Background Colour 
-            clrSeriesB = IIf(M_AppSett.GetSetting(clrCodeSeriesB) Is Nothing, .BackColor, Color.FromArgb(Val(M_AppSett.GetSetting(clrCodeSeriesB))))
+            clrSeriesB = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourSeriesB) Is Nothing, .BackColor, Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourSeriesB))))
             ' Backgrounds fall back to the tree's own BackColor when the setting is missing.
-            clrHB = IIf(M_AppSett.GetSetting(clrHCodeB) Is Nothing, .BackColor, Color.FromArgb(Val(M_AppSett.GetSetting(clrHCodeB))))
-            clrSHB = IIf(M_AppSett.GetSetting(clrSHCodeB) Is Nothing, .BackColor, Color.FromArgb(Val(M_AppSett.GetSetting(clrSHCodeB))))
-            clrRHB = IIf(M_AppSett.GetSetting(clrRHCodeB) Is Nothing, .BackColor, Color.FromArgb(Val(M_AppSett.GetSetting(clrRHCodeB))))
-            clrOtherB = IIf(M_AppSett.GetSetting(clrOtherCodeB) Is Nothing, .BackColor, Color.FromArgb(Val(M_AppSett.GetSetting(clrOtherCodeB))))
+            clrHB = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourHeadingB) Is Nothing, .BackColor, Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourHeadingB))))
+            clrSHB = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourSHeadingB) Is Nothing, .BackColor, Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourSHeadingB))))
+            clrRHB = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourRHeadingB) Is Nothing, .BackColor, Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourRHeadingB))))
+            clrOtherB = IIf(M_AppSett.GetSetting(TenSoRPrefs.ColourRateB) Is Nothing, .BackColor, Color.FromArgb(Val(M_AppSett.GetSetting(TenSoRPrefs.ColourRateB))))
 
             'set up Series Background Colour for printing
-            If M_AppSett.GetSetting(clrPrintWBackground) = "True" Then
+            If M_AppSett.GetSetting(TenSoRPrefs.BackColourJobSheetOnly) = "True" Then
                 ' Runs after the background colours are read, so when this setting is "True" it
                 ' overrides every stored background with the tree's BackColor.
                 clrSeriesB = .BackColor
@@ -55,7 +55,7 @@ Partial Public Class frmJobs
             ' once the tree has been built.
             acNodes = New AutoCompleteStringCollection
 
-            tnSites = New TreeNode("Schedule of Rates (" & frmMain.t.GetVersionText(iCurrJobVersion) & ")")
+            tnSites = New TreeNode("Schedule of Rates (" & frmMain.t.GetVersionText(myTenSorJobs.iCurrJobVersion) & ")")
             ' A whole-number Tag marks a heading rather than a rate. The menus only offer rate
             ' actions when Tag has a fraction, so the root never gets them.
             tnSites.Tag = 0 'dfor use in finding selected node
@@ -69,7 +69,7 @@ Partial Public Class frmJobs
             With ProgressBar1
                 .Minimum = 0
                 ' The maximum is five above the row count of TheBigTable.
-                .Maximum = dsTenSoR.Tables("TheBigTable").Rows.Count + 5
+                .Maximum = myTenSorJobs.dsTenSoR.Tables("TheBigTable").Rows.Count + 5
                 .Value = 0
             End With
 
@@ -78,7 +78,7 @@ Partial Public Class frmJobs
             .BeginUpdate()
             ' AddNodes returns the node to select, or Nothing. The first argument is True only
             ' when the OldSortType setting is the text "True".
-            tnJobSheetRates = AddNodes(M_AppSett.GetSetting(OldSortType) = "True", currSelCodeVal, dsTenSoR.Tables("TheBigTable"))
+            tnJobSheetRates = AddNodes(M_AppSett.GetSetting(TenSoRPrefs.OldSortType) = "True", currSelCodeVal, myTenSorJobs.dsTenSoR.Tables("TheBigTable"))
 
             .EndUpdate()
 
@@ -176,9 +176,9 @@ Partial Public Class frmJobs
         Dim fs As FormWindowState = Me.WindowState
         ' Stored as "True"/"False" text.
         If fs = FormWindowState.Maximized Then
-            M_AppSett.SaveSetting(strSavesWinMax, Boolean.TrueString)
+            M_AppSett.SaveSetting(TenSoRPrefs.LoadJobsMaxd, Boolean.TrueString)
         Else
-            M_AppSett.SaveSetting(strSavesWinMax, Boolean.FalseString)
+            M_AppSett.SaveSetting(TenSoRPrefs.LoadJobsMaxd, Boolean.FalseString)
         End If
     End Sub
 
@@ -349,7 +349,7 @@ Partial Public Class frmJobs
 
         ' ApplyTo is read from the first row of the current job version with this code. If no row
         ' exists it defaults to "X", which takes the regular-subsite branches below.
-        pdrs = dsTenSoR.Tables("TheBigTable").Select("Notes='þ" & iCurrJobVersion & "' AND Coding=" & Decimal.Round(pvDec, 3))
+        pdrs = myTenSorJobs.dsTenSoR.Tables("TheBigTable").Select("Notes='þ" & myTenSorJobs.iCurrJobVersion & "' AND Coding=" & Decimal.Round(pvDec, 3))
         If pdrs.Length > 0 Then
             sApplyTo = pdrs(0).Item("ApplyTo").ToString.Trim
         Else
@@ -360,11 +360,11 @@ Partial Public Class frmJobs
         ' 14 can be added. It goes to the job-level markup subsite. bOK stays True even when that
         ' subsite is missing and the ID is empty.
         If stvFocused Is Nothing OrElse stvFocused.Level = 0 Then
-            If iCurrJobVersion > 14 Then
+            If myTenSorJobs.iCurrJobVersion > 14 Then
                 If sApplyTo = "J" Then
                     sREF = "Add Rate to Job"
                     bOK = True
-                    tn = FindSelNode(tvSites.Nodes(0), sNameOfJobLevelMarkupSSite, 2)
+                    tn = FindSelNode(tvSites.Nodes(0), myTenSorJobs.sNameOfJobLevelMarkupSSite, 2)
                     If tn IsNot Nothing Then
                         sSSiteID = tn.Tag
                     Else
@@ -382,11 +382,11 @@ Partial Public Class frmJobs
                 sSSiteID = ""
             End If
         ElseIf stvFocused.Level = 1 Then
-            If iCurrJobVersion > 14 Then
+            If myTenSorJobs.iCurrJobVersion > 14 Then
                 If sApplyTo = "J" Then
                     sREF = "Add Rate to Job"
                     bOK = True
-                    tn = FindSelNode(tvSites.Nodes(0), sNameOfJobLevelMarkupSSite, 2)
+                    tn = FindSelNode(tvSites.Nodes(0), myTenSorJobs.sNameOfJobLevelMarkupSSite, 2)
                     If tn IsNot Nothing Then
                         sSSiteID = tn.Tag
                     Else
@@ -411,13 +411,13 @@ Partial Public Class frmJobs
         Else
             Dim sFocusedSSite As String = stvFocused.Text
 
-            bIsMarkupSSite = sFocusedSSite = sNameOfMarkupSSite
-            bIsJobLevelMarkupSSite = sFocusedSSite = sNameOfJobLevelMarkupSSite
+            bIsMarkupSSite = sFocusedSSite = myTenSorJobs.sNameOfMarkupSSite
+            bIsJobLevelMarkupSSite = sFocusedSSite = myTenSorJobs.sNameOfJobLevelMarkupSSite
 
 
             ' The rules depend on the job's version. Below 13 they are decided by code range, 13
             ' and 14 by ApplyTo, and above 14 by ApplyTo with job, site and subsite levels.
-            Select Case iCurrJobVersion
+            Select Case myTenSorJobs.iCurrJobVersion
                 Case Is < 13
                     ' The bounds are strict, so 3099999.5 counts and 3200000 does not.
                     bSeries31 = (pvDec > 3099999) And (pvDec < 3200000)
@@ -428,7 +428,7 @@ Partial Public Class frmJobs
                         bOK = True
                         sSSiteID = stvFocused.Tag
                     Else
-                        sREF = "Series 31 rates can only be added to subsites called " & sNameOfMarkupSSite
+                        sREF = "Series 31 rates can only be added to subsites called " & myTenSorJobs.sNameOfMarkupSSite
                         bOK = False
                         sSSiteID = ""
                     End If
@@ -445,7 +445,7 @@ Partial Public Class frmJobs
                         sSSiteID = stvFocused.Tag
                     Else
                         If bSeries31 Then
-                            sREF = "Markup rates can only be added to subsites called " & sNameOfMarkupSSite
+                            sREF = "Markup rates can only be added to subsites called " & myTenSorJobs.sNameOfMarkupSSite
                         Else
                             sREF = CStr(Decimal.Round(pvDec, 3)) & " can only be added to regular subsites."
                         End If
@@ -464,7 +464,7 @@ Partial Public Class frmJobs
                         Else
                             sREF = "Add Rate to Job"
                             bOK = True
-                            tn = FindSelNode(tvSites.Nodes(0), sNameOfJobLevelMarkupSSite, 2)
+                            tn = FindSelNode(tvSites.Nodes(0), myTenSorJobs.sNameOfJobLevelMarkupSSite, 2)
                             If tn IsNot Nothing Then
                                 sSSiteID = tn.Tag
                             Else
@@ -479,10 +479,10 @@ Partial Public Class frmJobs
                             sSSiteID = stvFocused.Tag
                         Else
                             ''Add Markup Rate to (site-level markup) to the parent of the subsite that has focus
-                            If FindSelNode(stvFocused.Parent, sNameOfMarkupSSite, 2) IsNot Nothing Then
+                            If FindSelNode(stvFocused.Parent, myTenSorJobs.sNameOfMarkupSSite, 2) IsNot Nothing Then
                                 sREF = "Add Markup Rate to " & stvFocused.Parent.Text
                                 bOK = True
-                                tn = FindSelNode(stvFocused.Parent, sNameOfMarkupSSite, 2)
+                                tn = FindSelNode(stvFocused.Parent, myTenSorJobs.sNameOfMarkupSSite, 2)
                                 If tn IsNot Nothing Then
                                     sSSiteID = tn.Tag
                                 Else
@@ -490,7 +490,7 @@ Partial Public Class frmJobs
                                 End If
                             Else
                                 ''No Site-level markup subsite found
-                                sREF = "Site-level Markup rates can only be added to subsites called " & sNameOfMarkupSSite
+                                sREF = "Site-level Markup rates can only be added to subsites called " & myTenSorJobs.sNameOfMarkupSSite
                                 bOK = False
                                 sSSiteID = ""
                             End If
@@ -569,7 +569,7 @@ Partial Public Class frmJobs
         mnusDelRate.MenuItems.Clear()
         ' One delete entry is made for each subsite that holds this code in the JobSheet, labelled
         ' "SiteName/SSiteName", with that SSiteID as its MenuTag.
-        drs = dsTenSoR.Tables("JobSheet").Select("Code=" & Decimal.Round(CurrNode.Tag, 3))
+        drs = myTenSorJobs.dsTenSoR.Tables("JobSheet").Select("Code=" & Decimal.Round(CurrNode.Tag, 3))
 
         If drs.Length > 0 Then
             Dim tmi As TaggedMenuItem
@@ -577,7 +577,7 @@ Partial Public Class frmJobs
             For Each drThisJSRI In drs
                 ' Each JobSheet SSiteID must have a SubSites row, and its SiteID a Sites row, or
                 ' indexing with (0) throws.
-                SiteRef = dsTenSoR.Tables("SubSites").Select("SSiteID='" & drThisJSRI.Item("SSiteID") & "'")
+                SiteRef = myTenSorJobs.dsTenSoR.Tables("SubSites").Select("SSiteID='" & drThisJSRI.Item("SSiteID") & "'")
 
                 tmi = New TaggedMenuItem
                 With tmi

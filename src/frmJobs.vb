@@ -92,7 +92,7 @@ Partial Public Class frmJobs
     ''' This stays Nothing until it is ReDim'd, so any code reading it before then must check for
     ''' Nothing.
     ''' </summary>
-    Friend aryContrs() As ContrJobCalc
+    Friend aryContrs() As TenSoR.ContrJobCalc
     Friend NeedsToReDoSiteShow As Boolean
     Friend CurrDGRow As Integer
     Private Const sNOTSETYET As String = "<not set yet>"

@@ -47,10 +47,10 @@ Public Class frmMain
     Private fSOR As frmSoR
     Private fRC As frmRatesChange
     ''' <summary>
-    ''' The first three characters of the system folder, e.g. "C:\"; used as the starting folder of
+    ''' The root of the system folder, e.g. "C:\"; used as the starting folder of
     ''' the browse dialog.
     ''' </summary>
-    Private RootDrive As String = System.Environment.GetFolderPath(Environment.SpecialFolder.System).Substring(0, 3)
+    Private RootDrive As String = IO.Path.GetPathRoot(System.Environment.GetFolderPath(Environment.SpecialFolder.System) & IO.Path.DirectorySeparatorChar)
     Public Shared GARRADEXSpeechMarks As String = Convert.ToChar(34)
     Private ChangeRatesMode As Boolean = False
     Private SoRMode As Boolean = False
@@ -108,7 +108,7 @@ Public Class frmMain
     ''' </summary>
     Private Function AltPathsCheck(ByVal pFn As String) As Boolean
         Dim bFileExists As Boolean = False
-        If System.IO.File.Exists(M_AppSett.GetSetting(AppSettings.SettingKey.StdJobPath) & pFn) Then
+        If System.IO.File.Exists(M_AppSett.GetSetting(TenSoRPrefs.JobPath) & pFn) Then
             bFileExists = True
             Console.WriteLine("Job Found in {default} location")
         Else
@@ -148,7 +148,7 @@ Public Class frmMain
         Dim fSaveDlg As New SaveFileDialog
         fSaveDlg.AddExtension = True
         fSaveDlg.Title = "TenSoR - Save"
-        fSaveDlg.InitialDirectory = M_AppSett.GetSetting(AppSettings.SettingKey.StdJobPath)
+        fSaveDlg.InitialDirectory = M_AppSett.GetSetting(TenSoRPrefs.JobPath)
         fSaveDlg.Filter = "TenSoR Job Files(*.mdb)|*.mdb"
         Dim sPath As String = String.Empty
         Dim sFN As String = String.Empty
@@ -177,7 +177,7 @@ Public Class frmMain
             If t.CreateAccessDatabase(sPath, sFN) Then
                 Dim newRow As System.Data.DataRow = tAud.dsTenSoR.Tables("Jobs").NewRow()
                 ' The audit row stores the DefunctMainJobfileName setting, not sFN.
-                newRow!JobFileName = M_AppSett.GetSetting(AppSettings.SettingKey.DefunctMainJobfileName)
+                newRow!JobFileName = M_AppSett.GetSetting(TenSoRPrefs.LastFileName)
                 newRow!EngName = sNOTSETYET
                 newRow!JobDescr = sNOTSETYET
                 newRow!Completed = False
@@ -188,7 +188,7 @@ Public Class frmMain
         ElseIf sFN.ToLower.StartsWith("test") Then
             If System.IO.File.Exists(sPath & "\" & sFN) Then System.IO.File.Delete(sPath & "\" & sFN)
             If t.CreateAccessDatabase(sPath, sFN) Then
-                leDr(0)!JobFileName = M_AppSett.GetSetting(AppSettings.SettingKey.DefunctMainJobfileName)
+                leDr(0)!JobFileName = M_AppSett.GetSetting(TenSoRPrefs.LastFileName)
                 leDr(0)!EngName = sNOTSETYET
                 leDr(0)!JobDescr = sNOTSETYET
                 leDr(0)!Completed = False
@@ -218,21 +218,21 @@ Public Class frmMain
             sFn = sFn.Substring(sFn.IndexOf(" ") + 1)
             Console.WriteLine("*" + sFn + "* filename clicked")
 
-            Me.M_AppSett.SaveSetting(AppSettings.SettingKey.DefunctMainJobfileName, sFn)
-            Me.M_AppSett.SaveSetting(AppSettings.SettingKey.DefunctMainContName, "")
-            Me.M_AppSett.SaveSetting(AppSettings.SettingKey.DefunctMainContID, "")
-            Me.M_AppSett.SaveSetting(AppSettings.SettingKey.DefunctMainJobName, "")
+            Me.M_AppSett.SaveSetting(TenSoRPrefs.LastFileName, sFn)
+            Me.M_AppSett.SaveSetting(TenSoRPrefs.LastFileDescr, "")
+            Me.M_AppSett.SaveSetting(TenSoRPrefs.LastFileDetail, "")
+            Me.M_AppSett.SaveSetting(TenSoRPrefs.LastFilePath, "")
         Else
             sFn = sFn.Substring(1, 2)
             Console.WriteLine("*" + sFn + "* filenumber clicked(" & CType(sender, MenuItem).Text.Substring(3) & ")")
 
-            Me.M_AppSett.SaveSetting(AppSettings.SettingKey.DefunctMainJobfileName, Me.M_AppSett.GetSetting(AppSettings.SettingKey.bakRev1JobfileName & Val(sFn).ToString))
-            Me.M_AppSett.SaveSetting(AppSettings.SettingKey.DefunctMainContName, Me.M_AppSett.GetSetting(AppSettings.SettingKey.bakRev1ContName & Val(sFn).ToString))
-            Me.M_AppSett.SaveSetting(AppSettings.SettingKey.DefunctMainContID, Me.M_AppSett.GetSetting(AppSettings.SettingKey.bakRev1ContID & Val(sFn).ToString))
-            Me.M_AppSett.SaveSetting(AppSettings.SettingKey.DefunctMainJobName, Me.M_AppSett.GetSetting(AppSettings.SettingKey.bakRev1JobName & Val(sFn).ToString))
+            Me.M_AppSett.SaveSetting(TenSoRPrefs.LastFileName, Me.M_AppSett.GetSetting(TenSoRPrefs.FileName & Val(sFn).ToString))
+            Me.M_AppSett.SaveSetting(TenSoRPrefs.LastFileDescr, Me.M_AppSett.GetSetting(TenSoRPrefs.JobDescr & Val(sFn).ToString))
+            Me.M_AppSett.SaveSetting(TenSoRPrefs.LastFileDetail, Me.M_AppSett.GetSetting(TenSoRPrefs.JobDetail & Val(sFn).ToString))
+            Me.M_AppSett.SaveSetting(TenSoRPrefs.LastFilePath, Me.M_AppSett.GetSetting(TenSoRPrefs.FilePath & Val(sFn).ToString))
         End If
         ' RemovePrevFileLinks must run before AddFileNamesToMenu, which only adds items.
-        t.MovePrevFileNamesDown(Me.M_AppSett.GetSetting(AppSettings.SettingKey.DefunctMainJobfileName), Me.M_AppSett.GetSetting(AppSettings.SettingKey.DefunctMainJobName), "", "")
+        t.MovePrevFileNamesDown(Me.M_AppSett.GetSetting(TenSoRPrefs.LastFileName), Me.M_AppSett.GetSetting(TenSoRPrefs.LastFilePath), "", "")
         Me.RemovePrevFileLinks()
         Me.AddFileNamesToMenu()
         OpenJob()
@@ -268,7 +268,7 @@ Public Class frmMain
 
     Private Sub mnusImportJob_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnusImportJob.Click
         Dim myDLG As frmCustomImportDialog = New frmCustomImportDialog
-        myDLG.Tag = M_AppSett.GetSetting(AppSettings.SettingKey.StdJobPath)
+        myDLG.Tag = M_AppSett.GetSetting(TenSoRPrefs.JobPath)
         If myDLG.ShowDialog = DialogResult.OK Then
             Dim sFN() As String = myDLG.retFileName
             ' If standard path isn't in FileLocs table make one! Should work cos knownlocation is PK on FileLocs
@@ -295,7 +295,7 @@ Public Class frmMain
                 ' Get Datarow
                 Dim currentRow As DataRow
                 Dim tRowset() As DataRow = tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & _
-                                                             M_AppSett.GetSetting(AppSettings.SettingKey.DefunctMainJobfileName) & "'")
+                                                             M_AppSett.GetSetting(TenSoRPrefs.LastFileName) & "'")
                 ' An existing audit row for the current job file name is reused and reset rather
                 ' than duplicated.
                 If tRowset.Length > 0 Then
@@ -305,7 +305,7 @@ Public Class frmMain
                 End If
 
                 ' Update Datarow
-                currentRow!JobFileName = M_AppSett.GetSetting(AppSettings.SettingKey.DefunctMainJobfileName)
+                currentRow!JobFileName = M_AppSett.GetSetting(TenSoRPrefs.LastFileName)
                 currentRow!EngName = sNOTSETYET
                 currentRow!JobDescr = sNOTSETYET
                 currentRow!Completed = False
@@ -611,7 +611,7 @@ Public Class frmMain
 
     Private Sub OpenAnotherJob_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnusOpenJob.Click
         Dim myDLG As frmCustomOpenDialog = New frmCustomOpenDialog
-        myDLG.Tag = M_AppSett.GetSetting(AppSettings.SettingKey.StdJobPath)
+        myDLG.Tag = M_AppSett.GetSetting(TenSoRPrefs.JobPath)
         If myDLG.ShowDialog = DialogResult.OK Then
             Dim sFN As String = myDLG.retFileName
             ' If standard path isn't in FileLocs table make one! Should work cos knownlocation is PK on FileLocs
@@ -641,10 +641,10 @@ Public Class frmMain
     ''' </summary>
     Private Sub OpenJob()
         Dim bExLcl As Boolean = False
-        If M_AppSett.GetSetting(AppSettings.SettingKey.ExamplePath) IsNot Nothing Then
-            If M_AppSett.GetSetting(AppSettings.SettingKey.ExamplePath) = True.ToString Then bExLcl = True
+        If M_AppSett.GetSetting(TenSoRPrefs.LoadJobsMaxd) IsNot Nothing Then
+            If M_AppSett.GetSetting(TenSoRPrefs.LoadJobsMaxd) = True.ToString Then bExLcl = True
         End If
-        Dim rfi() As DataRow = tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & M_AppSett.GetSetting(AppSettings.SettingKey.DefunctMainJobfileName) & "'")
+        Dim rfi() As DataRow = tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & M_AppSett.GetSetting(TenSoRPrefs.LastFileName) & "'")
         If rfi.GetLength(0) = 0 OrElse IsDBNull(rfi(0)!ContID) Then
             Dim myfrmJobs As New frmJobs
             myfrmJobs.MdiParent = Me
@@ -688,11 +688,11 @@ Public Class frmMain
                     ' Quotes from the shortcut are trimmed, and the path ends with exactly one
                     ' backslash.
                     sPossibleEnvPath = sPossibleEnvPath.Trim(GARRADEXSpeechMarks).TrimEnd("\") & "\"
-                    M_AppSett.SaveSetting(AppSettings.SettingKey.TenderPath, sPossibleEnvPath)
+                    M_AppSett.SaveSetting(TenSoRPrefs.TenderPath, sPossibleEnvPath)
                     Dim di As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(sPossibleEnvPath)
                     ' The audit folder is the sibling folder named Audit, e.g. C:\Data\Tenders\
                     ' gives C:\Data\Audit\.
-                    M_AppSett.SaveSetting(AppSettings.SettingKey.AuditPath, System.IO.Path.Combine(di.Parent.FullName, "Audit").TrimEnd("\") & "\")
+                    M_AppSett.SaveSetting(TenSoRPrefs.AuditPath, System.IO.Path.Combine(di.Parent.FullName, "Audit").TrimEnd("\") & "\")
                     ' set try code to create it if it doesn't exist
                     If Not System.IO.Directory.Exists(System.IO.Path.Combine(di.Parent.FullName, "Audit").TrimEnd("\") & "\") Then
                         Try
@@ -742,11 +742,11 @@ Public Class frmMain
         AddFileNamesToMenu()
 
         ' if Width of frmMain is below certain level, then change back to Default size.
-        Me.Width = CInt(Val(M_AppSett.GetSetting(AppSettings.SettingKey.frmMainWid)))
+        Me.Width = CInt(Val(M_AppSett.GetSetting(TenSoRPrefs.FormSizeMainWidth)))
         ' Val of a missing setting is 0, so these floors give a usable first-run size of 400 by
         ' 300.
         If Me.Width < 400 Then Me.Width = 400
-        Me.Height = CInt(Val(M_AppSett.GetSetting(AppSettings.SettingKey.frmMainHgt)))
+        Me.Height = CInt(Val(M_AppSett.GetSetting(TenSoRPrefs.FormSizeMainHeight)))
         If Me.Height < 300 Then Me.Height = 300
 
         ' Centre the form on this screen
@@ -791,7 +791,7 @@ Public Class frmMain
             mnusSoR.Enabled = False        ' jobs feature
             mnusRatesChange.Enabled = False        ' jobs feature
         End If
-        Dim cmdDefine As String = M_AppSett.GetSetting(AppSettings.SettingKey.OptionShowDefaultJob)
+        Dim cmdDefine As String = M_AppSett.GetSetting(TenSoRPrefs.ReopenLastFile)
         ' The last job is reopened only when the option reads "True", the schedule has CodeParent
         ' and Tools is enabled.
         If cmdDefine = True.ToString AndAlso _
@@ -812,14 +812,14 @@ Public Class frmMain
     ''' only if something was added.
     ''' </summary>
     Private Sub AddFileNamesToMenu()
-        Dim iNumbersToAdd As Integer = CInt(Val(M_AppSett.GetSetting(AppSettings.SettingKey.NumLastDocs)))
+        Dim iNumbersToAdd As Integer = CInt(Val(M_AppSett.GetSetting(TenSoRPrefs.MaxFilesToRemember)))
         Dim sFileName As String = String.Empty
         Dim bAddedSeperator As Boolean = False
         Console.Write("Adding " & iNumbersToAdd & " File Name" & CStr(IIf(iNumbersToAdd = 1, "", "s")) & " to Menu....(if there are that many)...")
         For iCount As Integer = 1 To iNumbersToAdd
-            sFileName = M_AppSett.GetSetting(AppSettings.SettingKey.bakRev1JobfileName & iCount.ToString)
-            Dim sExtendedName As String = M_AppSett.GetSetting(AppSettings.SettingKey.bakRev1ContName & iCount.ToString)
-            Dim sRev1 As String = M_AppSett.GetSetting(AppSettings.SettingKey.bakRev1ContID & iCount.ToString)
+            sFileName = M_AppSett.GetSetting(TenSoRPrefs.FileName & iCount.ToString)
+            Dim sExtendedName As String = M_AppSett.GetSetting(TenSoRPrefs.JobDescr & iCount.ToString)
+            Dim sRev1 As String = M_AppSett.GetSetting(TenSoRPrefs.JobDetail & iCount.ToString)
             If sExtendedName IsNot Nothing AndAlso sExtendedName <> sNOTSETYET AndAlso sExtendedName.Length > 0 Then
                 If sRev1 Is Nothing OrElse sRev1 = sNOTSETYET Then sRev1 = "" 'This shouldn'tt be allowed to happen, but that's no reason to not display a possible JobNumber in the rare case it does get stored as the string '<not set yet>'
                 Dim myMI As MenuItem = New MenuItem("&" & iCount.ToString & " " & sExtendedName & "(" & sRev1 & ")", AddressOf PrevFileClicked)
@@ -852,13 +852,13 @@ Public Class frmMain
         ' This has been done as it's the only sure way of handling the Forms on the Form thread from within here
         Console.WriteLine("Starting Connect (Audit)....")
         sSplashText = "Connecting to Audit checks..."
-        tAud.AuditPath = M_AppSett.GetSetting(AppSettings.SettingKey.AuditPath)
+        tAud.AuditPath = M_AppSett.GetSetting(TenSoRPrefs.AuditPath)
         ' A Nothing string equals "" in VB, so the second test alone covers both cases.
         If tAud.AuditPath Is Nothing Or tAud.AuditPath = "" Then
             bIsFinishedLoading = True
-            M_AppSett.SaveSetting(AppSettings.SettingKey.TenderPath, String.Empty)
-            M_AppSett.SaveSetting(AppSettings.SettingKey.StdJobPath, String.Empty)
-            M_AppSett.SaveSetting(AppSettings.SettingKey.AuditPath, String.Empty)
+            M_AppSett.SaveSetting(TenSoRPrefs.TenderPath, String.Empty)
+            M_AppSett.SaveSetting(TenSoRPrefs.JobPath, String.Empty)
+            M_AppSett.SaveSetting(TenSoRPrefs.AuditPath, String.Empty)
             sMessageToShowAfterThread = "There is no path information held by TenSoR. Please use the Options screen (access it through Tools / Options ) to set the paths to the relevant locations.(Error:TC001)"
             bNeedsPathInfo = True
             Exit Sub
@@ -977,11 +977,11 @@ Public Class frmMain
 
         ' find the Tender file path from the Registry
         t.TenderFile = "ContTenders.mde"
-        t.TenderPath = M_AppSett.GetSetting(AppSettings.SettingKey.TenderPath)
-        Dim vUseJETProvider As Object = M_AppSett.GetSetting(AppSettings.SettingKey.UseJETProvider)
+        t.TenderPath = M_AppSett.GetSetting(TenSoRPrefs.TenderPath)
+        Dim vUseJETProvider As Object = M_AppSett.GetSetting(TenSoRPrefs.UseJETProvider)
         If vUseJETProvider Is Nothing Then
             ' if var doesn't exist, then create it, and set value to false
-            M_AppSett.SaveSetting(AppSettings.SettingKey.UseJETProvider, CStr(False))
+            M_AppSett.SaveSetting(TenSoRPrefs.UseJETProvider, CStr(False))
             t.UseJETProvider = False
         Else
             t.UseJETProvider = CBool(vUseJETProvider)
@@ -989,10 +989,10 @@ Public Class frmMain
         If t.TenderPath Is Nothing Or t.TenderPath = "" Then
             sSplashText = "Path error for Conttenders.mde"
             bIsFinishedLoading = True
-            M_AppSett.SaveSetting(AppSettings.SettingKey.TenderPath, String.Empty)
-            M_AppSett.SaveSetting(AppSettings.SettingKey.StdJobPath, String.Empty)
-            M_AppSett.SaveSetting(AppSettings.SettingKey.AuditPath, String.Empty)
-            M_AppSett.SaveSetting(AppSettings.SettingKey.NewRegKeyTimeFrom2007, True.ToString)
+            M_AppSett.SaveSetting(TenSoRPrefs.TenderPath, String.Empty)
+            M_AppSett.SaveSetting(TenSoRPrefs.JobPath, String.Empty)
+            M_AppSett.SaveSetting(TenSoRPrefs.AuditPath, String.Empty)
+            M_AppSett.SaveSetting(TenSoRPrefs.NewRegKeyTimeFrom2007, True.ToString)
             mnumTools.Enabled = True
             sMessageToShowAfterThread = "There is no path information held by TenSoR. Please use the Options screen (access it through Tools / Options ) to set the paths to the relevant locations.(Error:TC006)"
             bNeedsPathInfo = True
@@ -1160,7 +1160,7 @@ Public Class frmMain
                 t.Disconnect()
                 t = New TenSoR
                 t.TenderFile = "ContTenders.mde"
-                t.TenderPath = M_AppSett.GetSetting(AppSettings.SettingKey.TenderPath)
+                t.TenderPath = M_AppSett.GetSetting(TenSoRPrefs.TenderPath)
                 t.Connect(WhichTensor.TenderFile)
             End If
             ' After a reload, the job menus also depend on CodeParent now being present.
@@ -1201,7 +1201,7 @@ Public Class frmMain
         Dim bEnabled As Boolean = True
         ' New - checks on when licence expires
         Dim pc As New ProdCode
-        pc.PCode = M_AppSett.GetSetting(AppSettings.SettingKey.PCode)
+        pc.PCode = M_AppSett.GetSetting(TenSoRPrefs.License)
         Dim dateLic As DateTime
         If pc.PCode <> "" Then
             dateLic = pc.ExpiryDate
@@ -1260,7 +1260,7 @@ Public Class frmMain
             iPossUsers = 3
         Else
             Dim pc As New ProdCode
-            pc.PCode = M_AppSett.GetSetting(AppSettings.SettingKey.PCode)
+            pc.PCode = M_AppSett.GetSetting(TenSoRPrefs.License)
             iPossUsers = pc.UserCount
         End If
         If tAud.dsTenSoR.Tables("UserInfo").Rows.Count > iPossUsers Then
@@ -1495,7 +1495,7 @@ Public Class frmMain
         If Not tAud.dsTenSoR.Tables("Jobs").Columns.Contains("KeepOnList") Then HelperProcessSQL("ALTER TABLE Jobs ADD COLUMN KeepOnList YESNO;", pConn)
         HelperProcessSQL("CREATE TABLE FileLocs (KnownLocation TEXT(255) CONSTRAINT FileLocsPK PRIMARY KEY , rcdCreationDate DATETIME  , rcdCheckSum TEXT(255));", pConn)
         Dim cmdInsert As New OleDb.OleDbCommand("INSERT INTO FileLocs (KnownLocation , rcdCreationDate ) VALUES ( ?,#" & Date.Now() & "#);", pConn)
-        cmdInsert.Parameters.AddWithValue("@KnownLocation", If(M_AppSett.GetSetting(AppSettings.SettingKey.StdJobPath), String.Empty))
+        cmdInsert.Parameters.AddWithValue("@KnownLocation", If(M_AppSett.GetSetting(TenSoRPrefs.JobPath), String.Empty))
         cmdInsert.ExecuteNonQuery()
     End Sub
 
@@ -1719,8 +1719,8 @@ Public Class frmMain
         End If
 
         ' Copy form dimentions to settings
-        M_AppSett.SaveSetting(AppSettings.SettingKey.frmMainWid, CStr(Me.Width))
-        M_AppSett.SaveSetting(AppSettings.SettingKey.frmMainHgt, CStr(Me.Height))
+        M_AppSett.SaveSetting(TenSoRPrefs.FormSizeMainWidth, CStr(Me.Width))
+        M_AppSett.SaveSetting(TenSoRPrefs.FormSizeMainHeight, CStr(Me.Height))
     End Sub
 
     Private Sub mnusHelpIndex_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnusHelpIndex.Click
@@ -1733,7 +1733,7 @@ Public Class frmMain
         Dim myDLG As New frmEnterProdCode
         If myDLG.ShowDialog = DialogResult.OK Then
             Dim pc As ProdCode = myDLG.PCode
-            M_AppSett.SaveSetting(AppSettings.SettingKey.PCode, pc.PCode)
+            M_AppSett.SaveSetting(TenSoRPrefs.License, pc.PCode)
         End If
         myDLG.Dispose()
         ProductLicensed()

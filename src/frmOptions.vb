@@ -14,9 +14,9 @@ Public Class frmOptions
     Private OKCancelBtnUsed As Boolean = False
     Public Shared Thr As Threading.Thread
     ''' <summary>
-    ''' The first three characters of the system folder, for example "C:\".
+    ''' The root of the system folder, for example "C:\".
     ''' </summary>
-    Private RootDrive As String = System.Environment.GetFolderPath(Environment.SpecialFolder.System).Substring(0, 3)
+    Private RootDrive As String = IO.Path.GetPathRoot(System.Environment.GetFolderPath(Environment.SpecialFolder.System) & IO.Path.DirectorySeparatorChar)
     ''' <summary>
     ''' Result of a setting check. NoChange means the stored value already matched and nothing was
     ''' written.
@@ -38,11 +38,11 @@ Public Class frmOptions
         btnOK.Enabled = False
         btnCancel.Enabled = False
 
-        Select Case CheckAndUpdateSetting(TenSoRPrefs.Jobs, txtJobs)
+        Select Case CheckAndUpdateSetting(TenSoRPrefs.JobPath, txtJobs)
             Case FunctionReturns.AllSaved, FunctionReturns.NoChange
                 ' The Jobs path is saved with a trailing backslash on NoChange as well as
                 ' AllSaved. An error leaves the stored value untouched.
-                M_AppSett.SaveSetting(TenSoRPrefs.Jobs, txtJobs.Text & IIf(txtJobs.Text.EndsWith("\"), "", "\"))
+                M_AppSett.SaveSetting(TenSoRPrefs.JobPath, txtJobs.Text & IIf(txtJobs.Text.EndsWith("\"), "", "\"))
                 OKToClose = OKToClose And FuncRetTrue
             Case FunctionReturns.ErrorOccurred
                 OKToClose = OKToClose And FuncRetFalse
@@ -53,7 +53,7 @@ Public Class frmOptions
 
         ' Only a changed Tenders path (AllSaved) creates the Audit folder, saves Audit and offers
         ' a restart. If the Tenders path is unchanged, none of that happens.
-        Select Case CheckAndUpdateSetting(TenSoRPrefs.Tenders, txtTenders)
+        Select Case CheckAndUpdateSetting(TenSoRPrefs.TenderPath, txtTenders)
             Case FunctionReturns.AllSaved
                 Dim dirinfo As System.IO.DirectoryInfo
                 ' The Audit path comes from the read-only txtAudit. The Tenders folder button
@@ -68,8 +68,8 @@ Public Class frmOptions
                         MessageBox.Show("Error creating required folders. Please contact GARRADEX for further assistance.", "TenSoR - Fatal error", MessageBoxButtons.OK)
                     End Try
                 End If
-                M_AppSett.SaveSetting(TenSoRPrefs.Audit, txtAudit.Text & IIf(txtAudit.Text.EndsWith("\"), "", "\"))
-                M_AppSett.SaveSetting(TenSoRPrefs.Tenders, txtTenders.Text & IIf(txtTenders.Text.EndsWith("\"), "", "\"))
+                M_AppSett.SaveSetting(TenSoRPrefs.AuditPath, txtAudit.Text & IIf(txtAudit.Text.EndsWith("\"), "", "\"))
+                M_AppSett.SaveSetting(TenSoRPrefs.TenderPath, txtTenders.Text & IIf(txtTenders.Text.EndsWith("\"), "", "\"))
                 OKToClose = OKToClose And FuncRetTrue
                 Me.Refresh()
                 OKToClose = True
@@ -82,14 +82,14 @@ Public Class frmOptions
                         ' MainFormWidth 1267.2, FormHeight 605.88, FormWidth 1077.12,
                         ' RateSplitterDist 445.88 (605.88 - 160), and SoRTvWidth and
                         ' SoRTvSplitterDist 355.4496.
-                        If M_AppSett.GetSetting(TenSoRPrefs.SoRTvSplitterDist) Is Nothing Then
-                            M_AppSett.SaveSetting(TenSoRPrefs.MainFormHeight, CStr(Screen.PrimaryScreen.Bounds.Height * 0.66))
-                            M_AppSett.SaveSetting(TenSoRPrefs.MainFormWidth, CStr(Screen.PrimaryScreen.Bounds.Width * 0.66))
-                            M_AppSett.SaveSetting(TenSoRPrefs.FormHeight, CStr((Screen.PrimaryScreen.Bounds.Height * 0.66) * 0.85))
-                            M_AppSett.SaveSetting(TenSoRPrefs.FormWidth, CStr((Screen.PrimaryScreen.Bounds.Width * 0.66) * 0.85))
-                            M_AppSett.SaveSetting(TenSoRPrefs.RateSplitterDist, CStr(((Screen.PrimaryScreen.Bounds.Height * 0.66) * 0.85) - 160))
-                            M_AppSett.SaveSetting(TenSoRPrefs.SoRTvWidth, CStr(((Screen.PrimaryScreen.Bounds.Width * 0.66) * 0.85) * 0.33))
-                            M_AppSett.SaveSetting(TenSoRPrefs.SoRTvSplitterDist, CStr(((Screen.PrimaryScreen.Bounds.Width * 0.66) * 0.85) * 0.33))
+                        If M_AppSett.GetSetting(TenSoRPrefs.ControlSizeSiteTreeWidth) Is Nothing Then
+                            M_AppSett.SaveSetting(TenSoRPrefs.FormSizeMainHeight, CStr(Screen.PrimaryScreen.Bounds.Height * 0.66))
+                            M_AppSett.SaveSetting(TenSoRPrefs.FormSizeMainWidth, CStr(Screen.PrimaryScreen.Bounds.Width * 0.66))
+                            M_AppSett.SaveSetting(TenSoRPrefs.FormSizeJobsHeight, CStr((Screen.PrimaryScreen.Bounds.Height * 0.66) * 0.85))
+                            M_AppSett.SaveSetting(TenSoRPrefs.FormSizeJobsWidth, CStr((Screen.PrimaryScreen.Bounds.Width * 0.66) * 0.85))
+                            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetHeight, CStr(((Screen.PrimaryScreen.Bounds.Height * 0.66) * 0.85) - 160))
+                            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeSoRTreeWidth, CStr(((Screen.PrimaryScreen.Bounds.Width * 0.66) * 0.85) * 0.33))
+                            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeSiteTreeWidth, CStr(((Screen.PrimaryScreen.Bounds.Width * 0.66) * 0.85) * 0.33))
                         End If
                         ' The new instance is launched with /ReLoading while this process is still
                         ' running. The main form is closed only afterwards.
@@ -109,17 +109,17 @@ Public Class frmOptions
         ' When path information is still needed, only the paths are handled. Load has disabled
         ' every other control, and the report tree fonts have not been loaded.
         If Not frmMain.bNeedsPathInfo Then
-            CheckAndUpdateSetting(TenSoRPrefs.MaxLastFiles2Remember, udMaxFilesToRemember)
-            CheckAndUpdateSetting(TenSoRPrefs.NoOfRunningTots, udNoOfRunningTots)
+            CheckAndUpdateSetting(TenSoRPrefs.MaxFilesToRemember, udMaxFilesToRemember)
+            CheckAndUpdateSetting(TenSoRPrefs.RunningTotNumber, udNoOfRunningTots)
 
             CheckAndUpdateSetting(TenSoRPrefs.ReopenLastFile, cbReopenLastFile)
-            CheckAndUpdateSetting(TenSoRPrefs.DispRateCodeFlyover, cbFlyoverRateCode)
-            CheckAndUpdateSetting(TenSoRPrefs.BackColorsinReports, cbShowBackColoursInReport)
+            CheckAndUpdateSetting(TenSoRPrefs.FlyoverLabel1, cbFlyoverRateCode)
+            CheckAndUpdateSetting(TenSoRPrefs.RptBackColoursOff, cbShowBackColoursInReport)
 
             ' The interval is saved on every Apply. Open job windows pick up a new interval only
             ' when the AutoSave checkbox itself changed in this Apply.
             M_AppSett.SaveSetting(TenSoRPrefs.AutoSaveInterval, udSaveInterval.Value.ToString)
-            If CheckAndUpdateSetting(TenSoRPrefs.AutoSaveSettings, cbAutoSave) = FunctionReturns.AllSaved Then
+            If CheckAndUpdateSetting(TenSoRPrefs.AutoSaveOn, cbAutoSave) = FunctionReturns.AllSaved Then
                 For Each thisForm As Form In frmMain.FrmMain.MdiChildren
                     If TypeOf thisForm Is frmJobs Then
                         ' Minutes to milliseconds: 5 becomes 300000. The control's range of 1 to
@@ -129,7 +129,7 @@ Public Class frmOptions
                     End If
                 Next
             End If
-            If CheckAndUpdateSetting(TenSoRPrefs.JobsheetSitesDisp, cbSubSiteNameShow) = FunctionReturns.AllSaved Then
+            If CheckAndUpdateSetting(TenSoRPrefs.SubSiteNameShow, cbSubSiteNameShow) = FunctionReturns.AllSaved Then
                 For Each thisForm As Form In frmMain.FrmMain.MdiChildren
                     If TypeOf thisForm Is frmValuations Then
                         DirectCast(thisForm, frmValuations).SetSiteNameCol()
@@ -138,7 +138,7 @@ Public Class frmOptions
                     End If
                 Next
             End If
-            If CheckAndUpdateSetting(TenSoRPrefs.RatesheadingsCodes, cbSeeHeadingCodes) = FunctionReturns.AllSaved Then
+            If CheckAndUpdateSetting(TenSoRPrefs.SeeHeadingCodes, cbSeeHeadingCodes) = FunctionReturns.AllSaved Then
                 For Each thisForm As Form In frmMain.FrmMain.MdiChildren
                     If TypeOf thisForm Is frmValuations Then
                         DirectCast(thisForm, frmValuations).SetRateCodeVis()
@@ -147,7 +147,7 @@ Public Class frmOptions
                     End If
                 Next
             End If
-            If CheckAndUpdateSetting(TenSoRPrefs.SortSites, cbSortSites) = FunctionReturns.AllSaved Then
+            If CheckAndUpdateSetting(TenSoRPrefs.SortSitesOn, cbSortSites) = FunctionReturns.AllSaved Then
                 For Each thisForm As Form In frmMain.FrmMain.MdiChildren
                     If TypeOf thisForm Is frmValuations Then
                         DirectCast(thisForm, frmValuations).tvSites.Sorted = cbSortSites.Checked
@@ -165,7 +165,7 @@ Public Class frmOptions
             ' when an earlier one already reports AllSaved. With OrElse the later settings would
             ' not be saved. The two tree checks always return AllSaved, so every open window
             ' reloads its SoR tree and jobsheet styles on each Apply that gets this far.
-            If CheckAndUpdateSetting(TenSoRPrefs.Colours4Jobsheetonly, cbBackColours4JobsheetOnly) = FunctionReturns.AllSaved Or CheckAndUpdateSetting(TenSoRPrefs.English, chkEnglish) = FunctionReturns.AllSaved Or CheckAndUpdateSetting(TreeView1) = FunctionReturns.AllSaved Or CheckAndUpdateSettingOftvReportColours() = FunctionReturns.AllSaved Then
+            If CheckAndUpdateSetting(TenSoRPrefs.BackColourJobSheetOnly, cbBackColours4JobsheetOnly) = FunctionReturns.AllSaved Or CheckAndUpdateSetting(TenSoRPrefs.EnglishDescriptions, chkEnglish) = FunctionReturns.AllSaved Or CheckAndUpdateSetting(TreeView1) = FunctionReturns.AllSaved Or CheckAndUpdateSettingOftvReportColours() = FunctionReturns.AllSaved Then
                 For Each thisForm As Form In frmMain.FrmMain.MdiChildren
                     If TypeOf thisForm Is frmValuations Then
                         DirectCast(thisForm, frmValuations).LoadUpSoRTree()
@@ -178,7 +178,7 @@ Public Class frmOptions
             End If
             ' The combo is disabled when there is no tender path or in path-only mode. In those
             ' cases the stored contractor is left as it is.
-            If cboChooseRunTots.Enabled Then CheckAndUpdateSetting(TenSoRPrefs.OversRunningTotCont, cboChooseRunTots)
+            If cboChooseRunTots.Enabled Then CheckAndUpdateSetting(TenSoRPrefs.WhichContrToShow, cboChooseRunTots)
             ' This always returns AllSaved, so the jobsheet font is reapplied to every open job
             ' and valuation window.
             If CheckAndUpdateSettingJobsheetFont() = FunctionReturns.AllSaved Then
@@ -291,52 +291,52 @@ Public Class frmOptions
         Dim vNode As TreeNode = pSettingTV.Nodes(0).FirstNode
 
         Dim vColor As Color = vNode.ForeColor
-        M_AppSett.SaveSetting(TenSoRPrefs.SubHeadingForeColour, vColor.ToArgb.ToString)
+        M_AppSett.SaveSetting(TenSoRPrefs.ColourSeries, vColor.ToArgb.ToString)
         vColor = vNode.BackColor
-        M_AppSett.SaveSetting(TenSoRPrefs.SubHeadingBackColour, vColor.ToArgb.ToString)
+        M_AppSett.SaveSetting(TenSoRPrefs.ColourSeriesB, vColor.ToArgb.ToString)
 
         vNode = vNode.FirstNode
         vColor = vNode.ForeColor
-        M_AppSett.SaveSetting(TenSoRPrefs.HeadingForeColour, vColor.ToArgb.ToString)
+        M_AppSett.SaveSetting(TenSoRPrefs.ColourHeading, vColor.ToArgb.ToString)
         vColor = vNode.BackColor
-        M_AppSett.SaveSetting(TenSoRPrefs.HeadingBackColour, vColor.ToArgb.ToString)
+        M_AppSett.SaveSetting(TenSoRPrefs.ColourHeadingB, vColor.ToArgb.ToString)
 
         vNode = vNode.FirstNode
         vColor = vNode.ForeColor
-        M_AppSett.SaveSetting(TenSoRPrefs.SHeadingForeColour, vColor.ToArgb.ToString)
+        M_AppSett.SaveSetting(TenSoRPrefs.ColourSHeading, vColor.ToArgb.ToString)
         vColor = vNode.BackColor
-        M_AppSett.SaveSetting(TenSoRPrefs.SHeadingBackColour, vColor.ToArgb.ToString)
+        M_AppSett.SaveSetting(TenSoRPrefs.ColourSHeadingB, vColor.ToArgb.ToString)
 
         vNode = vNode.FirstNode
         vColor = vNode.ForeColor
-        M_AppSett.SaveSetting(TenSoRPrefs.RHeadingForeColour, vColor.ToArgb.ToString)
+        M_AppSett.SaveSetting(TenSoRPrefs.ColourRHeading, vColor.ToArgb.ToString)
         vColor = vNode.BackColor
-        M_AppSett.SaveSetting(TenSoRPrefs.RHeadingBackColour, vColor.ToArgb.ToString)
+        M_AppSett.SaveSetting(TenSoRPrefs.ColourRHeadingB, vColor.ToArgb.ToString)
 
         vNode = vNode.FirstNode
         vColor = vNode.ForeColor
-        M_AppSett.SaveSetting(TenSoRPrefs.RateForeColour, vColor.ToArgb.ToString)
+        M_AppSett.SaveSetting(TenSoRPrefs.ColourRate, vColor.ToArgb.ToString)
         vColor = vNode.BackColor
-        M_AppSett.SaveSetting(TenSoRPrefs.RateBackColour, vColor.ToArgb.ToString)
+        M_AppSett.SaveSetting(TenSoRPrefs.ColourRateB, vColor.ToArgb.ToString)
 
 
         vNode = vNode.NextNode
         vColor = vNode.ForeColor
-        M_AppSett.SaveSetting(TenSoRPrefs.JSRForeColour, CInt(vColor.ToArgb))
+        M_AppSett.SaveSetting(TenSoRPrefs.ColourJSR, CInt(vColor.ToArgb))
         vColor = vNode.BackColor
-        M_AppSett.SaveSetting(TenSoRPrefs.JSRBackColour, vColor.ToArgb.ToString)
+        M_AppSett.SaveSetting(TenSoRPrefs.ColourJSRB, vColor.ToArgb.ToString)
 
         vNode = vNode.NextNode
         vColor = vNode.ForeColor
-        M_AppSett.SaveSetting(TenSoRPrefs.UnderVForeColour, vColor.ToArgb.ToString)
+        M_AppSett.SaveSetting(TenSoRPrefs.ColourUnderV, vColor.ToArgb.ToString)
         vColor = vNode.BackColor
-        M_AppSett.SaveSetting(TenSoRPrefs.UnderVBackColour, vColor.ToArgb.ToString)
+        M_AppSett.SaveSetting(TenSoRPrefs.ColourUnderVB, vColor.ToArgb.ToString)
 
         vNode = vNode.NextNode
         vColor = vNode.ForeColor
-        M_AppSett.SaveSetting(TenSoRPrefs.OverVForeColour, vColor.ToArgb.ToString)
+        M_AppSett.SaveSetting(TenSoRPrefs.ColourOverV, vColor.ToArgb.ToString)
         vColor = vNode.BackColor
-        M_AppSett.SaveSetting(TenSoRPrefs.OverVBackColour, vColor.ToArgb.ToString)
+        M_AppSett.SaveSetting(TenSoRPrefs.ColourOverVB, vColor.ToArgb.ToString)
 
         Return FunctionReturns.AllSaved
 
@@ -446,17 +446,17 @@ Public Class frmOptions
             ' When the history size changes, empty slot keys 1 to N are created where missing.
             ' Existing slots and slots above N are left alone. For example, raising the size from
             ' 5 to 8 adds empty keys 6, 7 and 8 if they are absent.
-            If pSettingName = TenSoRPrefs.MaxLastFiles2Remember Then
+            If pSettingName = TenSoRPrefs.MaxFilesToRemember Then
                 Dim vFileNo As Integer
                 For vFileNo = 1 To vEntry
-                    If M_AppSett.GetSetting(TenSoRPrefs.LastCompContrPrevFileOpenKey & vFileNo.ToString) Is Nothing Then
-                        M_AppSett.SaveSetting(TenSoRPrefs.LastCompContrPrevFileOpenKey & vFileNo.ToString, String.Empty)
+                    If M_AppSett.GetSetting(TenSoRPrefs.FileName & vFileNo.ToString) Is Nothing Then
+                        M_AppSett.SaveSetting(TenSoRPrefs.FileName & vFileNo.ToString, String.Empty)
                     End If
-                    If M_AppSett.GetSetting(TenSoRPrefs.LastVersDescPrevFileOpenKey & vFileNo.ToString) Is Nothing Then
-                        M_AppSett.SaveSetting(TenSoRPrefs.LastVersDescPrevFileOpenKey & vFileNo.ToString, String.Empty)
+                    If M_AppSett.GetSetting(TenSoRPrefs.JobDescr & vFileNo.ToString) Is Nothing Then
+                        M_AppSett.SaveSetting(TenSoRPrefs.JobDescr & vFileNo.ToString, String.Empty)
                     End If
-                    If M_AppSett.GetSetting(TenSoRPrefs.LastJobNoPrevFileOpenKey & vFileNo.ToString) Is Nothing Then
-                        M_AppSett.SaveSetting(TenSoRPrefs.LastJobNoPrevFileOpenKey & vFileNo.ToString, String.Empty)
+                    If M_AppSett.GetSetting(TenSoRPrefs.JobDetail & vFileNo.ToString) Is Nothing Then
+                        M_AppSett.SaveSetting(TenSoRPrefs.JobDetail & vFileNo.ToString, String.Empty)
                     End If
                 Next
             End If
@@ -490,14 +490,14 @@ Public Class frmOptions
 
     Private Sub frmOptions_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Load Form with required Settings
-        txtTenders.Text = M_AppSett.GetSetting(TenSoRPrefs.Tenders)
-        txtJobs.Text = M_AppSett.GetSetting(TenSoRPrefs.Jobs)
-        txtAudit.Text = M_AppSett.GetSetting(TenSoRPrefs.Audit)
+        txtTenders.Text = M_AppSett.GetSetting(TenSoRPrefs.TenderPath)
+        txtJobs.Text = M_AppSett.GetSetting(TenSoRPrefs.JobPath)
+        txtAudit.Text = M_AppSett.GetSetting(TenSoRPrefs.AuditPath)
         Dim SettingCheck As String
         If Not frmMain.bNeedsPathInfo Then
             cbReopenLastFile.Checked = M_AppSett.GetSetting(TenSoRPrefs.ReopenLastFile) = "True"
 
-            SettingCheck = M_AppSett.GetSetting(TenSoRPrefs.DispRateCodeFlyover)
+            SettingCheck = M_AppSett.GetSetting(TenSoRPrefs.FlyoverLabel1)
             ' A value that is neither "True" nor "False", including a missing one, leaves this box
             ' checked. Boxes read with "= True" default to unchecked instead.
             If SettingCheck = "True" Then
@@ -508,9 +508,9 @@ Public Class frmOptions
                 cbFlyoverRateCode.Checked = True
             End If
 
-            chkEnglish.Checked = CType(M_AppSett.GetSetting(TenSoRPrefs.English), String) = "True"
+            chkEnglish.Checked = CType(M_AppSett.GetSetting(TenSoRPrefs.EnglishDescriptions), String) = "True"
 
-            SettingCheck = M_AppSett.GetSetting(TenSoRPrefs.JobsheetSitesDisp)
+            SettingCheck = M_AppSett.GetSetting(TenSoRPrefs.SubSiteNameShow)
             If SettingCheck = "True" Then
                 cbSubSiteNameShow.Checked = True
             ElseIf SettingCheck = "False" Then
@@ -519,13 +519,13 @@ Public Class frmOptions
                 cbSubSiteNameShow.Checked = True
             End If
 
-            cbSeeHeadingCodes.Checked = CType(M_AppSett.GetSetting(TenSoRPrefs.RatesheadingsCodes), String) = "True"
+            cbSeeHeadingCodes.Checked = CType(M_AppSett.GetSetting(TenSoRPrefs.SeeHeadingCodes), String) = "True"
 
-            cbAutoSave.Checked = CType(M_AppSett.GetSetting(TenSoRPrefs.AutoSaveSettings), String) = "True"
+            cbAutoSave.Checked = CType(M_AppSett.GetSetting(TenSoRPrefs.AutoSaveOn), String) = "True"
 
-            cbBackColours4JobsheetOnly.Checked = CType(M_AppSett.GetSetting(TenSoRPrefs.Colours4Jobsheetonly), String) = "True"
+            cbBackColours4JobsheetOnly.Checked = CType(M_AppSett.GetSetting(TenSoRPrefs.BackColourJobSheetOnly), String) = "True"
 
-            SettingCheck = M_AppSett.GetSetting(TenSoRPrefs.SortSites)
+            SettingCheck = M_AppSett.GetSetting(TenSoRPrefs.SortSitesOn)
             If SettingCheck = "True" Then
                 cbSortSites.Checked = True
             ElseIf SettingCheck = "False" Then
@@ -534,28 +534,28 @@ Public Class frmOptions
                 cbSortSites.Checked = True
             End If
 
-            cbShowBackColoursInReport.Checked = CType(M_AppSett.GetSetting(TenSoRPrefs.BackColorsinReports), String) = "True"
+            cbShowBackColoursInReport.Checked = CType(M_AppSett.GetSetting(TenSoRPrefs.RptBackColoursOff), String) = "True"
 
             ' A missing or non-numeric value reads as 0 through Val and is raised to the control
             ' minimum of 1.
             udSaveInterval.Value = CDec(IIf((Val(M_AppSett.GetSetting(TenSoRPrefs.AutoSaveInterval)) < udSaveInterval.Minimum), udSaveInterval.Minimum, Val(M_AppSett.GetSetting(TenSoRPrefs.AutoSaveInterval))))
 
-            Dim MaxMRU As String = CType(M_AppSett.GetSetting(TenSoRPrefs.MaxLastFiles2Remember), String)
+            Dim MaxMRU As String = CType(M_AppSett.GetSetting(TenSoRPrefs.MaxFilesToRemember), String)
 
             ' A missing or blank history size defaults to 10, which is also the control maximum,
             ' and is written back.
             If MaxMRU Is Nothing OrElse MaxMRU.Trim.Length = 0 Then
-                M_AppSett.SaveSetting(TenSoRPrefs.MaxLastFiles2Remember, CStr(10))
+                M_AppSett.SaveSetting(TenSoRPrefs.MaxFilesToRemember, CStr(10))
                 udMaxFilesToRemember.Value = CDec(10)
             Else
                 udMaxFilesToRemember.Value = CDec(Val(MaxMRU))
             End If
 
-            Dim NoOfTots As String = CType(M_AppSett.GetSetting(TenSoRPrefs.NoOfRunningTots), String)
+            Dim NoOfTots As String = CType(M_AppSett.GetSetting(TenSoRPrefs.RunningTotNumber), String)
 
             ' A missing or blank count defaults to 3, the control minimum, and is written back.
             If NoOfTots Is Nothing OrElse NoOfTots.Trim.Length = 0 Then
-                M_AppSett.SaveSetting(TenSoRPrefs.NoOfRunningTots, CStr(3))
+                M_AppSett.SaveSetting(TenSoRPrefs.RunningTotNumber, CStr(3))
                 udNoOfRunningTots.Value = CDec(3)
             Else
                 udNoOfRunningTots.Value = CDec(Val(NoOfTots))
@@ -774,7 +774,7 @@ Public Class frmOptions
     Private Sub LoadUpContr(ByVal pIdxOfcboFiltVersions As Integer)
 
         'Load up Contractors for running total. BUT filter depending on version selected
-        Dim vProdCode As String = M_AppSett.GetSetting(TenSoRPrefs.ProdCode)
+        Dim vProdCode As String = M_AppSett.GetSetting(TenSoRPrefs.License)
         ' A ContIDRestriction of -999 means every contractor may be listed. Any other value limits
         ' the list to that one ContID.
         Dim vContIDRestriction As Integer = (New ProdCode With {.PCode = vProdCode}).ContIDRestriction
@@ -782,12 +782,12 @@ Public Class frmOptions
         Dim cboQuery As myComboObject = New myComboObject(-999, "Best Contractors (as number to left>>)")
         ' A missing, zero or non-numeric stored contractor falls back to -999, the "Best
         ' Contractors" entry.
-        Dim vSelContID As Integer = CInt(IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.OversRunningTotCont)) = 0, -999, Val(M_AppSett.GetSetting(TenSoRPrefs.OversRunningTotCont))))
+        Dim vSelContID As Integer = CInt(IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.WhichContrToShow)) = 0, -999, Val(M_AppSett.GetSetting(TenSoRPrefs.WhichContrToShow))))
         Dim vBestContDisplayStr As String = CStr(IIf(vSelContID = -999, cboQuery.ToString(), ""))
         If vContIDRestriction <> -999 Then
             cboQuery = New myComboObject(vContIDRestriction, "Only Your figures available")
             ' When restricted, a missing stored contractor falls back to the restricted ContID.
-            vSelContID = CInt(IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.OversRunningTotCont)) = 0, vContIDRestriction, Val(M_AppSett.GetSetting(TenSoRPrefs.OversRunningTotCont))))
+            vSelContID = CInt(IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.WhichContrToShow)) = 0, vContIDRestriction, Val(M_AppSett.GetSetting(TenSoRPrefs.WhichContrToShow))))
             vBestContDisplayStr = CStr(IIf(vSelContID = vContIDRestriction, cboQuery.ToString(), ""))
         End If
         With cboChooseRunTots
@@ -928,10 +928,10 @@ Public Class frmOptions
         Dim vFileNo As Integer = 1
         ' Walks from slot 1 until the first missing LastCompContr key, so a gap ends the loop
         ' early. Keys are blanked, not removed, so the next clear walks them again.
-        While Not M_AppSett.GetSetting(TenSoRPrefs.LastCompContrPrevFileOpenKey & vFileNo.ToString) Is Nothing
-            M_AppSett.SaveSetting(TenSoRPrefs.LastCompContrPrevFileOpenKey & vFileNo.ToString, "")
-            M_AppSett.SaveSetting(TenSoRPrefs.LastVersDescPrevFileOpenKey & vFileNo.ToString, "")
-            M_AppSett.SaveSetting(TenSoRPrefs.LastJobNoPrevFileOpenKey & vFileNo.ToString, "")
+        While Not M_AppSett.GetSetting(TenSoRPrefs.FileName & vFileNo.ToString) Is Nothing
+            M_AppSett.SaveSetting(TenSoRPrefs.FileName & vFileNo.ToString, "")
+            M_AppSett.SaveSetting(TenSoRPrefs.JobDescr & vFileNo.ToString, "")
+            M_AppSett.SaveSetting(TenSoRPrefs.JobDetail & vFileNo.ToString, "")
             vFileNo += 1
         End While
         frmMain.RemovePrevFileLinks()
@@ -1000,17 +1000,17 @@ Public Class frmOptions
                 Case "btnTendersFolder"
                     .Description = "Please locate the Tenders folder."
                     ' A missing or empty setting starts the browser at the system drive root.
-                    If (M_AppSett.GetSetting(TenSoRPrefs.Tenders) = "") Then
+                    If (M_AppSett.GetSetting(TenSoRPrefs.TenderPath) = "") Then
                         .SelectedPath = RootDrive
                     Else
-                        .SelectedPath = M_AppSett.GetSetting(TenSoRPrefs.Tenders)
+                        .SelectedPath = M_AppSett.GetSetting(TenSoRPrefs.TenderPath)
                     End If
                 Case "btnJobsFolder"
                     .Description = "Please locate the Jobs Folder."
-                    If (M_AppSett.GetSetting(TenSoRPrefs.Jobs) = "") Then
+                    If (M_AppSett.GetSetting(TenSoRPrefs.JobPath) = "") Then
                         .SelectedPath = RootDrive
                     Else
-                        .SelectedPath = M_AppSett.GetSetting(TenSoRPrefs.Jobs)
+                        .SelectedPath = M_AppSett.GetSetting(TenSoRPrefs.JobPath)
                     End If
             End Select
             .ShowNewFolderButton = True

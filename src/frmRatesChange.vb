@@ -57,10 +57,10 @@ btnImportSpread.Click
         Dim fd As OpenFileDialog = New OpenFileDialog()
         With fd
             .Filter = "Spreadsheet Files(*.xls/xlsx)|*.xls;*.xlsx|All Files (*.*)|*.*"
-            If mAppSettings.GetSetting(AppSettings.Settings.LastImportFolder) Is Nothing Then
+            If mAppSettings.GetSetting(TenSoRPrefs.LastSSPath) Is Nothing Then
                 .InitialDirectory = Application.StartupPath
             Else
-                .InitialDirectory = mAppSettings.GetSetting(AppSettings.Settings.LastImportFolder)
+                .InitialDirectory = mAppSettings.GetSetting(TenSoRPrefs.LastSSPath)
             End If
 
             .Multiselect = True
@@ -68,7 +68,7 @@ btnImportSpread.Click
 
             If .ShowDialog() = Windows.Forms.DialogResult.OK Then
                 ' This remembers the folder of the first selected file.
-                mAppSettings.SaveSetting(AppSettings.Settings.LastImportFolder, fd.FileName.Substring(0, fd.FileName.LastIndexOf("\")))
+                mAppSettings.SaveSetting(TenSoRPrefs.LastSSPath, fd.FileName.Substring(0, fd.FileName.LastIndexOf("\")))
                 Dim szFileN As String() = fd.FileNames()
                 If szFileN.GetLength(0) > 0 Then
                     Dim sBackupName, sSheetName As String
@@ -95,9 +95,9 @@ btnImportSpread.Click
                         ' The extension test is case-sensitive. Any other ending leaves the whole
                         ' sub, so later selected files are not read.
                         If sOriginalName.EndsWith(".xls") Then
-                            dbcImport = New OleDb.OleDbConnection(TenSoR.frmMain.t.GiveMeAConnectionString(sBackupName, True))
+                            dbcImport = New OleDb.OleDbConnection(frmMain.t.GiveMeAConnectionString(sBackupName, True))
                         ElseIf sOriginalName.EndsWith(".xlsx") Then
-                            dbcImport = New OleDb.OleDbConnection(TenSoR.frmMain.t.GiveMeAConnectionString(sBackupName, False))
+                            dbcImport = New OleDb.OleDbConnection(frmMain.t.GiveMeAConnectionString(sBackupName, False))
                         Else
                             Exit Sub
                         End If
@@ -173,7 +173,7 @@ btnImportSpread.Click
             ' so it persists.
             If pEX.Message.Contains("The 'Microsoft.ACE.OLEDB.12.0' provider is not registered") Then
                 frmMain.t.UseJETProvider = True
-                mAppSettings.SaveSetting(AppSettings.Settings.UseJETProvider, True)
+                mAppSettings.SaveSetting(TenSoRPrefs.UseJETProvider, True)
             End If
         Catch ex As Exception
             If Debugger.IsAttached Then Debugger.Break()
@@ -610,7 +610,7 @@ btnImportSpread.Click
     Private Sub mnusExportSpreadsheet_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _
         mnusExportSpreadsheet.Click
 
-        Dim fExp As New TenSoR.frmMivolinExport
+        Dim fExp As New Global.ZaldeTec.frmMivolinExport
         fExp.Show()
         ' The table export runs only with Alt and Ctrl held at click time and a matching Windows
         ' user name. The export screen opens regardless.
@@ -626,7 +626,7 @@ btnImportSpread.Click
 
         Dim asTableToExport As String
         ' ADOX Create needs the target file absent, so any earlier export is deleted first.
-        Dim sNewDBName As String = mAppSettings.GetSetting(TenSoR.AppSettings.Settings.ExportDir) & "\ExtractedContTenders.mdb"
+        Dim sNewDBName As String = mAppSettings.GetSetting(TenSoRPrefs.JobPath) & "\ExtractedContTenders.mdb"
         Dim sTableArrayEntries As String = String.Empty
         If IO.File.Exists(sNewDBName) Then
             IO.File.Delete(sNewDBName)
@@ -677,10 +677,10 @@ btnImportSpread.Click
 
     Private Sub mnusCheckPercentages_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _
                     mnusCheckPercentages.Click
-        Dim f As TenSoR.frmMivolin
+        Dim f As frmMivolin
         Dim dr As System.Windows.Forms.DialogResult
 
-        f = New TenSoR.frmMivolin
+        f = New frmMivolin
         ' The percentages screen is opened for the version after the one the current date falls
         ' in.
         f.Version = frmMain.t.GetVersionNumber(Now) + 1
@@ -691,10 +691,10 @@ btnImportSpread.Click
 
     Private Sub mnusDoMivolinUplift_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _
                     mnusDoMivolinUplift.Click
-        Dim f As TenSoR.frmMivolinUplift
+        Dim f As frmMivolinUplift
         Dim dr As System.Windows.Forms.DialogResult
 
-        f = New TenSoR.frmMivolinUplift
+        f = New frmMivolinUplift
         dr = f.ShowDialog
         If dr = Windows.Forms.DialogResult.OK Then
         End If

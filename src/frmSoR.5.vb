@@ -121,7 +121,7 @@ Partial Public Class frmSoR
             ' Stop breaks only under a debugger. Otherwise the error is just logged and the method
             ' carries on.
             If System.Diagnostics.Debugger.IsAttached Then Stop
-            WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod, ex.Message, False)
+            GARRADEX.Logging.WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod, ex.Message, False)
         End Try
 
         ' This runs even after an error, so the move buttons match whatever the lists now hold.
@@ -150,7 +150,7 @@ Partial Public Class frmSoR
             Next
         Catch ex As Exception
             If System.Diagnostics.Debugger.IsAttached Then Stop
-            WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod, ex.Message, False)
+            GARRADEX.Logging.WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod, ex.Message, False)
         End Try
         RefreshScreen(idx)
     End Sub
@@ -171,7 +171,7 @@ Partial Public Class frmSoR
             Next
         Catch ex As Exception
             If System.Diagnostics.Debugger.IsAttached Then Stop
-            WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod, ex.Message, False)
+            GARRADEX.Logging.WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod, ex.Message, False)
         End Try
         RefreshScreen(idx)
     End Sub
@@ -218,7 +218,7 @@ Partial Public Class frmSoR
             End If
         Catch ex As Exception
             If System.Diagnostics.Debugger.IsAttached Then Stop
-            WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod, ex.Message, False)
+            GARRADEX.Logging.WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod, ex.Message, False)
         End Try
         If Not pDG Is Nothing Then
             If pDG Is DataGrid1 Then
@@ -282,7 +282,7 @@ Partial Public Class frmSoR
             End Select
         Catch ex As Exception
             If System.Diagnostics.Debugger.IsAttached Then Stop
-            WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod, ex.Message, False)
+            GARRADEX.Logging.WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod, ex.Message, False)
         End Try
     End Sub
 
@@ -317,7 +317,7 @@ Partial Public Class frmSoR
             End Select
         Catch ex As Exception
             If System.Diagnostics.Debugger.IsAttached Then Stop
-            WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod, ex.Message, False)
+            GARRADEX.Logging.WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod, ex.Message, False)
         End Try
     End Sub
 
@@ -390,7 +390,7 @@ Partial Public Class frmSoR
             Text = "Schedule : " & cboVersions.SelectedItem.ToString & "(From " & ConvertVersDescToDatesFrom(cboVersions.SelectedItem.ToString) & " to " & ConvertVersDescToDatesTo(cboVersions.SelectedItem.ToString) & ")"
         Catch ex As Exception
             If System.Diagnostics.Debugger.IsAttached Then Stop
-            WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod, ex.Message, False)
+            GARRADEX.Logging.WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod, ex.Message, False)
         End Try
         ' This runs even if the filter failed, so the info label follows the rows myDV now shows.
         DO_InfoOnRows()

@@ -304,16 +304,16 @@ Partial Public Class frmSoR
         
         With dlgOpen
             .Filter = "Spreadsheet Files(*.xls)|*.xls|All Files (*.*)|*.*"
-            If M_AppSett.GetSetting(AppSettings.Setting.SoRImportLoc) Is Nothing Then
+            If M_AppSett.GetSetting(TenSoRPrefs.LastSSPath) Is Nothing Then
                 .InitialDirectory = Application.StartupPath()
             Else
-                .InitialDirectory = M_AppSett.GetSetting(AppSettings.Setting.SoRImportLoc)
+                .InitialDirectory = M_AppSett.GetSetting(TenSoRPrefs.LastSSPath)
             End If
             .Multiselect = True
             .Title = "TenSoR - Spreadsheet to Import"
             If .ShowDialog() = DialogResult.OK Then
                 ' The folder of the first picked file is remembered for the next import.
-                M_AppSett.SaveSetting(AppSettings.Setting.SoRImportLoc, dlgOpen.FileName.Substring(0, dlgOpen.FileName.LastIndexOf("\")))
+                M_AppSett.SaveSetting(TenSoRPrefs.LastSSPath, dlgOpen.FileName.Substring(0, dlgOpen.FileName.LastIndexOf("\")))
                 Dim aFilesPicked() As String
                 aFilesPicked = dlgOpen.FileNames
 

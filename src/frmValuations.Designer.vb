@@ -1,5 +1,5 @@
 Partial Class frmValuations
-    Inherits TenSoR.frmJobs
+    Inherits Global.TenSoR.frmJobs
 
     Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
         MyBase.Dispose(disposing)

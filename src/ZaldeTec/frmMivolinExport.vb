@@ -7,7 +7,7 @@ Public Class frmMivolinExport
     ''' <summary>
     ''' This is the shared data object from frmMain, set on load.
     ''' </summary>
-    Private myT As ZaldeTec
+    Private myT As Global.TenSoR.TenSoR
 
     Private Sub SetVersions()
         Dim dr As DataRow
@@ -18,7 +18,7 @@ Public Class frmMivolinExport
 
         Me.cboVersions.Items.Clear()
 
-        For Each dr In myT.dsZaldeTec.Tables("TheBigTable").Rows
+        For Each dr In myT.dsTenSoR.Tables("TheBigTable").Rows
             If dr.RowState <> DataRowState.Deleted And dr.RowState <> DataRowState.Detached Then
                 ' Notes holds a version number behind a "þ" marker. A value that is not numeric
                 ' after stripping throws here.
@@ -60,9 +60,9 @@ Public Class frmMivolinExport
         Dim dr As DataRow
         Dim mco As myComboObject
         cboContractors.Items.Clear()
-        For Each dr In myT.dsZaldeTec.Tables("Contractors").Rows
+        For Each dr In myT.dsTenSoR.Tables("Contractors").Rows
             ' Only contractors with at least one rate in this version are listed.
-            If frmMain.t.dsZaldeTec.Tables("Rates").Select("Version=" & VersionNumber & " AND ContID=" & dr("ContID")).Length > 0 Then
+            If frmMain.t.dsTenSoR.Tables("Rates").Select("Version=" & VersionNumber & " AND ContID=" & dr("ContID")).Length > 0 Then
                 mco = New myComboObject(CInt(dr("ContID")), CStr(dr("ContName")))
                 cboContractors.Items.Add(mco)
             End If
@@ -100,7 +100,7 @@ Public Class frmMivolinExport
         Dim blnCreate As Boolean
         Dim dbfile As String
         ' The temporary database always has the same name, so each export replaces the last one.
-        dbfile = myAppSettings.GetSetting(AppSettings.Config.UserDataDirectory) & "\CTExport.mdb"
+        dbfile = myAppSettings.GetSetting(TenSoRPrefs.JobPath) & "\CTExport.mdb"
         Try
 
             Me.Cursor = Cursors.WaitCursor
@@ -108,7 +108,7 @@ Public Class frmMivolinExport
             cont = mco.ContID
             vers = CInt(myT.GetVersionNumber(cboVersions.SelectedItem))
 
-            excelexportfile = myAppSettings.GetSetting(AppSettings.Config.UserDataDirectory) & "Tender for " & mco.ContName & " Version " & vers & ".xls"
+            excelexportfile = myAppSettings.GetSetting(TenSoRPrefs.JobPath) & "Tender for " & mco.ContName & " Version " & vers & ".xls"
 
             'sheet names in Excel also cannot have ' characters in either
             'Shorten the Contractor Name for sheet name
@@ -214,7 +214,7 @@ Public Class frmMivolinExport
             cmd.Parameters.Add(paramFlag)
 
             ' Only work items of this version are taken, ordered by Coding.
-            For Each drTBT In myT.dsZaldeTec.Tables("TheBigTable").Select("Notes='þ" & vers & "'", "Coding ASC")
+            For Each drTBT In myT.dsTenSoR.Tables("TheBigTable").Select("Notes='þ" & vers & "'", "Coding ASC")
 
                 'put the code in here to extract all the data
                 Select Case drTBT("Heads").ToString
@@ -255,7 +255,7 @@ Public Class frmMivolinExport
                 paramUnit.Value = drTBT("Unit")
 
                 'get the rate for this row
-                drArray = myT.dsZaldeTec.Tables("Rates").Select("ContID=" & cont & " AND Version=" & vers & " AND Coding=" & drTBT("Coding"))
+                drArray = myT.dsTenSoR.Tables("Rates").Select("ContID=" & cont & " AND Version=" & vers & " AND Coding=" & drTBT("Coding"))
                 If drArray.Length = 0 Then
                     paramRate.Value = DBNull.Value
                     paramFlag.Value = DBNull.Value

@@ -1,0 +1,141 @@
+' Part of the OleDb stand-in (see OleDb.vb): Jet's Excel 8.0 driver. The workbook's sheets are read
+' with NPOI into an in-memory SQLite database, one table "Sheet$" a sheet, its first row the column
+' names; a column whose cells are all numbers is a Double column. If a statement changed anything,
+' the tables are written back into their sheets (name without "$") when the connection closes.
+Imports System.Globalization
+Imports Mono.Data.Sqlite
+Imports NPOI.HSSF.UserModel
+Imports NPOI.SS.UserModel
+
+Namespace Global.System.Data.OleDb
+
+    Friend Class OleDbWorkbook
+        Private ReadOnly m_File As String
+        Friend Dirty As Boolean
+
+        Friend Sub New(ByVal pFile As String)
+            m_File = pFile
+        End Sub
+
+        Private Shared Function CellValue(ByVal c As ICell) As Object
+            If c Is Nothing Then Return DBNull.Value
+            Dim t As CellType = If(c.CellType = CellType.Formula, c.CachedFormulaResultType, c.CellType)
+            Select Case t
+                Case CellType.Numeric : Return c.NumericCellValue
+                Case CellType.String
+                    Return If(c.StringCellValue = String.Empty, CObj(DBNull.Value), c.StringCellValue)
+                Case CellType.Boolean : Return c.BooleanCellValue
+                Case Else : Return DBNull.Value
+            End Select
+        End Function
+
+        Friend Function Load() As SqliteConnection
+            Dim conn As New SqliteConnection("Data Source=:memory:")
+            conn.Open()
+            If Not IO.File.Exists(m_File) Then Return conn
+            Dim wb As IWorkbook
+            Using fs As New IO.FileStream(m_File, IO.FileMode.Open, IO.FileAccess.Read)
+                wb = New HSSFWorkbook(fs)
+            End Using
+            For i As Integer = 0 To wb.NumberOfSheets - 1
+                Dim sh As ISheet = wb.GetSheetAt(i)
+                Dim head As IRow = sh.GetRow(0)
+                Dim names As New List(Of String)
+                If head IsNot Nothing Then
+                    For j As Integer = 0 To head.LastCellNum - 1
+                        Dim v As Object = CellValue(head.GetCell(j))
+                        names.Add(If(IsDBNull(v), "F" & (j + 1), Convert.ToString(v, CultureInfo.InvariantCulture)))
+                    Next
+                End If
+                Dim rows As New List(Of Object())
+                For r As Integer = 1 To sh.LastRowNum
+                    Dim row As IRow = sh.GetRow(r)
+                    Dim vals(names.Count - 1) As Object
+                    Dim bAny As Boolean = False
+                    For j As Integer = 0 To names.Count - 1
+                        vals(j) = If(row Is Nothing, DBNull.Value, CellValue(row.GetCell(j)))
+                        bAny = bAny OrElse Not IsDBNull(vals(j))
+                    Next
+                    If bAny Then rows.Add(vals)
+                Next
+                Dim defs As New List(Of String)
+                For j As Integer = 0 To names.Count - 1
+                    Dim jj As Integer = j
+                    Dim bNumber As Boolean = rows.Exists(Function(v) Not IsDBNull(v(jj))) AndAlso rows.TrueForAll(Function(v) IsDBNull(v(jj)) OrElse TypeOf v(jj) Is Double)
+                    defs.Add("[" & names(j) & "] " & If(bNumber, "DOUBLE", "TEXT COLLATE NOCASE"))
+                Next
+                If defs.Count = 0 Then Continue For
+                Dim sTable As String = "[" & sh.SheetName & "$]"
+                Using cmd As New SqliteCommand("CREATE TABLE " & sTable & " (" & String.Join(", ", defs.ToArray) & ")", conn)
+                    cmd.ExecuteNonQuery()
+                End Using
+                For Each vals As Object() In rows
+                    Using cmd As New SqliteCommand("INSERT INTO " & sTable & " VALUES (" & String.Join(", ", Linq.Enumerable.Repeat("?", names.Count).ToArray) & ")", conn)
+                        For Each v As Object In vals
+                            cmd.Parameters.Add(New SqliteParameter With {.Value = v})
+                        Next
+                        cmd.ExecuteNonQuery()
+                    End Using
+                Next
+            Next
+            Return conn
+        End Function
+
+        ''' <summary>Writes every table into the sheet of its name, header row first, when anything changed.</summary>
+        Friend Sub Save(ByVal conn As SqliteConnection)
+            If Not Dirty Then Exit Sub
+            Dim wb As IWorkbook
+            If IO.File.Exists(m_File) Then
+                Using fs As New IO.FileStream(m_File, IO.FileMode.Open, IO.FileAccess.Read)
+                    wb = New HSSFWorkbook(fs)
+                End Using
+            Else
+                wb = New HSSFWorkbook()
+            End If
+            Dim tables As New List(Of String)
+            Using cmd As New SqliteCommand("SELECT name FROM sqlite_master WHERE type='table' ORDER BY rowid", conn)
+                Using r As SqliteDataReader = cmd.ExecuteReader()
+                    While r.Read()
+                        tables.Add(r.GetString(0))
+                    End While
+                End Using
+            End Using
+            For Each sTable As String In tables
+                Dim sSheet As String = sTable.TrimEnd("$"c)
+                Dim sh As ISheet = If(wb.GetSheet(sSheet), wb.CreateSheet(sSheet))
+                Using cmd As New SqliteCommand("SELECT * FROM [" & sTable & "]", conn)
+                    Using r As SqliteDataReader = cmd.ExecuteReader()
+                        Dim head As IRow = If(sh.GetRow(0), sh.CreateRow(0))
+                        For j As Integer = 0 To r.FieldCount - 1
+                            Dim hc As ICell = If(head.GetCell(j), head.CreateCell(j))
+                            hc.SetCellValue(r.GetName(j))
+                        Next
+                        Dim iRow As Integer = 1
+                        While r.Read()
+                            Dim row As IRow = If(sh.GetRow(iRow), sh.CreateRow(iRow))
+                            For j As Integer = 0 To r.FieldCount - 1
+                                Dim c As ICell = If(row.GetCell(j), row.CreateCell(j))
+                                Dim v As Object = r.GetValue(j)
+                                If IsDBNull(v) Then
+                                    c.SetBlank()
+                                ElseIf TypeOf v Is Double OrElse TypeOf v Is Long OrElse TypeOf v Is Integer OrElse TypeOf v Is Decimal OrElse TypeOf v Is Single Then
+                                    c.SetCellValue(Convert.ToDouble(v, CultureInfo.InvariantCulture))
+                                Else
+                                    c.SetCellValue(Convert.ToString(v, CultureInfo.InvariantCulture))
+                                End If
+                            Next
+                            iRow += 1
+                        End While
+                        For k As Integer = sh.LastRowNum To iRow Step -1
+                            If sh.GetRow(k) IsNot Nothing Then sh.RemoveRow(sh.GetRow(k))
+                        Next
+                    End Using
+                End Using
+            Next
+            Using fs As New IO.FileStream(m_File, IO.FileMode.Create, IO.FileAccess.Write)
+                wb.Write(fs)
+            End Using
+        End Sub
+    End Class
+
+End Namespace
