@@ -27,6 +27,7 @@ Public Class frmSplash
         lblText.Text = "TenSoR" & vbCrLf & frmMain.sSplashText
         If frmMain.Thr IsNot Nothing AndAlso Not frmMain.Thr.IsAlive Then
             tmrPoll.Stop()
+            Hide()
             Close()
         End If
     End Sub

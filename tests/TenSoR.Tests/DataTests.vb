@@ -1,0 +1,91 @@
+Imports System.IO
+Imports System.Reflection
+Imports TenSoR
+
+Public Class DataTests
+
+    ''' <summary>The loader thread of frmMain_Load, on the shipped files: tender and audit databases with keys and sizes, no upgrade.</summary>
+    <Fact>
+    Public Sub StartUpLoadsTheShippedTenderAndAuditDatabases()
+        Dim root As String = NewTenderFolders()
+        Dim aps As New AppSettings(AppSettings.Config.PrivateFile)
+        aps.SaveSetting(TenSoRPrefs.TenderPath, Path.Combine(root, "Tenders") & "/")
+        aps.SaveSetting(TenSoRPrefs.AuditPath, Path.Combine(root, "Audit") & "/")
+        aps.SaveSetting(TenSoRPrefs.JobPath, Path.Combine(root, "Jobs") & "/")
+        Dim before As Date = File.GetLastWriteTime(Path.Combine(root, "Tenders", "ContTenders.mde"))
+        Using f As New frmMain
+            Dim thr As New Threading.Thread(Sub() GetType(frmMain).GetMethod("ThreadController", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, Nothing))
+            thr.Start()
+            thr.Join()
+        End Using
+        Assert.True(frmMain.bIsFinishedLoading)
+        Dim ds As DataSet = frmMain.t.dsTenSoR
+        For Each s As String In New String() {"TheBigTable", "Rates", "Contractors", "VersDates", "TBTChanges", "Mivolin", "Documents"}
+            Assert.True(ds.Tables.Contains(s), s)
+        Next
+        Assert.Equal(2, ds.Tables("TheBigTable").PrimaryKey.Length)
+        Assert.True(ds.Tables("Contractors").Columns("ContID").AutoIncrement)
+        Assert.Single(ds.Tables("Rates").Select("Coding=9999999 AND Version=-1"))
+        Assert.Equal(100, frmMain.tAud.dsTenSoR.Tables("Jobs").Columns("JobFileName").MaxLength)
+        Assert.True(frmMain.tAud.dsTenSoR.Tables("UserInfo").Rows.Count > 0)
+        Assert.Equal("2006/2007", frmMain.t.GetVersionText(Now))
+        Assert.Equal(before, File.GetLastWriteTime(Path.Combine(root, "Tenders", "ContTenders.mde")))
+    End Sub
+
+    ''' <summary>A new job file is created, changed and saved, and reopened with the change.</summary>
+    <Fact>
+    Public Sub NewJobIsSavedAndReopened()
+        Dim root As String = NewTenderFolders()
+        Dim tender As New Global.TenSoR.TenSoR
+        tender.TenderPath = Path.Combine(root, "Tenders") & "\"
+        tender.TenderFile = "ContTenders.mde"
+        tender.Connect(WhichTensor.TenderFile)
+        Dim jobs As String = Path.Combine(root, "Jobs") & "\"
+        Assert.True(tender.CreateAccessDatabase(jobs, "TST00001.mdb"))
+        Assert.False(tender.CreateAccessDatabase(jobs, "TST00001.mdb"))
+        Dim job As New Global.TenSoR.TenSoR With {.DataPath = jobs, .JobFile = "TST00001.mdb"}
+        job.Connect(WhichTensor.JobFile)
+        Assert.Equal(5, CInt(job.dsTenSoR.Tables("JobDetails").Rows(0)("JobVersion")))
+        Assert.Equal(75, job.dsTenSoR.Tables("JobSheet").Columns("SSiteID").MaxLength)
+        job.dsTenSoR.Tables("Sites").Rows.Add("SITE-1", "High Street", Now)
+        job.dsTenSoR.Tables("JobDetails").Rows(0)("RoadNames") = "High Street"
+        job.dsTenSoR.Merge(tender.dsTenSoR.Tables("VersDates"))
+        job.Update()
+        job.Disconnect()
+        Dim again As New Global.TenSoR.TenSoR With {.DataPath = jobs, .JobFile = "TST00001.mdb"}
+        again.Connect(WhichTensor.JobFile)
+        Assert.Equal("High Street", again.dsTenSoR.Tables("Sites").Rows.Find("site-1")("SiteName"))
+        Assert.Equal("High Street", again.dsTenSoR.Tables("JobDetails").Rows(0)("RoadNames"))
+        Assert.False(again.dsTenSoR.Tables.Contains("VersDates"))
+    End Sub
+
+    ''' <summary>Rates and the DD/DQ markers come back from Encrypt and Decrypt exactly, and never hold a quote.</summary>
+    <Fact>
+    Public Sub EncryptAndDecryptRoundTripRatesAndMarkers()
+        Dim t As New Global.TenSoR.TenSoR
+        For Each v As Double In New Double() {12.5, 0, -1, -999, -214747.77, -214747.99, 1234567.891}
+            Dim s As String = t.Encrypt(v)
+            Assert.DoesNotContain("'", s)
+            Assert.Equal(v, CDbl(t.Decrypt(s)))
+        Next
+        Assert.Equal(t.Encrypt(-999.0), t.Encrypt("-999"))
+        Assert.Equal(0.0, CDbl(t.Decrypt(("GARRADEX" & t.Encrypt(0.0)).Substring(6))))
+        Assert.True(IsDBNull(t.Decrypt(DBNull.Value)))
+    End Sub
+
+    ''' <summary>Reopening a job moves it to the top of the recent-jobs list without listing it twice.</summary>
+    <Fact>
+    Public Sub RecentJobsListMovesAReopenedJobToTheTop()
+        Dim aps As New AppSettings(AppSettings.Config.PrivateFile)
+        aps.SaveSetting(TenSoRPrefs.MaxFilesToRemember, "3")
+        Dim t As New Global.TenSoR.TenSoR
+        t.MovePrevFileNamesDown("A.mdb", "/a/", "", "")
+        t.MovePrevFileNamesDown("B.mdb", "/b/", "", "")
+        t.MovePrevFileNamesDown("C.mdb", "/c/", "", "")
+        t.MovePrevFileNamesDown("A.mdb", "/a/", "", "")
+        Assert.Equal({"A.mdb", "C.mdb", "B.mdb"}, {aps.GetSetting("9991"), aps.GetSetting("9992"), aps.GetSetting("9993")})
+        Assert.Equal("/a/", aps.GetSetting(TenSoRPrefs.LastFilePath))
+        Assert.Equal("A.mdb", aps.GetSetting(TenSoRPrefs.LastFileName))
+    End Sub
+
+End Class
