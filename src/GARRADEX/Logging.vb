@@ -255,7 +255,7 @@ Public Class Logging
 
     ''' <summary>
     ''' Returns String.Empty on success, otherwise the reasons. A missing folder is created; the
-    ''' only other check is that its ACL can be read.
+    ''' only other check is that its ACL can be read, where the platform has ACLs.
     ''' </summary>
     Protected Friend Shared Function HelperTryPath(pPath As String) As String
         Dim sErrMsg As String = String.Empty
@@ -267,7 +267,11 @@ Public Class Logging
                 If Not di.Exists() Then
                     di.Create()
                 End If
-                Dim acl As System.Security.AccessControl.DirectorySecurity = di.GetAccessControl()
+                Try
+                    Dim acl As System.Security.AccessControl.DirectorySecurity = di.GetAccessControl()
+                Catch exAcl As PlatformNotSupportedException
+                    ' Mono has no ACLs to read; the folder exists, and that check stands.
+                End Try
             Else
                 sErrMsg &= Environment.NewLine
                 sErrMsg &= "Path supplied was Nothing"
