@@ -59,6 +59,29 @@ Public Class DataTests
         Assert.False(again.dsTenSoR.Tables.Contains("VersDates"))
     End Sub
 
+    ''' <summary>A version's rates that reached the file after the load are loaded on demand, once.</summary>
+    <Fact>
+    Public Sub RatesOfAVersionAreLoadedOnDemand()
+        Dim root As String = NewTenderFolders()
+        Dim t As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "\", .TenderFile = "ContTenders.mde"}
+        t.Connect(WhichTensor.TenderFile)
+        t.dbcMain.Open()
+        Dim cmd As Common.DbCommand = t.dbcMain.CreateCommand()
+        cmd.CommandText = "INSERT INTO Rates (Coding, ContID, Version, Rate, rcdCreationDate) VALUES (?, ?, ?, ?, ?)"
+        For Each v As Object In New Object() {2710123.0, 1, 7, t.Encrypt(10), Now}
+            Dim p As Common.DbParameter = cmd.CreateParameter()
+            p.Value = v
+            cmd.Parameters.Add(p)
+        Next
+        cmd.ExecuteNonQuery()
+        t.dbcMain.Close()
+        Assert.Empty(t.dsTenSoR.Tables("Rates").Select("Version=7"))
+        t.LoadRatesVersionIfWeNeedTo(7)
+        t.LoadRatesVersionIfWeNeedTo(7)
+        Assert.Equal(10.0, CDbl(t.Decrypt(Assert.Single(t.dsTenSoR.Tables("Rates").Select("Version=7"))("Rate"))))
+        Assert.Equal(7, t.GetMaxVersionForContractor(1))
+    End Sub
+
     ''' <summary>Rates and the DD/DQ markers come back from Encrypt and Decrypt exactly, and never hold a quote.</summary>
     <Fact>
     Public Sub EncryptAndDecryptRoundTripRatesAndMarkers()
