@@ -177,7 +177,7 @@ Partial Public Class frmJobs
                     tvSites.Select()
                 End If
 
-            Else
+            ElseIf dv.Count > 0 Then
                 dgJobSheet.CurrentCell = New DataGridCell(0, 0)
             End If
 
@@ -189,7 +189,8 @@ Partial Public Class frmJobs
 
             'restore grid position
             dgJobSheet.Select()
-            dgJobSheet.CurrentCell = CCurrentCell
+            ' An empty sheet has no cell to go back to, and Mono refuses to set one.
+            If dv.Count > 0 Then dgJobSheet.CurrentCell = CCurrentCell
             Me.Cursor = System.Windows.Forms.Cursors.Default
         End If
     End Sub

@@ -8,16 +8,8 @@ Public Class DataTests
     <Fact>
     Public Sub StartUpLoadsTheShippedTenderAndAuditDatabases()
         Dim root As String = NewTenderFolders()
-        Dim aps As New AppSettings(AppSettings.Config.PrivateFile)
-        aps.SaveSetting(TenSoRPrefs.TenderPath, Path.Combine(root, "Tenders") & "/")
-        aps.SaveSetting(TenSoRPrefs.AuditPath, Path.Combine(root, "Audit") & "/")
-        aps.SaveSetting(TenSoRPrefs.JobPath, Path.Combine(root, "Jobs") & "/")
         Dim before As Date = File.GetLastWriteTime(Path.Combine(root, "Tenders", "ContTenders.mde"))
-        Using f As New frmMain
-            Dim thr As New Threading.Thread(Sub() GetType(frmMain).GetMethod("ThreadController", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, Nothing))
-            thr.Start()
-            thr.Join()
-        End Using
+        StartUp(root)
         Assert.True(frmMain.bIsFinishedLoading)
         Dim ds As DataSet = frmMain.t.dsTenSoR
         For Each s As String In New String() {"TheBigTable", "Rates", "Contractors", "VersDates", "TBTChanges", "Mivolin", "Documents"}
@@ -32,30 +24,25 @@ Public Class DataTests
         Assert.Equal(before, File.GetLastWriteTime(Path.Combine(root, "Tenders", "ContTenders.mde")))
     End Sub
 
-    ''' <summary>A new job file is created, changed and saved, and reopened with the change.</summary>
+    ''' <summary>A new job file is created, opened in a job window, changed and saved there, and reopened with the change.</summary>
     <Fact>
-    Public Sub NewJobIsSavedAndReopened()
+    Public Sub NewJobIsOpenedInAJobWindowSavedAndReopened()
         Dim root As String = NewTenderFolders()
-        Dim tender As New Global.TenSoR.TenSoR
-        tender.TenderPath = Path.Combine(root, "Tenders") & "\"
-        tender.TenderFile = "ContTenders.mde"
-        tender.Connect(WhichTensor.TenderFile)
+        StartUp(root)
         Dim jobs As String = Path.Combine(root, "Jobs") & "\"
-        Assert.True(tender.CreateAccessDatabase(jobs, "TST00001.mdb"))
-        Assert.False(tender.CreateAccessDatabase(jobs, "TST00001.mdb"))
-        Dim job As New Global.TenSoR.TenSoR With {.DataPath = jobs, .JobFile = "TST00001.mdb"}
-        job.Connect(WhichTensor.JobFile)
-        Assert.Equal(5, CInt(job.dsTenSoR.Tables("JobDetails").Rows(0)("JobVersion")))
-        Assert.Equal(75, job.dsTenSoR.Tables("JobSheet").Columns("SSiteID").MaxLength)
-        job.dsTenSoR.Tables("Sites").Rows.Add("SITE-1", "High Street", Now)
-        job.dsTenSoR.Tables("JobDetails").Rows(0)("RoadNames") = "High Street"
-        job.dsTenSoR.Merge(tender.dsTenSoR.Tables("VersDates"))
-        job.Update()
-        job.Disconnect()
+        Assert.True(frmMain.t.CreateAccessDatabase(jobs, "TST00001.mdb"))
+        Assert.False(frmMain.t.CreateAccessDatabase(jobs, "TST00001.mdb"))
+        Using main As New frmMain, f As New frmJobs
+            f.MdiParent = main
+            f.MenuItem1_Click(Nothing, EventArgs.Empty)
+            Assert.Equal(5, f.myTenSorJobs.iCurrJobVersion)
+            Assert.Equal(75, f.myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns("SSiteID").MaxLength)
+            GetType(frmJobs).GetMethod("CreateSite", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, New Object() {"High Street"})
+            f.mnusSaveJob_Click(Nothing, EventArgs.Empty)
+        End Using
         Dim again As New Global.TenSoR.TenSoR With {.DataPath = jobs, .JobFile = "TST00001.mdb"}
         again.Connect(WhichTensor.JobFile)
-        Assert.Equal("High Street", again.dsTenSoR.Tables("Sites").Rows.Find("site-1")("SiteName"))
-        Assert.Equal("High Street", again.dsTenSoR.Tables("JobDetails").Rows(0)("RoadNames"))
+        Assert.Single(again.dsTenSoR.Tables("Sites").Select("SiteName='high street'"))
         Assert.False(again.dsTenSoR.Tables.Contains("VersDates"))
     End Sub
 

@@ -14,4 +14,17 @@ Friend Module TestData
         File.Copy(shipped, Path.Combine(tenders, "ContTenders.mde"))
         Return root
     End Function
+
+    ''' <summary>Points the settings at the folders and runs frmMain's loader thread as frmMain_Load does.</summary>
+    Friend Sub StartUp(ByVal root As String)
+        Dim aps As New Global.TenSoR.AppSettings(Global.TenSoR.AppSettings.Config.PrivateFile)
+        aps.SaveSetting(Global.TenSoR.TenSoRPrefs.TenderPath, Path.Combine(root, "Tenders") & "/")
+        aps.SaveSetting(Global.TenSoR.TenSoRPrefs.AuditPath, Path.Combine(root, "Audit") & "/")
+        aps.SaveSetting(Global.TenSoR.TenSoRPrefs.JobPath, Path.Combine(root, "Jobs") & "/")
+        Using f As New Global.TenSoR.frmMain
+            Dim thr As New Threading.Thread(Sub() GetType(Global.TenSoR.frmMain).GetMethod("ThreadController", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, Nothing))
+            thr.Start()
+            thr.Join()
+        End Using
+    End Sub
 End Module
