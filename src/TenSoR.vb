@@ -119,17 +119,18 @@ Partial Public Class TenSoR
 
     ''' <summary>
     ''' An OleDb connection string. Access files (.mdb, .mde) go through Jet. Workbooks go through Jet's
-    ''' Excel 8.0 driver when pJet is set, the file is an .xls or UseJETProvider is on; otherwise
-    ''' through ACE. Sheets are read by their header names, so HDR is on.
+    ''' Excel 8.0 driver when pImport is set or UseJETProvider is on, otherwise through ACE. pImport is
+    ''' set where a workbook is read row by row to import it: every row is data (HDR=NO) and mixed
+    ''' columns come as text (IMEX=1). Otherwise the first row names the columns.
     ''' </summary>
-    Public Function GiveMeAConnectionString(ByVal pFileName As String, ByVal pJet As Boolean) As String
+    Public Function GiveMeAConnectionString(ByVal pFileName As String, ByVal pImport As Boolean) As String
         Dim sExt As String = IO.Path.GetExtension(pFileName).ToLower
         If sExt = ".mdb" OrElse sExt = ".mde" Then
             Return "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & pFileName & ";"
         End If
-        Dim sProvider As String = If(pJet OrElse UseJETProvider, "Microsoft.Jet.OLEDB.4.0", "Microsoft.ACE.OLEDB.12.0")
+        Dim sProvider As String = If(pImport OrElse UseJETProvider, "Microsoft.Jet.OLEDB.4.0", "Microsoft.ACE.OLEDB.12.0")
         Dim sExcel As String = If(sExt = ".xls", "Excel 8.0", "Excel 12.0 Xml")
-        Return "Provider=" & sProvider & ";Data Source=" & pFileName & ";Extended Properties=""" & sExcel & ";HDR=YES"";"
+        Return "Provider=" & sProvider & ";Data Source=" & pFileName & ";Extended Properties=""" & sExcel & If(pImport, ";HDR=NO;IMEX=1", ";HDR=YES") & """;"
     End Function
 
     ''' <summary>

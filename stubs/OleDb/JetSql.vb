@@ -128,6 +128,18 @@ Namespace Global.System.Data.OleDb
         Friend Shared Function Translate(ByVal pSQL As String, ByVal conn As OleDbConnection) As List(Of String)
             Dim s As String = pSQL.Trim.TrimEnd(";"c)
             Dim l As New List(Of String)
+            ' IN '<file>' names another database: it is attached for the statement.
+            Dim mIn As Match = Regex.Match(s, "^(SELECT\s.*\sINTO\s+|INSERT\s+INTO\s+|UPDATE\s+)(\[[^\]]+\]|\w+)(\s*\([^)]*\))?\s+IN\s+'([^']+)'", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            If mIn.Success Then
+                l.Add("ATTACH DATABASE '" & mIn.Groups(4).Value.Replace("\"c, IO.Path.DirectorySeparatorChar).Replace("'", "''") & "' AS ext")
+                s = s.Substring(0, mIn.Groups(2).Index) & "ext." & mIn.Groups(2).Value & mIn.Groups(3).Value & s.Substring(mIn.Index + mIn.Length)
+                Dim mInto As Match = Regex.Match(s, "^SELECT\s+(.*)\sINTO\s+(ext\.\S+)\s+(FROM\s.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                If mInto.Success Then s = "CREATE TABLE " & mInto.Groups(2).Value & " AS SELECT " & mInto.Groups(1).Value & " " & mInto.Groups(3).Value
+                l.AddRange(Translate(s, conn))
+                l.Add("DETACH DATABASE ext")
+                Return l
+            End If
+            If conn.IsExcel Then s = Regex.Replace(s, "^(CREATE\s+TABLE\s+)\[?([^\s\[\]($]+)\]?", "$1[$2$$]", RegexOptions.IgnoreCase)
             ' Jet's LIKE takes * as well as %.
             s = Regex.Replace(s, "(LIKE\s+)'([^']*)'", Function(m) m.Groups(1).Value & "'" & m.Groups(2).Value.Replace("*", "%") & "'", RegexOptions.IgnoreCase)
             s = OutsideQuotes(s, Function(p)
@@ -136,6 +148,9 @@ Namespace Global.System.Data.OleDb
                                      p = Regex.Replace(p, "\bFalse\b", "0", RegexOptions.IgnoreCase)
                                      p = Regex.Replace(p, "^\s*DELETE\s+(\w+\.)?\*\s+FROM", "DELETE FROM", RegexOptions.IgnoreCase)
                                      p = p.Replace(" & ", " || ")
+                                     p = Regex.Replace(p, "\bLEFT\s*\(([^,()]+),\s*(\d+)\)", "substr($1, 1, $2)", RegexOptions.IgnoreCase)
+                                     p = Regex.Replace(p, "\bRIGHT\s*\(([^,()]+),\s*(\d+)\)", "substr($1, -$2)", RegexOptions.IgnoreCase)
+                                     p = Regex.Replace(p, "(\bSET\s+|,\s*)(\[?\w+\]?)\.(\[?\w+\]?\s*=)", "$1$3", RegexOptions.IgnoreCase)
                                      Return p
                                  End Function)
             Dim mAdd As Match = Regex.Match(s, "^ALTER\s+TABLE\s+(\[[^\]]+\]|\w+)\s+ADD\s+(COLUMN\s+)?(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)

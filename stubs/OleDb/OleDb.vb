@@ -104,7 +104,7 @@ Namespace Global.System.Data.OleDb
             If m_State = ConnectionState.Open Then Throw New InvalidOperationException("The connection is already open.")
             Try
                 If IsExcel Then
-                    Workbook = New OleDbWorkbook(FileName)
+                    Workbook = New OleDbWorkbook(FileName, m_ConnStr.IndexOf("HDR=NO", StringComparison.OrdinalIgnoreCase) < 0)
                     Sqlite = Workbook.Load()
                 Else
                     If Not IO.File.Exists(FileName) Then Throw New OleDbException("Could not find file '" & FileName & "'.", Nothing)
@@ -425,6 +425,20 @@ Namespace Global.System.Data.OleDb
 
         Public Overrides Function ExecuteNonQuery() As Integer
             Try
+                ' SELECT … INTO [Excel 8.0;Database=<file>].[<sheet>] FROM … writes the rows into a sheet of that workbook.
+                Dim mXls As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(CommandText, "^\s*SELECT\s+(.*?)\s+INTO\s+\[Excel 8\.0;Database=([^\]]+)\]\.\[([^\]]+)\]\s+(FROM\s.*)$", Text.RegularExpressions.RegexOptions.IgnoreCase Or Text.RegularExpressions.RegexOptions.Singleline)
+                If mXls.Success Then
+                    Dim dt As New DataTable
+                    Dim sSelect As String = CommandText
+                    CommandText = "SELECT " & mXls.Groups(1).Value & " " & mXls.Groups(4).Value
+                    Try
+                        dt.Load(ExecuteReader())
+                    Finally
+                        CommandText = sSelect
+                    End Try
+                    OleDbWorkbook.Export(dt, mXls.Groups(2).Value.Replace("\"c, IO.Path.DirectorySeparatorChar), mXls.Groups(3).Value)
+                    Return dt.Rows.Count
+                End If
                 Dim n As Integer = 0
                 For Each cmd As SqliteCommand In Translate()
                     n = cmd.ExecuteNonQuery()

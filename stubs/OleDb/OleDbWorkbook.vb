@@ -11,10 +11,39 @@ Namespace Global.System.Data.OleDb
 
     Friend Class OleDbWorkbook
         Private ReadOnly m_File As String
+        Private ReadOnly m_Header As Boolean
         Friend Dirty As Boolean
 
-        Friend Sub New(ByVal pFile As String)
+        ''' <summary>pHeader: the first row names the columns (HDR=YES); otherwise every row is data and the columns are F1…Fn.</summary>
+        Friend Sub New(ByVal pFile As String, ByVal pHeader As Boolean)
             m_File = pFile
+            m_Header = pHeader
+        End Sub
+
+        ''' <summary>Writes a table into a new sheet of a workbook, header row first.</summary>
+        Friend Shared Sub Export(ByVal dt As DataTable, ByVal pFile As String, ByVal pSheet As String)
+            Dim conn As New SqliteConnection("Data Source=:memory:")
+            conn.Open()
+            Dim defs As New List(Of String)
+            For Each c As DataColumn In dt.Columns
+                Dim bNumber As Boolean = c.DataType IsNot GetType(String) AndAlso c.DataType IsNot GetType(Object) AndAlso c.DataType IsNot GetType(DateTime)
+                defs.Add("[" & c.ColumnName & "] " & If(bNumber, "DOUBLE", "TEXT"))
+            Next
+            Using cmd As New SqliteCommand("CREATE TABLE [" & pSheet & "$] (" & String.Join(", ", defs.ToArray) & ")", conn)
+                cmd.ExecuteNonQuery()
+            End Using
+            For Each dr As DataRow In dt.Rows
+                Using cmd As New SqliteCommand("INSERT INTO [" & pSheet & "$] VALUES (" & String.Join(", ", Linq.Enumerable.Repeat("?", dt.Columns.Count).ToArray) & ")", conn)
+                    For Each v As Object In dr.ItemArray
+                        cmd.Parameters.Add(New SqliteParameter With {.Value = v})
+                    Next
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+            Dim wb As New OleDbWorkbook(pFile, True)
+            wb.Dirty = True
+            wb.Save(conn)
+            conn.Close()
         End Sub
 
         Private Shared Function CellValue(ByVal c As ICell) As Object
@@ -41,14 +70,17 @@ Namespace Global.System.Data.OleDb
                 Dim sh As ISheet = wb.GetSheetAt(i)
                 Dim head As IRow = sh.GetRow(0)
                 Dim names As New List(Of String)
-                If head IsNot Nothing Then
-                    For j As Integer = 0 To head.LastCellNum - 1
-                        Dim v As Object = CellValue(head.GetCell(j))
-                        names.Add(If(IsDBNull(v), "F" & (j + 1), Convert.ToString(v, CultureInfo.InvariantCulture)))
-                    Next
-                End If
+                Dim iWidth As Integer = 0
+                For r As Integer = 0 To sh.LastRowNum
+                    If sh.GetRow(r) IsNot Nothing Then iWidth = Math.Max(iWidth, sh.GetRow(r).LastCellNum)
+                Next
+                If m_Header AndAlso head IsNot Nothing Then iWidth = head.LastCellNum
+                For j As Integer = 0 To iWidth - 1
+                    Dim v As Object = If(m_Header AndAlso head IsNot Nothing, CellValue(head.GetCell(j)), DBNull.Value)
+                    names.Add(If(IsDBNull(v), "F" & (j + 1), Convert.ToString(v, CultureInfo.InvariantCulture)))
+                Next
                 Dim rows As New List(Of Object())
-                For r As Integer = 1 To sh.LastRowNum
+                For r As Integer = If(m_Header, 1, 0) To sh.LastRowNum
                     Dim row As IRow = sh.GetRow(r)
                     Dim vals(names.Count - 1) As Object
                     Dim bAny As Boolean = False
@@ -63,6 +95,7 @@ Namespace Global.System.Data.OleDb
                     Dim jj As Integer = j
                     Dim bNumber As Boolean = rows.Exists(Function(v) Not IsDBNull(v(jj))) AndAlso rows.TrueForAll(Function(v) IsDBNull(v(jj)) OrElse TypeOf v(jj) Is Double)
                     defs.Add("[" & names(j) & "] " & If(bNumber, "DOUBLE", "TEXT COLLATE NOCASE"))
+                    If Not bNumber Then rows.ForEach(Sub(v) If TypeOf v(jj) Is Double OrElse TypeOf v(jj) Is Boolean Then v(jj) = Convert.ToString(v(jj), CultureInfo.InvariantCulture))
                 Next
                 If defs.Count = 0 Then Continue For
                 Dim sTable As String = "[" & sh.SheetName & "$]"
@@ -105,12 +138,14 @@ Namespace Global.System.Data.OleDb
                 Dim sh As ISheet = If(wb.GetSheet(sSheet), wb.CreateSheet(sSheet))
                 Using cmd As New SqliteCommand("SELECT * FROM [" & sTable & "]", conn)
                     Using r As SqliteDataReader = cmd.ExecuteReader()
-                        Dim head As IRow = If(sh.GetRow(0), sh.CreateRow(0))
-                        For j As Integer = 0 To r.FieldCount - 1
-                            Dim hc As ICell = If(head.GetCell(j), head.CreateCell(j))
-                            hc.SetCellValue(r.GetName(j))
-                        Next
-                        Dim iRow As Integer = 1
+                        If m_Header Then
+                            Dim head As IRow = If(sh.GetRow(0), sh.CreateRow(0))
+                            For j As Integer = 0 To r.FieldCount - 1
+                                Dim hc As ICell = If(head.GetCell(j), head.CreateCell(j))
+                                hc.SetCellValue(r.GetName(j))
+                            Next
+                        End If
+                        Dim iRow As Integer = If(m_Header, 1, 0)
                         While r.Read()
                             Dim row As IRow = If(sh.GetRow(iRow), sh.CreateRow(iRow))
                             For j As Integer = 0 To r.FieldCount - 1
