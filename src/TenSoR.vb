@@ -184,6 +184,8 @@ Partial Public Class TenSoR
         Dim cols As New List(Of String)
         For Each dc As DataColumn In dt.Columns
             cols.Add(dc.ColumnName)
+            ' An autonumber goes on from the highest one in the file, as Jet's does.
+            If dc.AutoIncrement Then dc.AutoIncrementSeed = If(dt.Rows.Count = 0, 1, CLng(dt.Compute("MAX(" & dc.ColumnName & ")", "")) + 1)
         Next
         dt.ExtendedProperties("SQLs") = sSQL
         dt.ExtendedProperties("Owner") = m_Owner
@@ -369,8 +371,8 @@ Partial Public Class TenSoR
         "CREATE TABLE SubSites (SSiteID TEXT(75) CONSTRAINT SubSitesPK PRIMARY KEY, SSiteName TEXT(255), SiteID TEXT(75), rcdCreationDate DATETIME)",
         "CREATE TABLE JobSheet (Item TEXT(75) CONSTRAINT JobSheetPK PRIMARY KEY, Code DOUBLE, Comments TEXT(255), Quantity DOUBLE, SSiteID TEXT(75), ContID LONG, UnitRate DOUBLE, SignID TEXT(75), rcdCreationDate DATETIME)",
         "CREATE TABLE Signs (SignID TEXT(75), SignName TEXT(255), DiagNo TEXT(50), SignW DOUBLE, SignH DOUBLE, Clearance DOUBLE, MtHeight DOUBLE, PostCentres DOUBLE, NoPosts LONG, FndnD DOUBLE, FndnW DOUBLE, FndnL DOUBLE, rcdCreationDate DATETIME)",
-        "CREATE TABLE TheBigTable (Coding DOUBLE, Description TEXT(255), Unit TEXT(50), Rate TEXT(50), English TEXT(255), Heads TEXT(2), UserInfo TEXT(255), NotInc TEXT(255), Notes TEXT(50), CodeParent DOUBLE, rcdCreationDate DATETIME, Mivolin TEXT(1), GroupAdd INTEGER, MarkUp INTEGER, MarkedUpBy TEXT(20), CalcMethod TEXT(2), ApplyTo TEXT(1), CONSTRAINT TheBigTablePK PRIMARY KEY (Coding, Notes))",
-        "CREATE TABLE Rates (Coding DOUBLE, ContID LONG, Version LONG, Rate TEXT(50), rcdCreationDate DATETIME, CONSTRAINT RatesPK PRIMARY KEY (Coding, ContID, Version))",
+        "CREATE TABLE TheBigTable (Coding DOUBLE, Description TEXT(255), Unit TEXT(50), Rate TEXT(255), English TEXT(255), Heads TEXT(2), UserInfo TEXT(255), NotInc YESNO, Notes TEXT(50), rcdCreationDate DATETIME, CodeParent DOUBLE, Mivolin TEXT(1), GroupAdd INTEGER, MarkUp INTEGER, MarkedUpBy TEXT(20), CalcMethod TEXT(2), ApplyTo TEXT(1), CONSTRAINT PrimaryKey PRIMARY KEY (Coding, Notes))",
+        "CREATE TABLE Rates (Coding DOUBLE, ContID LONG, Version LONG, Rate TEXT(255), rcdCreationDate DATETIME, CONSTRAINT RatesPK PRIMARY KEY (Coding, ContID, Version))",
         "CREATE TABLE JobResults (ContID LONG CONSTRAINT JobResultsPK PRIMARY KEY, Price DOUBLE, ContName TEXT(255), cntDisQual LONG, cntDoesntDo LONG, rcdCreationDate DATETIME, Interested TEXT(14))",
         "CREATE TABLE JobErrorDetail (ContID LONG, Code DOUBLE, RelatesTo LONG, rcdCreationDate DATETIME, CONSTRAINT JobErrDetPK PRIMARY KEY (ContID, Code))",
         "CREATE TABLE Valuations (Item TEXT(75), ValuationNo LONG, Qty DOUBLE, rcdCreationDate DATETIME)",

@@ -35,6 +35,7 @@ Public Class DataTests
         Using main As New frmMain, f As New frmJobs
             f.MdiParent = main
             f.MenuItem1_Click(Nothing, EventArgs.Empty)
+            f.dgJobSheet.Handle.ToInt64()
             Assert.Equal(5, f.myTenSorJobs.iCurrJobVersion)
             Assert.Equal(75, f.myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns("SSiteID").MaxLength)
             GetType(frmJobs).GetMethod("CreateSite", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, New Object() {"High Street"})
