@@ -1,0 +1,71 @@
+Imports System.Reflection
+
+''' <summary>
+''' Answers the program's modal dialogs as a user would, in the order they appear: message boxes,
+''' input boxes and file dialogs. What each message box said is kept in Seen.
+''' </summary>
+Friend Class ModalAnswers
+    Implements IDisposable
+
+    Private WithEvents tmr As New Timer With {.Interval = 50}
+    Private ReadOnly m_Pending As New Queue(Of Action(Of Form))
+    Private ReadOnly m_Done As New HashSet(Of Form)
+    Friend ReadOnly Seen As New List(Of String)
+
+    Friend Sub New(ParamArray answers() As Action(Of Form))
+        For Each a As Action(Of Form) In answers
+            m_Pending.Enqueue(a)
+        Next
+        tmr.Start()
+    End Sub
+
+    Private Sub tmr_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmr.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
+            If Not f.Modal OrElse Not f.Visible OrElse m_Done.Contains(f) Then Continue For
+            m_Done.Add(f)
+            Dim fi As FieldInfo = f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Seen.Add(If(fi Is Nothing, f.Text, CStr(fi.GetValue(f))))
+            If m_Pending.Count = 0 Then
+                f.DialogResult = DialogResult.Cancel
+            Else
+                m_Pending.Dequeue()(f)
+            End If
+        Next
+    End Sub
+
+    Private Shared Function Controls(ByVal c As Control) As IEnumerable(Of Control)
+        Dim l As New List(Of Control)
+        For Each child As Control In c.Controls
+            l.Add(child)
+            l.AddRange(Controls(child))
+        Next
+        Return l
+    End Function
+
+    ''' <summary>Clicks the button with this text (OK, Yes, No, Cancel, Open, Save…).</summary>
+    Friend Shared Function Press(ByVal pText As String) As Action(Of Form)
+        Return Sub(f) Controls(f).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = pText).PerformClick()
+    End Function
+
+    ''' <summary>Types into the first text box (an input box) and presses OK.</summary>
+    Friend Shared Function Type(ByVal pText As String) As Action(Of Form)
+        Return Sub(f)
+                   Controls(f).OfType(Of TextBox).First().Text = pText
+                   Press("OK")(f)
+               End Sub
+    End Function
+
+    ''' <summary>Gives a file dialog this path and presses Open or Save.</summary>
+    Friend Shared Function Choose(ByVal pPath As String) As Action(Of Form)
+        Return Sub(f)
+                   Controls(f).OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = pPath
+                   Controls(f).OfType(Of Button).First(Function(b) b.Text.Replace("&", "") = "Open" OrElse b.Text.Replace("&", "") = "Save").PerformClick()
+               End Sub
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        tmr.Stop()
+        tmr.Dispose()
+        Assert.True(m_Pending.Count = 0, m_Pending.Count & " dialog answers left unused; seen: " & String.Join(" | ", Seen))
+    End Sub
+End Class
