@@ -52,8 +52,8 @@ Partial Public Class frmCustomImportDialog
         'Use threading to display files and checks
         Dim [TO] As New ThreadObject
         [TO].lv = Me.lvFiles
-        ' The first scan uses the saved import path, not the Tag.
-        [TO].SelPath = M_AppSett.GetSetting(TenSoRPrefs.ImportPath)
+        ' The first scan uses the saved import path, or the Tag until a folder has been chosen.
+        [TO].SelPath = If(M_AppSett.GetSetting(TenSoRPrefs.ImportPath), CStr(Me.Tag))
 
         thr = New Thread(AddressOf ShowFiles)
         thr.Name = "ShowingFiles"
@@ -117,6 +117,7 @@ Partial Public Class frmCustomImportDialog
             If .ShowDialog = Windows.Forms.DialogResult.OK Then
 
                 Me.Tag = .SelectedPath
+                M_AppSett.SaveSetting(TenSoRPrefs.ImportPath, .SelectedPath)
                 Dim [TO] As New ThreadObject
                 [TO].lv = Me.lvFiles
                 [TO].SelPath = .SelectedPath
@@ -340,7 +341,7 @@ Partial Public Class frmCustomImportDialog
                 If Not ofn.ToLower.EndsWith(".mdb") Then ofn &= ".mdb"
                 ofn = frmMain.t.RemoveCharacters(ofn)
                 'Second, check if this file is a converted file, and if so make sure that the user really wants to do what they are attempting:
-                If Me.lvFiles.SelectedItems(0).SubItems.Item(4).Text = "Yes" Then
+                If Me.lvFiles.SelectedItems(0).SubItems.Item(5).Text = "Yes" Then
                     If MessageBox.Show("This file has already been converted.Are you sure you want to do this, as it will overwrite the " & _
                                         "converted file, and delete any changes done within the new file (the old version of the file remains unaffected)?", _
                                         "TenSoR - File Overwrite?", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then

@@ -1836,10 +1836,6 @@ Public Class frmMain
         EnableDisableToolbarButtons()
     End Sub
 
-    Private Sub MenuItem2_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnusExit.Click
-        Close()
-    End Sub
-
     ''' <summary>
     ''' Both handlers are detached because the edit item and the document items use different ones.
     ''' Items are removed from the end. Each document's DocPath goes into Tag and is started by the

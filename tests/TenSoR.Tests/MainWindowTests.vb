@@ -15,7 +15,7 @@ Public Class MainWindowTests
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Dim sFile As String = Path.Combine(root, "Jobs", "ROAD0001.mdb")
-        Using main As New frmMain
+        Using main As frmMain = NewMain()
             Using New ModalAnswers(ModalAnswers.Choose(sFile))
                 Click(main, "mnusNewJob_Click")
             End Using
@@ -24,6 +24,47 @@ Public Class MainWindowTests
             Dim f As frmJobs = Assert.IsType(Of frmJobs)(Assert.Single(main.MdiChildren))
             Assert.Equal("ROAD0001.mdb", f.myTenSorJobs.JobFile)
             Assert.Equal(5, f.myTenSorJobs.iCurrJobVersion)
+        End Using
+    End Sub
+
+    ''' <summary>File > Open Job: the custom open dialog lists the jobs of the Jobs folder; the chosen one opens and heads the recent list.</summary>
+    <Fact>
+    Public Sub JobIsOpenedThroughTheOpenDialog()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim jobs As String = Path.Combine(root, "Jobs") & "/"
+        Call New AppSettings(AppSettings.Config.PrivateFile).SaveSetting(TenSoRPrefs.MaxFilesToRemember, "4")
+        Assert.True(frmMain.t.CreateAccessDatabase(jobs, "ROAD0002.mdb"))
+        Assert.True(frmMain.t.CreateAccessDatabase(jobs, "ROAD0003.mdb"))
+        Using main As frmMain = NewMain()
+            Using New ModalAnswers(ModalAnswers.Pick("ROAD0002.mdb", "OK"))
+                Click(main, "OpenAnotherJob_Click")
+            End Using
+            Dim f As frmJobs = Assert.IsType(Of frmJobs)(Assert.Single(main.MdiChildren))
+            Assert.Equal("ROAD0002.mdb", f.myTenSorJobs.JobFile)
+            Assert.Equal("ROAD0002.mdb", New AppSettings(AppSettings.Config.PrivateFile).GetSetting("9991"))
+            Assert.Single(frmMain.tAud.dsTenSoR.Tables("FileLocs").Select("KnownLocation='" & jobs & "'"))
+        End Using
+    End Sub
+
+    ''' <summary>File > a recent job: the job in that slot opens and moves to the top of the list.</summary>
+    <Fact>
+    Public Sub RecentJobIsOpenedFromTheFileMenu()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim jobs As String = Path.Combine(root, "Jobs") & "/"
+        Dim aps As New AppSettings(AppSettings.Config.PrivateFile)
+        aps.SaveSetting(TenSoRPrefs.MaxFilesToRemember, "4")
+        Assert.True(frmMain.t.CreateAccessDatabase(jobs, "OLD00001.mdb"))
+        Assert.True(frmMain.t.CreateAccessDatabase(jobs, "NEW00001.mdb"))
+        Using main As frmMain = NewMain()
+            main.GetType.GetMethod("AddFileNamesToMenu", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(main, Nothing)
+            Dim item As MenuItem = main.mnumFile.MenuItems.Cast(Of MenuItem).First(Function(m) m.Text = "&2 OLD00001.mdb")
+            item.PerformClick()
+            Dim f As frmJobs = Assert.IsType(Of frmJobs)(Assert.Single(main.MdiChildren))
+            Assert.Equal("OLD00001.mdb", f.myTenSorJobs.JobFile)
+            Assert.Equal({"OLD00001.mdb", "NEW00001.mdb"}, {aps.GetSetting("9991"), aps.GetSetting("9992")})
+            Assert.Equal("&1 OLD00001.mdb", main.mnumFile.MenuItems.Cast(Of MenuItem).First(Function(m) m.Text.StartsWith("&1")).Text)
         End Using
     End Sub
 

@@ -63,6 +63,20 @@ Friend Class ModalAnswers
                End Sub
     End Function
 
+    ''' <summary>Selects the list row with this text (waiting for the list to fill) and presses the button.</summary>
+    Friend Shared Function Pick(ByVal pRow As String, ByVal pButton As String) As Action(Of Form)
+        Return Sub(f)
+                   Dim lv As ListView = Controls(f).OfType(Of ListView).First()
+                   Dim limit As Date = Now.AddSeconds(20)
+                   Do While Not lv.Items.Cast(Of ListViewItem).Any(Function(i) i.Text = pRow) AndAlso Now < limit
+                       Application.DoEvents()
+                       Threading.Thread.Sleep(20)
+                   Loop
+                   lv.Items.Cast(Of ListViewItem).First(Function(i) i.Text = pRow).Selected = True
+                   Press(pButton)(f)
+               End Sub
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         tmr.Stop()
         tmr.Dispose()

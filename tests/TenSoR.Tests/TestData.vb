@@ -27,4 +27,11 @@ Friend Module TestData
             thr.Join()
         End Using
     End Sub
+
+    ''' <summary>A main window as frmMain_Load leaves it for the menus: the Shared FrmMain points at it.</summary>
+    Friend Function NewMain() As Global.TenSoR.frmMain
+        Dim main As New Global.TenSoR.frmMain
+        Global.TenSoR.frmMain.FrmMain = main
+        Return main
+    End Function
 End Module
