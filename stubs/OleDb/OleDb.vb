@@ -523,7 +523,13 @@ Namespace Global.System.Data.OleDb
         End Function
 
         Public Overrides Function GetValue(ByVal ordinal As Integer) As Object
-            Dim raw As Object = m_R.GetValue(ordinal)
+            Dim raw As Object
+            Try
+                raw = m_R.GetValue(ordinal)
+            Catch ex As FormatException
+                ' A date written as a number (Jet's OLE Automation date) in a DATETIME column.
+                raw = m_R.GetDouble(ordinal)
+            End Try
             Return JetSql.FromStored(raw, m_Cols(ordinal).Type)
         End Function
 

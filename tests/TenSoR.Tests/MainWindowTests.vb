@@ -68,4 +68,35 @@ Public Class MainWindowTests
         End Using
     End Sub
 
+    ''' <summary>File > Import Previous Version Job: an older job is listed, copied into a new file at today's version, opened, and marked converted.</summary>
+    <Fact>
+    Public Sub PreviousVersionJobIsImportedAndConverted()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim jobs As String = Path.Combine(root, "Jobs") & "/"
+        frmMain.t.dsTenSoR.Tables("TheBigTable").Rows.Add(1101001.0, "Kerbs", "m", Nothing, "Kerbs", "", Nothing, False, "þ5", Now, 0)
+        frmMain.t.Update()
+        Assert.True(frmMain.t.CreateAccessDatabase(jobs, "OLD00004.mdb"))
+        Dim old As New Global.TenSoR.TenSoR With {.DataPath = jobs, .JobFile = "OLD00004.mdb"}
+        old.Connect(WhichTensor.JobFile)
+        old.dsTenSoR.Tables("JobDetails").Rows(0)("JobVersion") = 4
+        old.dsTenSoR.Tables("JobDetails").Rows(0)("RoadNames") = "Mill Lane"
+        old.dsTenSoR.Tables("Sites").Rows.Add("SITE-1", "Mill Lane", Now)
+        old.dsTenSoR.Tables("SubSites").Rows.Add("SSITE-1", "East", "SITE-1", Now)
+        old.dsTenSoR.Tables("JobSheet").Rows.Add("RATE-1", 1101001.0, "kerbs", 12.5, "SSITE-1", DBNull.Value, DBNull.Value, DBNull.Value, Now)
+        old.Update()
+        Using main As frmMain = NewMain()
+            Using New ModalAnswers(ModalAnswers.Pick("OLD00004.mdb", "Import and Open"), ModalAnswers.Type("NEW00004"), ModalAnswers.Press("No"))
+                Click(main, "mnusImportJob_Click")
+            End Using
+            Dim f As frmJobs = Assert.IsType(Of frmJobs)(main.MdiChildren.Last())
+            Assert.Equal("NEW00004.mdb", f.myTenSorJobs.JobFile)
+            Assert.Equal(5, f.myTenSorJobs.iCurrJobVersion)
+            Assert.Equal(12.5, CDbl(f.myTenSorJobs.dsTenSoR.Tables("JobSheet").Rows.Find("RATE-1")("Quantity")))
+            Assert.Equal("Mill Lane", f.myTenSorJobs.dsTenSoR.Tables("JobDetails").Rows(0)("RoadNames"))
+        End Using
+        old.Connect(WhichTensor.JobFile)
+        Assert.True(CBool(old.dsTenSoR.Tables("JobDetails").Rows(0)("Converted")))
+    End Sub
+
 End Class

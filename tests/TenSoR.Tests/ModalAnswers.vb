@@ -10,12 +10,14 @@ Friend Class ModalAnswers
     Private WithEvents tmr As New Timer With {.Interval = 50}
     Private ReadOnly m_Pending As New Queue(Of Action(Of Form))
     Private ReadOnly m_Done As New HashSet(Of Form)
+    Private m_Given As Integer
     Friend ReadOnly Seen As New List(Of String)
 
     Friend Sub New(ParamArray answers() As Action(Of Form))
         For Each a As Action(Of Form) In answers
             m_Pending.Enqueue(a)
         Next
+        m_Given = answers.Length
         tmr.Start()
     End Sub
 
@@ -28,7 +30,8 @@ Friend Class ModalAnswers
             If m_Pending.Count = 0 Then
                 f.DialogResult = DialogResult.Cancel
             Else
-                m_Pending.Dequeue()(f)
+                ' Answered after this tick returns, so that a dialog the answer opens can be answered in turn.
+                f.BeginInvoke(m_Pending.Dequeue(), f)
             End If
         Next
     End Sub
@@ -72,6 +75,10 @@ Friend Class ModalAnswers
                        Application.DoEvents()
                        Threading.Thread.Sleep(20)
                    Loop
+                   Dim settle As Date = Now.AddMilliseconds(500)
+                   Do While Now < settle
+                       Application.DoEvents()
+                   Loop
                    lv.Items.Cast(Of ListViewItem).First(Function(i) i.Text = pRow).Selected = True
                    Press(pButton)(f)
                End Sub
@@ -80,6 +87,6 @@ Friend Class ModalAnswers
     Public Sub Dispose() Implements IDisposable.Dispose
         tmr.Stop()
         tmr.Dispose()
-        Assert.True(m_Pending.Count = 0, m_Pending.Count & " dialog answers left unused; seen: " & String.Join(" | ", Seen))
+        Assert.True(m_Pending.Count = 0 AndAlso Seen.Count = m_Given, "Dialogs answered " & m_Given - m_Pending.Count & " of " & m_Given & "; seen: " & String.Join(" | ", Seen))
     End Sub
 End Class

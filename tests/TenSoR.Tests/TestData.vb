@@ -28,10 +28,20 @@ Friend Module TestData
         End Using
     End Sub
 
-    ''' <summary>A main window as frmMain_Load leaves it for the menus: the Shared FrmMain points at it.</summary>
+    ''' <summary>A main window as frmMain_Load leaves it for the menus (the Shared FrmMain points at it), with a window for its job windows.</summary>
     Friend Function NewMain() As Global.TenSoR.frmMain
         Dim main As New Global.TenSoR.frmMain
         Global.TenSoR.frmMain.FrmMain = main
+        main.Handle.ToInt64()
+        ' The main window is not shown, so its job windows get their windows when they are added, as on screen.
+        AddHandler main.Controls.OfType(Of MdiClient).First().ControlAdded, Sub(s, e) CreateHandles(e.Control)
         Return main
     End Function
+
+    Friend Sub CreateHandles(ByVal c As Control)
+        c.Handle.ToInt64()
+        For Each child As Control In c.Controls
+            CreateHandles(child)
+        Next
+    End Sub
 End Module
