@@ -145,6 +145,15 @@ Partial Public Class TenSoR
         If pWhich = WhichTensor.AuditFile AndAlso Not IO.File.Exists(sFile) AndAlso AuditPath <> String.Empty _
                 AndAlso IO.Directory.Exists(AuditPath.Replace("\"c, IO.Path.DirectorySeparatorChar)) Then
             CreateTables(sFile, AuditTablesDDL)
+            ' The seat table starts with its seed row, whose prefix allows three rows, and two free seats.
+            Using connSeed As New OleDbConnection(GiveMeAConnectionString(sFile, False))
+                connSeed.Open()
+                Dim dSeed As Date = Now
+                For Each seat() As String In New String()() {New String() {"GARRADEX" & Encrypt(0.0), "Albert" & Encrypt(0.0)}, New String() {"-", "-"}, New String() {"-", "-"}}
+                    dSeed = dSeed.AddSeconds(1)
+                    Execute(connSeed, "INSERT INTO UserInfo (MName, UName, rcdCreationDate) VALUES (?, ?, ?)", New List(Of Object)(New Object() {seat(0), seat(1), dSeed}))
+                Next
+            End Using
         End If
         Dim conn As New OleDbConnection(GiveMeAConnectionString(sFile, False))
         Select Case pWhich

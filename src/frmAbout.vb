@@ -64,7 +64,8 @@ Public Class frmAbout
 		Dim target As String = CType(e.Link.LinkData, String)
 		' Only targets beginning with "www" are handed to the shell to open.
 		If (Nothing <> target) And target.StartsWith("www") Then
-			System.Diagnostics.Process.Start(target)
+			' Mono's shell cannot open links itself; the desktop's opener does.
+			If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", target) Else System.Diagnostics.Process.Start(target)
 		End If
 	End Sub
 

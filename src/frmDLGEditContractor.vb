@@ -70,7 +70,7 @@ Public Class frmDLGEditContractor
     End Sub
 
     Private Sub dgvDocumentShortcuts_DataBindingComplete(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewBindingCompleteEventArgs) Handles dgvContractors.DataBindingComplete
-        dgvContractors.Columns("ContId").Visible = False
+        dgvContractors.Columns("ContID").Visible = False
         dgvContractors.Columns("Rank").Visible = False
 
         With dgvContractors.Columns("Rankings")

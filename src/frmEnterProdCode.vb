@@ -1,6 +1,6 @@
 ''' <summary>
-''' Asks for a product code. OK takes it only when ProdCode can read an expiry date from it that has
-''' not passed; the caller saves PCode.
+''' Asks for a product code. OK takes it only when ProdCode reads from it an expiry date that has not
+''' passed; the caller saves PCode.
 ''' </summary>
 Public Class frmEnterProdCode
     Inherits Form
@@ -31,17 +31,8 @@ Public Class frmEnterProdCode
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click
         Dim pc As New ProdCode
         pc.PCode = txtCode.Text.Trim
-        Dim dExpiry As DateTime
-        Try
-            dExpiry = pc.ExpiryDate
-        Catch ex As Exception
-            MessageBox.Show("That product code is not valid. Please check it and try again.", Text, MessageBoxButtons.OK)
-            Exit Sub
-        End Try
-        If pc.PCode = String.Empty OrElse dExpiry <= Now Then
-            MessageBox.Show("That product code has expired. Please contact GARRADEX Ltd for a new activation code.", Text, MessageBoxButtons.OK)
-            Exit Sub
-        End If
+        ' ProdCode reports a code it cannot read, and gives it a date that has passed.
+        If pc.PCode = String.Empty OrElse pc.ExpiryDate <= Now Then Exit Sub
         PCode = pc
         DialogResult = DialogResult.OK
     End Sub

@@ -1872,7 +1872,8 @@ Public Class frmMain
         If sender.tag IsNot Nothing Then
             Dim sDoc As String = CStr(sender.tag)
             Try
-                System.Diagnostics.Process.Start(sDoc)
+                ' Mono's shell cannot open documents itself; the desktop's opener does.
+                If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & sDoc & """") Else System.Diagnostics.Process.Start(sDoc)
             Catch ex As Exception
                 If Debugger.IsAttached Then Debugger.Break()
             End Try

@@ -325,7 +325,8 @@ Public Class frmMivolinExport
         ' The prompt appears only if the spreadsheet exists, so a failed export shows no message.
         If System.IO.File.Exists(excelexportfile) Then
             If MessageBox.Show("Would you like to open the spreadsheet file?", "ZaldeTec - Open File?", MessageBoxButtons.YesNo) = DialogResult.Yes Then
-                System.Diagnostics.Process.Start(excelexportfile)
+                ' Mono's shell cannot open documents itself; the desktop's opener does.
+                If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & excelexportfile & """") Else System.Diagnostics.Process.Start(excelexportfile)
             End If
         End If
         Me.Cursor = Cursors.Default

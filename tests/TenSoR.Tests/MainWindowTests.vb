@@ -99,4 +99,95 @@ Public Class MainWindowTests
         Assert.True(CBool(old.dsTenSoR.Tables("JobDetails").Rows(0)("Converted")))
     End Sub
 
+    ''' <summary>Help > Enter Product Code: a code that is not a valid product code is refused with the dialog's message, and nothing is saved.</summary>
+    <Fact>
+    Public Sub InvalidProductCodeIsRefused()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim answers As New ModalAnswers(Sub(f)
+                                                ModalAnswers.Type("NOT-A-CODE")(f)
+                                                ModalAnswers.Press("Cancel")(f)
+                                            End Sub, ModalAnswers.Press("OK"), ModalAnswers.Press("OK"))
+            Using answers
+                Click(main, "mnusEnterProductCode_Click")
+            End Using
+            Assert.Equal("The license code is invalid.", answers.Seen(1))
+            Assert.StartsWith("This product has passed the date", answers.Seen(2))
+            Assert.Null(New AppSettings(AppSettings.Config.PrivateFile).GetSetting(TenSoRPrefs.License))
+            Assert.False(main.mnusNewJob.Enabled)
+        End Using
+    End Sub
+
+    ''' <summary>Help > About shows the product, its version and that the licence has passed; its link goes to the desktop's opener.</summary>
+    <Fact>
+    Public Sub AboutShowsTheLicenceAndOpensTheWebsite()
+        Using f As New frmAbout
+            f.Show()
+            Assert.Equal("TenSoR", f.Label1.Text)
+            Assert.StartsWith("Version 1.00.00", f.Label2.Text)
+            Assert.StartsWith("The license for this copy has expired", f.lblExpiry.Text)
+            Dim shown As String = Path.Combine(Path.GetTempPath(), "tensor-shown.log")
+            If File.Exists(shown) Then File.Delete(shown)
+            f.GetType.GetMethod("LinkLabel1_LinkClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, New Object() {f.LinkLabel1, New LinkLabelLinkClickedEventArgs(f.LinkLabel1.Links(0))})
+            Threading.Thread.Sleep(500)
+            Assert.Contains("xdg-open: www.garradex.example/tensor/", File.ReadAllText(shown))
+        End Using
+    End Sub
+
+    ''' <summary>Help > Index opens TenSoR.chm in the help viewer; the version strip shows the version of today.</summary>
+    <Fact>
+    Public Sub HelpOpensAndTheVersionStripShowsTodaysVersion()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim shown As String = Path.Combine(Path.GetTempPath(), "tensor-shown.log")
+            If File.Exists(shown) Then File.Delete(shown)
+            Click(main, "mnusHelpIndex_Click")
+            Threading.Thread.Sleep(500)
+            Assert.Contains("help-viewer: TenSoR.chm", File.ReadAllText(shown))
+            Using New ModalAnswers(ModalAnswers.Choose(Path.Combine(root, "Jobs", "STRIP001.mdb")))
+                Click(main, "mnusNewJob_Click")
+            End Using
+            Assert.Equal("Current Rates Version is : 2006/2007", main.tslblVersionInfo.Text)
+        End Using
+    End Sub
+
+    ''' <summary>File > Exit frees this machine's seat in the audit database and keeps the window's size.</summary>
+    <Fact>
+    Public Sub ExitFreesTheSeat()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim seat As String = "MName='" & Environment.MachineName.GetHashCode.ToString & "' AND UName='" & Environment.UserName.GetHashCode.ToString & "'"
+        Assert.Single(frmMain.tAud.dsTenSoR.Tables("UserInfo").Select(seat))
+        Dim main As frmMain = NewMain()
+        main.Width = 640
+        Click(main, "mnusExit_Click")
+        Dim audit As New Global.TenSoR.TenSoR With {.AuditPath = Path.Combine(root, "Audit")}
+        audit.Connect(WhichTensor.AuditFile)
+        Assert.Empty(audit.dsTenSoR.Tables("UserInfo").Select(seat))
+        Assert.Equal("640", New AppSettings(AppSettings.Config.PrivateFile).GetSetting(TenSoRPrefs.FormSizeMainWidth))
+    End Sub
+
+    ''' <summary>Tools > Edit Contractor: a renamed contractor is saved to the tender database and reaches the open jobs.</summary>
+    <Fact>
+    Public Sub ContractorIsRenamed()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        frmMain.t.dsTenSoR.Tables("Contractors").Rows.Add(Nothing, "Acme Roads")
+        frmMain.t.Update()
+        Using main As frmMain = NewMain()
+            Using New ModalAnswers(Sub(f)
+                                       frmMain.t.dsTenSoR.Tables("Contractors").Rows(0)("ContName") = "Acme Highways"
+                                       ModalAnswers.Press("OK")(f)
+                                   End Sub)
+                Click(main, "mnusEditContractor_Click")
+            End Using
+        End Using
+        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
+        tender.Connect(WhichTensor.TenderFile)
+        Assert.Equal("Acme Highways", tender.dsTenSoR.Tables("Contractors").Rows(0)("ContName"))
+        Assert.False(tender.dsTenSoR.Tables("Contractors").Columns.Contains("MaxVersion"))
+    End Sub
+
 End Class
