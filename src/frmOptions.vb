@@ -1021,7 +1021,7 @@ Public Class frmOptions
                         txtTenders.Text = vPath & IIf(vPath.EndsWith("\"), "", "\")
                         ' Audit is a sibling of the chosen folder: "D:\Data\Tenders" gives
                         ' "D:\Data\Audit\", and "D:\" gives "D:\Audit\".
-                        txtAudit.Text = vPath.Remove(vPath.LastIndexOf("\") + 1, vPath.Length - vPath.LastIndexOf("\") - 1) & "Audit\"
+                        txtAudit.Text = vPath.Remove(vPath.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1, vPath.Length - vPath.LastIndexOf(IO.Path.DirectorySeparatorChar) - 1) & "Audit\"
                     Case "btnJobsFolder"
                         txtJobs.Text = vPath & IIf(vPath.EndsWith("\"), "", "\")
                 End Select

@@ -68,7 +68,7 @@ btnImportSpread.Click
 
             If .ShowDialog() = Windows.Forms.DialogResult.OK Then
                 ' This remembers the folder of the first selected file.
-                mAppSettings.SaveSetting(TenSoRPrefs.LastSSPath, fd.FileName.Substring(0, fd.FileName.LastIndexOf("\")))
+                mAppSettings.SaveSetting(TenSoRPrefs.LastSSPath, fd.FileName.Substring(0, fd.FileName.LastIndexOf(IO.Path.DirectorySeparatorChar)))
                 Dim szFileN As String() = fd.FileNames()
                 If szFileN.GetLength(0) > 0 Then
                     Dim sBackupName, sSheetName As String

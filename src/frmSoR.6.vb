@@ -313,7 +313,7 @@ Partial Public Class frmSoR
             .Title = "TenSoR - Spreadsheet to Import"
             If .ShowDialog() = DialogResult.OK Then
                 ' The folder of the first picked file is remembered for the next import.
-                M_AppSett.SaveSetting(TenSoRPrefs.LastSSPath, dlgOpen.FileName.Substring(0, dlgOpen.FileName.LastIndexOf("\")))
+                M_AppSett.SaveSetting(TenSoRPrefs.LastSSPath, dlgOpen.FileName.Substring(0, dlgOpen.FileName.LastIndexOf(IO.Path.DirectorySeparatorChar)))
                 Dim aFilesPicked() As String
                 aFilesPicked = dlgOpen.FileNames
 

@@ -66,6 +66,19 @@ Friend Class ModalAnswers
                End Sub
     End Function
 
+    ''' <summary>Makes this choice in a common dialog (SelectedPath, Color, Font) and presses OK.</summary>
+    Friend Shared Function Choice(ByVal pProperty As String, ByVal pValue As Object) As Action(Of Form)
+        Return Sub(f)
+                   Dim owner As Object = f.GetType.GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
+                   owner.GetType.GetProperty(pProperty).SetValue(owner, pValue)
+                   Press("OK")(f)
+               End Sub
+    End Function
+
+    Friend Shared Function Folder(ByVal pPath As String) As Action(Of Form)
+        Return Choice("SelectedPath", pPath)
+    End Function
+
     ''' <summary>Selects the list row with this text (waiting for the list to fill) and presses the button.</summary>
     Friend Shared Function Pick(ByVal pRow As String, ByVal pButton As String) As Action(Of Form)
         Return Sub(f)

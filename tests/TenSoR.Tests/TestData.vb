@@ -10,6 +10,8 @@ Friend Module TestData
         Directory.CreateDirectory(tenders)
         Directory.CreateDirectory(Path.Combine(root, "Audit"))
         Directory.CreateDirectory(Path.Combine(root, "Jobs"))
+        ' Each test keeps its settings file in its own folder.
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(root, "config"))
         Dim shipped As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "data", "Tenders", "ContTenders.mde")
         File.Copy(shipped, Path.Combine(tenders, "ContTenders.mde"))
         Return root
