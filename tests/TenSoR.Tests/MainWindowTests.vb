@@ -190,4 +190,29 @@ Public Class MainWindowTests
         Assert.False(tender.dsTenSoR.Tables("Contractors").Columns.Contains("MaxVersion"))
     End Sub
 
+    ''' <summary>Documents: a shortcut added in Edit Documents is saved, listed in the Documents menu, and opened from it.</summary>
+    <Fact>
+    Public Sub DocumentShortcutIsAddedAndOpened()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim sDoc As String = Path.Combine(root, "Conditions of Contract.pdf")
+        Using main As frmMain = NewMain()
+            Using New ModalAnswers(Sub(f)
+                                       frmMain.t.dsTenSoR.Tables("Documents").Rows.Add("Conditions", sDoc, Nothing)
+                                       ModalAnswers.Press("OK")(f)
+                                   End Sub)
+                Click(main, "EditDocumentsMenuItem_Click")
+            End Using
+            Dim item As ToolStripItem = main.mnumDocuments.DropDownItems.Cast(Of ToolStripItem).Single(Function(i) i.Text = "Conditions")
+            Dim shown As String = Path.Combine(Path.GetTempPath(), "tensor-shown.log")
+            If File.Exists(shown) Then File.Delete(shown)
+            item.PerformClick()
+            Threading.Thread.Sleep(500)
+            Assert.Contains("xdg-open: " & sDoc, File.ReadAllText(shown))
+        End Using
+        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
+        tender.Connect(WhichTensor.TenderFile)
+        Assert.Equal(sDoc, tender.dsTenSoR.Tables("Documents").Rows.Find("Conditions")("DocPath"))
+    End Sub
+
 End Class
