@@ -129,7 +129,7 @@ Partial Public Class TenSoR
             Return "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & pFileName & ";"
         End If
         Dim sProvider As String = If(pImport OrElse UseJETProvider, "Microsoft.Jet.OLEDB.4.0", "Microsoft.ACE.OLEDB.12.0")
-        Dim sExcel As String = If(sExt = ".xls", "Excel 8.0", "Excel 12.0 Xml")
+        Dim sExcel As String = If(pFileName.ToLower.Contains(".xlsx"), "Excel 12.0 Xml", "Excel 8.0")
         Return "Provider=" & sProvider & ";Data Source=" & pFileName & ";Extended Properties=""" & sExcel & If(pImport, ";HDR=NO;IMEX=1", ";HDR=YES") & """;"
     End Function
 

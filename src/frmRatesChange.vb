@@ -192,9 +192,9 @@ btnImportSpread.Click
             t = New Tender
 
             ' Only a sheet named Sheet1$ takes the contractor name from the "Contractor" row.
-            ' Every other sheet uses its own name without brackets.
+            ' Every other sheet uses its own name without brackets, quotes or Jet's trailing "$".
             If pSheetName <> "[Sheet1$]" Then
-                t.Name = pSheetName.TrimStart(New Char() {"["c}).TrimEnd(New Char() {"]"c})
+                t.Name = pSheetName.TrimStart(New Char() {"["c}).TrimEnd(New Char() {"]"c}).Trim("'"c).TrimEnd("$"c)
             Else
                 ' This consumes the reader, so the rate loop below starts after the contractor
                 ' row. Rows above it are never read as rates.

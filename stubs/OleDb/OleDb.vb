@@ -155,7 +155,7 @@ Namespace Global.System.Data.OleDb
             dt.Columns.Add("TABLE_SCHEMA", GetType(String))
             dt.Columns.Add("TABLE_NAME", GetType(String))
             dt.Columns.Add("TABLE_TYPE", GetType(String))
-            Using cmd As New SqliteCommand("SELECT name FROM sqlite_master WHERE type='table' AND name NOT LIKE 'sqlite_%' ORDER BY rowid", Sqlite)
+            Using cmd As New SqliteCommand("SELECT name FROM sqlite_master WHERE type='table' AND name NOT LIKE 'sqlite_%' ORDER BY name", Sqlite)
                 Using r As SqliteDataReader = cmd.ExecuteReader()
                     While r.Read()
                         dt.Rows.Add(Nothing, Nothing, r.GetString(0), "TABLE")

@@ -64,7 +64,7 @@ Namespace Global.System.Data.OleDb
             If Not IO.File.Exists(m_File) Then Return conn
             Dim wb As IWorkbook
             Using fs As New IO.FileStream(m_File, IO.FileMode.Open, IO.FileAccess.Read)
-                wb = New HSSFWorkbook(fs)
+                wb = WorkbookFactory.Create(fs)
             End Using
             For i As Integer = 0 To wb.NumberOfSheets - 1
                 Dim sh As ISheet = wb.GetSheetAt(i)
@@ -120,7 +120,7 @@ Namespace Global.System.Data.OleDb
             Dim wb As IWorkbook
             If IO.File.Exists(m_File) Then
                 Using fs As New IO.FileStream(m_File, IO.FileMode.Open, IO.FileAccess.Read)
-                    wb = New HSSFWorkbook(fs)
+                    wb = WorkbookFactory.Create(fs)
                 End Using
             Else
                 wb = New HSSFWorkbook()
