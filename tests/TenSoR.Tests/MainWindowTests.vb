@@ -5,9 +5,6 @@ Imports TenSoR
 ''' <summary>The jobs of the main window, driven through its own handlers.</summary>
 Public Class MainWindowTests
 
-    Private Shared Sub Click(ByVal f As Form, ByVal pHandler As String)
-        f.GetType.GetMethod(pHandler, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(f, New Object() {Nothing, EventArgs.Empty})
-    End Sub
 
     ''' <summary>File > New Job: the file is made, listed in the audit, made the current job and opened in a job window.</summary>
     <Fact>

@@ -85,4 +85,38 @@ Public Class RatesTests
         Assert.Equal(9.75, CDbl(frmMain.t.Decrypt(frmMain.t.dsTenSoR.Tables("Rates").Select("Version=5 AND Coding=2010100")(0)("Rate"))))
     End Sub
 
+    Private Shared Function OpenSoR(ByVal main As frmMain) As frmSoR
+        main.GetType.GetMethod("mnusSoR_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(main, New Object() {Nothing, EventArgs.Empty})
+        Dim f As frmSoR = main.MdiChildren.OfType(Of frmSoR).Single()
+        f.txtPassword.Text = "letmein"
+        Click(f, "btnPassword_Click")
+        Return f
+    End Function
+
+    ''' <summary>Tools > SoR > Produce Spreadsheet: the chosen version's schedule is written to a new workbook with a blank Rate column.</summary>
+    <Fact>
+    Public Sub ScheduleSpreadsheetIsProduced()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim t As Global.TenSoR.TenSoR = frmMain.t
+        t.dsTenSoR.Tables("TheBigTable").Rows.Add(2000000.0, "Series 20", Nothing, Nothing, "Series 20", "S", Nothing, False, "þ5", Now, 0)
+        t.dsTenSoR.Tables("TheBigTable").Rows.Add(2010100.0, "Excavation", "m3", Nothing, "Dig", "", Nothing, False, "þ5", Now, 2000000)
+        t.Update()
+        Using main As frmMain = NewMain()
+            Dim f As frmSoR = OpenSoR(main)
+            f.cboVersions.SelectedItem = "2006/2007"
+            Using New ModalAnswers(ModalAnswers.Press("Yes"), ModalAnswers.Press("No"))
+                Click(f, "mnusProduceSpreadsheet_Click")
+            End Using
+        End Using
+        Dim sFile As String = Directory.GetFiles(Path.Combine(root, "Jobs", "JobSS"), "SoRon*.xls").Single()
+        Using fs As New FileStream(sFile, FileMode.Open)
+            Dim sh = New HSSFWorkbook(fs).GetSheet("Schedule")
+            Assert.Equal({"Code", "Description", "English", "Unit", "Rate", "Heads"}, Enumerable.Range(0, 6).Select(Function(i) sh.GetRow(0).GetCell(i).StringCellValue).ToArray)
+            Assert.Equal(2, sh.LastRowNum)
+            Assert.Equal({"2010100", "Excavation", "Dig", "m3", ""}, {sh.GetRow(2).GetCell(0).ToString, sh.GetRow(2).GetCell(1).ToString, sh.GetRow(2).GetCell(2).ToString, sh.GetRow(2).GetCell(3).ToString, sh.GetRow(2).GetCell(4).ToString})
+            Assert.Equal("-", sh.GetRow(1).GetCell(3).ToString)
+        End Using
+    End Sub
+
 End Class

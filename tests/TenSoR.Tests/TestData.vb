@@ -40,6 +40,11 @@ Friend Module TestData
         Return main
     End Function
 
+    ''' <summary>Runs a form's event handler as its control does (a hidden window's buttons can't be clicked).</summary>
+    Friend Sub Click(ByVal f As Object, ByVal pHandler As String, Optional ByVal sender As Object = Nothing)
+        f.GetType.GetMethod(pHandler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).Invoke(f, New Object() {sender, EventArgs.Empty})
+    End Sub
+
     Friend Sub CreateHandles(ByVal c As Control)
         c.Handle.ToInt64()
         For Each child As Control In c.Controls
