@@ -13,6 +13,7 @@ Partial Class frmCompareRates
   Friend WithEvents btnExit As System.Windows.Forms.Button
   Friend WithEvents dgJobResults As System.Windows.Forms.DataGrid
   Friend WithEvents btnChooseThis As System.Windows.Forms.Button
+  Friend WithEvents btnAwardJob As System.Windows.Forms.Button
   Friend WithEvents popDrillDown As System.Windows.Forms.ContextMenu
 
   'Required by the Windows Form Designer
@@ -28,6 +29,7 @@ Partial Class frmCompareRates
     Me.dgJobResults = New System.Windows.Forms.DataGrid()
     Me.popDrillDown = New System.Windows.Forms.ContextMenu()
     Me.btnChooseThis = New System.Windows.Forms.Button()
+    Me.btnAwardJob = New System.Windows.Forms.Button()
     CType(Me.dgJobResults, System.ComponentModel.ISupportInitialize).BeginInit()
     Me.SuspendLayout()
     '
@@ -63,10 +65,20 @@ Partial Class frmCompareRates
     Me.btnChooseThis.TabIndex = 2
     Me.btnChooseThis.Text = "Produce Spreadsheet"
     '
+    'btnAwardJob
+    '
+    Me.btnAwardJob.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+    Me.btnAwardJob.Location = New System.Drawing.Point(138, 255)
+    Me.btnAwardJob.Name = "btnAwardJob"
+    Me.btnAwardJob.Size = New System.Drawing.Size(126, 23)
+    Me.btnAwardJob.TabIndex = 3
+    Me.btnAwardJob.Text = "&Award Job"
+    '
     'frmCompareRates
     '
     Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
     Me.ClientSize = New System.Drawing.Size(533, 288)
+    Me.Controls.Add(Me.btnAwardJob)
     Me.Controls.Add(Me.btnChooseThis)
     Me.Controls.Add(Me.dgJobResults)
     Me.Controls.Add(Me.btnExit)

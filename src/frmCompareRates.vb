@@ -1662,7 +1662,7 @@ Partial Public Class frmCompareRates
   Friend Sub mnuDone(ByVal sender As Object, ByVal e As System.EventArgs)
   End Sub
 
-  Private Sub btnAwardJob_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+  Private Sub btnAwardJob_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAwardJob.Click
     Me.Cursor = Cursors.WaitCursor
     If CheckContrChosen() Then
       Me.DialogResult = DialogResult.Retry

@@ -177,6 +177,8 @@ Partial Public Class frmJobs
                     End If
                 End If
             Next
+            ' Every job window offers Paste from now on.
+            frmMain.SitePasteAvailable = True
         Else
             MessageBox.Show("Unable to " & sCopyText.ToLower & " SubSite", "TenSoR " & sCopyText & " failure!", MessageBoxButtons.OK)
         End If

@@ -232,7 +232,8 @@ Partial Public Class frmJobs
 
 
                         'Then populate for lblSum2
-                        If lblSum2.Tag Is String.Empty Then
+                        ' An Integer Tag is the ContID a ranking run left for the double-click, not text.
+                        If lblSum2.Tag Is String.Empty OrElse TypeOf lblSum2.Tag Is Integer Then
                             ' The Tag text, when set, is shown in place of the doesn't-do and
                             ' disqualified totals.
                             lblSum2.Text = "Doesnt Do:" & myTenSorJobs.AddUpDoesntDoes(aryContrs(1).JobCalc) & "Disqual:" & myTenSorJobs.AddUpDisquals(aryContrs(1).JobCalc)
@@ -295,7 +296,7 @@ Partial Public Class frmJobs
                             End If
 
                             ' A Nothing Tag adds no text to the front.
-                            lblSum3.Text &= lblSum3.Tag & Decimal.Round(dPriceSum, 2)
+                            lblSum3.Text &= If(TypeOf lblSum3.Tag Is Integer, String.Empty, lblSum3.Tag) & Decimal.Round(dPriceSum, 2)
                             If bPrice2Set Then
                                 lblSum3.Text &= "([N]" & Decimal.Round(dPriceSum2, 2) & ")"
                             End If
@@ -308,7 +309,7 @@ Partial Public Class frmJobs
                             End If
                             ' For example, a total of 1200 with a markup of 150 shows
                             ' "1050+150=1200".
-                            lblSum3.Text &= lblSum3.Tag & Decimal.Round(dPriceSum - dMarkupSum, 2) & "+" & Decimal.Round(dMarkupSum, 2) & "=" & Decimal.Round(dPriceSum, 2)
+                            lblSum3.Text &= If(TypeOf lblSum3.Tag Is Integer, String.Empty, lblSum3.Tag) & Decimal.Round(dPriceSum - dMarkupSum, 2) & "+" & Decimal.Round(dMarkupSum, 2) & "=" & Decimal.Round(dPriceSum, 2)
                             If bPrice2Set Then
                                 lblSum3.Text &= "([N]" & Decimal.Round(dPriceSum2 - dMarkupSum2, 2) & "+" & Decimal.Round(dMarkupSum2, 2) & "=" & Decimal.Round(dPriceSum2, 2) & ")"
                             End If

@@ -395,7 +395,9 @@ Partial Public Class frmJobs
                 ElseIf sApplyTo = "S" Then
                     sREF = "Add Markup Rate to " & stvFocused.Text
                     bOK = True
-                    sSSiteID = stvFocused.Tag
+                    ' Site-level markups go into the site's markup subsite, as from a subsite below.
+                    tn = FindSelNode(stvFocused, myTenSorJobs.sNameOfMarkupSSite, 2)
+                    sSSiteID = If(tn Is Nothing, String.Empty, CStr(tn.Tag))
                 Else
                     sREF = "Add Rate to <<no current SubSite>>"
                     bOK = False

@@ -16,7 +16,8 @@ Public Class frmSetJSRs
                         ' "txtContRate" but not digits, so "txtContRate12" yields 12.
                         d.JSRs.Item(CInt(Val(c.Name.TrimStart("txtContRate".ToCharArray))), False).Rate = Double.MinValue
                     Else
-                        d.JSRs.Item(CInt(Val(c.Name.TrimStart("txtContRate".ToCharArray))), False).Rate = Val(c.Text)
+                        ' The boxes show "n4" with group separators, which Val would stop at.
+                        d.JSRs.Item(CInt(Val(c.Name.TrimStart("txtContRate".ToCharArray))), False).Rate = Val(c.Text.Replace(Globalization.NumberFormatInfo.CurrentInfo.NumberGroupSeparator, String.Empty))
                     End If
                 End If
             Next

@@ -138,8 +138,9 @@ Public Class frmValuations
             If myTenSorJobs.dsTenSoR.Tables("TheBigTable").Columns.Contains("Markup") Then
                 'New To handle adding Marked up rates
                 myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Add("MarkUp", GetType(Integer))
-                myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Add("MarkedUpBy", GetType(Integer))
+                myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Add("MarkedUpBy", GetType(String))
                 myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Add("CalcMethod", GetType(String))
+                myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Add("ApplyTo", GetType(String))
             End If
             ' Integer division: with a Maximum of 100, the steps are 14, 28, 42, 56, 70, 84, then
             ' 100.
@@ -155,6 +156,8 @@ Public Class frmValuations
             Me.SetThisRateCol()
             Me.ProgressBar1.Value = (Me.ProgressBar1.Maximum \ 7) * 6
             Me.SetThisMarkUp_CalcMethods()
+            ' The latest valuation's number and quantities, which Save writes back under that number.
+            Me.SetValuationVis()
             Me.ProgressBar1.Value = (Me.ProgressBar1.Maximum)
         End If
         Me.dgJobSheet.AllowNavigation = False
@@ -568,10 +571,10 @@ Public Class frmValuations
         ' root must have at least one child node.
         tvSites.SelectedNode = tvSites.Nodes(0).Nodes(0)
         ' Waits for the UpdateSumBoxes thread started by that selection to end before the next
-        ' selection starts another.
-        Me.thr.Join()
+        ' selection starts another, handling its calls back to this window meanwhile.
+        Do While Me.thr.IsAlive : Application.DoEvents() : Loop
         tvSites.SelectedNode = tvSites.Nodes(0)
-        Me.thr.Join()
+        Do While Me.thr.IsAlive : Application.DoEvents() : Loop
         Dim rptRS As New TenSoRRankedSummaryReport
         With Me.ProgressBar1
             ' One step for each JobResults row, plus fixed steps for the title, footer and setup.

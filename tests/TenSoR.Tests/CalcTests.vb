@@ -5,14 +5,14 @@ Imports TenSoR
 ''' <summary>Pricing jobs for three contractors through the job window, figures worked by hand.</summary>
 Public Class CalcTests
 
-    Private Shared Sub AddItem(ByVal t As Global.TenSoR.TenSoR, ByVal pVersion As Integer, ByVal pCode As Double, ByVal pHeads As String, ByVal pDescr As String, ByVal pParent As Double,
+    Friend Shared Sub AddItem(ByVal t As Global.TenSoR.TenSoR, ByVal pVersion As Integer, ByVal pCode As Double, ByVal pHeads As String, ByVal pDescr As String, ByVal pParent As Double,
                                Optional ByVal pMethod As String = "", Optional ByVal pMarkUp As Object = Nothing, Optional ByVal pMarkedUpBy As String = "", Optional ByVal pApplyTo As String = "")
         t.dsTenSoR.Tables("TheBigTable").Rows.Add(pCode, pDescr, "nr", Nothing, pDescr, pHeads, Nothing, False, "þ" & pVersion, Now, pParent, Nothing, Nothing,
                                                   pMarkUp, pMarkedUpBy, pMethod, pApplyTo)
     End Sub
 
     ''' <summary>Contractors with their rates (NaN: no rate) for the codes at a version; their IDs by name.</summary>
-    Private Shared Function AddContractors(ByVal t As Global.TenSoR.TenSoR, ByVal pVersion As Integer, ByVal codes() As Double, ByVal rates As Dictionary(Of String, Double())) As Dictionary(Of String, Integer)
+    Friend Shared Function AddContractors(ByVal t As Global.TenSoR.TenSoR, ByVal pVersion As Integer, ByVal codes() As Double, ByVal rates As Dictionary(Of String, Double())) As Dictionary(Of String, Integer)
         Dim ids As New Dictionary(Of String, Integer)
         For Each kv In rates
             Dim drC As DataRow = t.dsTenSoR.Tables("Contractors").NewRow
@@ -28,12 +28,12 @@ Public Class CalcTests
         Return ids
     End Function
 
-    Private Shared Function Invoke(ByVal f As frmJobs, ByVal pName As String, ParamArray pArgs() As Object) As Object
+    Friend Shared Function Invoke(ByVal f As frmJobs, ByVal pName As String, ParamArray pArgs() As Object) As Object
         Return GetType(frmJobs).GetMethod(pName, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public).Invoke(f, pArgs)
     End Function
 
     ''' <summary>Opens a new job in its window with a site "High Street" (and its markup subsite) and a subsite "North"; the two subsite IDs.</summary>
-    Private Shared Function OpenJobWithSite(ByVal f As frmJobs, ByVal main As frmMain, ByVal root As String) As String()
+    Friend Shared Function OpenJobWithSite(ByVal f As frmJobs, ByVal main As frmMain, ByVal root As String) As String()
         Assert.True(frmMain.t.CreateAccessDatabase(Path.Combine(root, "Jobs") & "\", "CALC.mdb"))
         f.MdiParent = main
         f.MenuItem1_Click(Nothing, EventArgs.Empty)
@@ -47,7 +47,7 @@ Public Class CalcTests
     End Function
 
     ''' <summary>Adds each code to its subsite as the SoR tree's Add Rate does, sets its quantity, and prices the whole job.</summary>
-    Private Shared Function PriceJob(ByVal f As frmJobs, ByVal lines As Dictionary(Of Double, Object())) As DataTable
+    Friend Shared Function PriceJob(ByVal f As frmJobs, ByVal lines As Dictionary(Of Double, Object())) As DataTable
         For Each kv In lines
             Invoke(f, "AddCodeToJobsheet", f.FindSelNode(f.TreeView1.Nodes(0), kv.Key), kv.Value(0))
         Next
