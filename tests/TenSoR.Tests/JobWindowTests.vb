@@ -19,6 +19,10 @@ Public Class JobWindowTests
     ''' <summary>Compare > Award Job starts the first valuation for the chosen contractor; a valuation is recorded under number 1.</summary>
     <Fact>
     Public Sub JobIsAwardedAndAValuationRecorded()
+        OnOwnThread(AddressOf AwardAndValue)
+    End Sub
+
+    Private Sub AwardAndValue()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Using main As frmMain = NewMain()

@@ -40,15 +40,32 @@ Friend Module TestData
         Return main
     End Function
 
-    ''' <summary>Runs a form's event handler as its control does (a hidden window's buttons can't be clicked).</summary>
-    Friend Sub Click(ByVal f As Object, ByVal pHandler As String, Optional ByVal sender As Object = Nothing)
-        f.GetType.GetMethod(pHandler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).Invoke(f, New Object() {sender, EventArgs.Empty})
-    End Sub
-
     Friend Sub CreateHandles(ByVal c As Control)
         c.Handle.ToInt64()
         For Each child As Control In c.Controls
             CreateHandles(child)
         Next
     End Sub
+
+    ''' <summary>Runs a test on a thread of its own, so that the windows it leaves behind can't disturb later tests.</summary>
+    Friend Sub OnOwnThread(ByVal action As Action)
+        Dim failure As Exception = Nothing
+        Dim thr As New Threading.Thread(Sub()
+                                            Try
+                                                action()
+                                            Catch ex As Exception
+                                                failure = ex
+                                            End Try
+                                        End Sub)
+        thr.SetApartmentState(Threading.ApartmentState.STA)
+        thr.Start()
+        thr.Join()
+        If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
+    End Sub
+
+    ''' <summary>Runs a form's event handler as its control does (a hidden window's buttons can't be clicked).</summary>
+    Friend Sub Click(ByVal f As Object, ByVal pHandler As String, Optional ByVal sender As Object = Nothing)
+        f.GetType.GetMethod(pHandler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).Invoke(f, New Object() {sender, EventArgs.Empty})
+    End Sub
+
 End Module
