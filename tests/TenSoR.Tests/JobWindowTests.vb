@@ -52,4 +52,80 @@ Public Class JobWindowTests
         End Using
     End Sub
 
+    ''' <summary>An empty job in its window, inside a main window.</summary>
+    Private Shared Function EmptyJob(ByVal root As String, ByVal main As frmMain) As frmJobs
+        Dim f As New frmJobs
+        Assert.True(frmMain.t.CreateAccessDatabase(Path.Combine(root, "Jobs") & "\", "SITES.mdb"))
+        f.MdiParent = main
+        f.MenuItem1_Click(Nothing, EventArgs.Empty)
+        Return f
+    End Function
+
+    Private Shared Function Node(ByVal f As frmJobs, ByVal pText As String) As TreeNode
+        Return f.FindSelNode(f.tvSites.Nodes(0), pText, If(f.myTenSorJobs.dsTenSoR.Tables("Sites").Select("SiteName='" & pText & "'").Length > 0, 1, 2))
+    End Function
+
+    ''' <summary>Sites > New Site and New SubSite: the site comes with its markup subsite; a blank name adds nothing.</summary>
+    <Fact>
+    Public Sub SiteAndSubSiteAreAdded()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As frmJobs = EmptyJob(root, main)
+            Using New ModalAnswers(ModalAnswers.Type("Station Road"))
+                f.mnusNewSite_Click(Nothing, EventArgs.Empty)
+            End Using
+            Dim site As DataRow = Assert.Single(f.myTenSorJobs.dsTenSoR.Tables("Sites").Select())
+            Assert.Equal({"Rate31"}, f.myTenSorJobs.dsTenSoR.Tables("SubSites").Select().Select(Function(r) CStr(r("SSiteName"))).ToArray)
+            f.tvSites.SelectedNode = Node(f, "Station Road")
+            Using New ModalAnswers(ModalAnswers.Type("Footway"))
+                f.mnusNewSubSite_Click(Nothing, EventArgs.Empty)
+            End Using
+            Assert.Equal(site("SiteID"), Assert.Single(f.myTenSorJobs.dsTenSoR.Tables("SubSites").Select("SSiteName='Footway'"))("SiteID"))
+            Using New ModalAnswers(ModalAnswers.Type(""))
+                f.mnusNewSite_Click(Nothing, EventArgs.Empty)
+            End Using
+            Assert.Single(f.myTenSorJobs.dsTenSoR.Tables("Sites").Select())
+        End Using
+    End Sub
+
+    ''' <summary>Sites > Rename: the new name is kept; a name another site has is refused.</summary>
+    <Fact>
+    Public Sub SiteIsRenamed()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As frmJobs = EmptyJob(root, main)
+            CalcTests.Invoke(f, "CreateSite", "Station Road")
+            CalcTests.Invoke(f, "CreateSite", "Mill Lane")
+            f.tvSites.SelectedNode = Node(f, "Station Road")
+            Using New ModalAnswers(ModalAnswers.Type("Station Approach"))
+                f.mnusRenameSite_Click(Nothing, EventArgs.Empty)
+            End Using
+            f.tvSites.SelectedNode = Node(f, "Station Approach")
+            Using New ModalAnswers(ModalAnswers.Type("Mill Lane"), ModalAnswers.Press("OK"))
+                f.mnusRenameSite_Click(Nothing, EventArgs.Empty)
+            End Using
+            Assert.Equal({"Mill Lane", "Station Approach"}, f.myTenSorJobs.dsTenSoR.Tables("Sites").Select("", "SiteName").Select(Function(r) CStr(r("SiteName"))).ToArray)
+        End Using
+    End Sub
+
+    ''' <summary>Sites > Delete: a subsite goes with its lines after the confirmation.</summary>
+    <Fact>
+    Public Sub SubSiteIsDeletedWithItsLines()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            Dim ss() As String = PricedJob(root, main, f)
+            f.tvSites.SelectedNode = Node(f, "North")
+            Using New ModalAnswers(ModalAnswers.Press("Yes"))
+                f.mnusDeleteSite_Click(Nothing, EventArgs.Empty)
+            End Using
+            Assert.Empty(f.myTenSorJobs.dsTenSoR.Tables("SubSites").Select("SSiteID='" & ss(0) & "'"))
+            Assert.Empty(f.myTenSorJobs.dsTenSoR.Tables("JobSheet").Select("SSiteID='" & ss(0) & "'"))
+            Assert.Single(f.myTenSorJobs.dsTenSoR.Tables("Sites").Select())
+        End Using
+    End Sub
+
 End Class
