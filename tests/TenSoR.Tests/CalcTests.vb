@@ -61,6 +61,10 @@ Public Class CalcTests
 
     <Fact>
     Public Sub Version15JobIsPricedMarkedUpAndRanked()
+        OnOwnThread(AddressOf Version15JobIsPricedMarkedUpAndRankedOnItsThread)
+    End Sub
+
+    Private Sub Version15JobIsPricedMarkedUpAndRankedOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Dim t As Global.TenSoR.TenSoR = frmMain.t
@@ -105,6 +109,10 @@ Public Class CalcTests
     ''' <summary>Below version 13: a Series 31 site markup of rate x qty / 10000 on the site's other lines, lump sums by quantity, DD -1 and DQ -999 before version 6.</summary>
     <Fact>
     Public Sub Series31JobIsPricedAndRankedByCoverageThenPrice()
+        OnOwnThread(AddressOf Series31JobIsPricedAndRankedByCoverageThenPriceOnItsThread)
+    End Sub
+
+    Private Sub Series31JobIsPricedAndRankedByCoverageThenPriceOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Dim t As Global.TenSoR.TenSoR = frmMain.t

@@ -7,6 +7,10 @@ Public Class DataTests
     ''' <summary>The loader thread of frmMain_Load, on the shipped files: tender and audit databases with keys and sizes, no upgrade.</summary>
     <Fact>
     Public Sub StartUpLoadsTheShippedTenderAndAuditDatabases()
+        OnOwnThread(AddressOf StartUpLoadsTheShippedTenderAndAuditDatabasesOnItsThread)
+    End Sub
+
+    Private Sub StartUpLoadsTheShippedTenderAndAuditDatabasesOnItsThread()
         Dim root As String = NewTenderFolders()
         Dim before As Date = File.GetLastWriteTime(Path.Combine(root, "Tenders", "ContTenders.mde"))
         StartUp(root)
@@ -27,6 +31,10 @@ Public Class DataTests
     ''' <summary>A new job file is created, opened in a job window, changed and saved there, and reopened with the change.</summary>
     <Fact>
     Public Sub NewJobIsOpenedInAJobWindowSavedAndReopened()
+        OnOwnThread(AddressOf NewJobIsOpenedInAJobWindowSavedAndReopenedOnItsThread)
+    End Sub
+
+    Private Sub NewJobIsOpenedInAJobWindowSavedAndReopenedOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Dim jobs As String = Path.Combine(root, "Jobs") & "\"
@@ -50,6 +58,10 @@ Public Class DataTests
     ''' <summary>A version's rates that reached the file after the load are loaded on demand, once.</summary>
     <Fact>
     Public Sub RatesOfAVersionAreLoadedOnDemand()
+        OnOwnThread(AddressOf RatesOfAVersionAreLoadedOnDemandOnItsThread)
+    End Sub
+
+    Private Sub RatesOfAVersionAreLoadedOnDemandOnItsThread()
         Dim root As String = NewTenderFolders()
         Dim t As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "\", .TenderFile = "ContTenders.mde"}
         t.Connect(WhichTensor.TenderFile)
@@ -73,6 +85,10 @@ Public Class DataTests
     ''' <summary>Rates and the DD/DQ markers come back from Encrypt and Decrypt exactly, and never hold a quote.</summary>
     <Fact>
     Public Sub EncryptAndDecryptRoundTripRatesAndMarkers()
+        OnOwnThread(AddressOf EncryptAndDecryptRoundTripRatesAndMarkersOnItsThread)
+    End Sub
+
+    Private Sub EncryptAndDecryptRoundTripRatesAndMarkersOnItsThread()
         Dim t As New Global.TenSoR.TenSoR
         For Each v As Double In New Double() {12.5, 0, -1, -999, -214747.77, -214747.99, 1234567.891}
             Dim s As String = t.Encrypt(v)
@@ -87,6 +103,10 @@ Public Class DataTests
     ''' <summary>Reopening a job moves it to the top of the recent-jobs list without listing it twice.</summary>
     <Fact>
     Public Sub RecentJobsListMovesAReopenedJobToTheTop()
+        OnOwnThread(AddressOf RecentJobsListMovesAReopenedJobToTheTopOnItsThread)
+    End Sub
+
+    Private Sub RecentJobsListMovesAReopenedJobToTheTopOnItsThread()
         Dim aps As New AppSettings(AppSettings.Config.PrivateFile)
         aps.SaveSetting(TenSoRPrefs.MaxFilesToRemember, "3")
         Dim t As New Global.TenSoR.TenSoR

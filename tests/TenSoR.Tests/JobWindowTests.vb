@@ -68,6 +68,10 @@ Public Class JobWindowTests
     ''' <summary>Sites > New Site and New SubSite: the site comes with its markup subsite; a blank name adds nothing.</summary>
     <Fact>
     Public Sub SiteAndSubSiteAreAdded()
+        OnOwnThread(AddressOf SiteAndSubSiteAreAddedOnItsThread)
+    End Sub
+
+    Private Sub SiteAndSubSiteAreAddedOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Using main As frmMain = NewMain()
@@ -92,6 +96,10 @@ Public Class JobWindowTests
     ''' <summary>Sites > Rename: the new name is kept; a name another site has is refused.</summary>
     <Fact>
     Public Sub SiteIsRenamed()
+        OnOwnThread(AddressOf SiteIsRenamedOnItsThread)
+    End Sub
+
+    Private Sub SiteIsRenamedOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Using main As frmMain = NewMain()
@@ -113,6 +121,10 @@ Public Class JobWindowTests
     ''' <summary>Sites > Delete: a subsite goes with its lines after the confirmation.</summary>
     <Fact>
     Public Sub SubSiteIsDeletedWithItsLines()
+        OnOwnThread(AddressOf SubSiteIsDeletedWithItsLinesOnItsThread)
+    End Sub
+
+    Private Sub SubSiteIsDeletedWithItsLinesOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Using main As frmMain = NewMain()

@@ -9,6 +9,10 @@ Public Class MainWindowTests
     ''' <summary>File > New Job: the file is made, listed in the audit, made the current job and opened in a job window.</summary>
     <Fact>
     Public Sub NewJobIsCreatedAndOpened()
+        OnOwnThread(AddressOf NewJobIsCreatedAndOpenedOnItsThread)
+    End Sub
+
+    Private Sub NewJobIsCreatedAndOpenedOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Dim sFile As String = Path.Combine(root, "Jobs", "ROAD0001.mdb")
@@ -27,6 +31,10 @@ Public Class MainWindowTests
     ''' <summary>File > Open Job: the custom open dialog lists the jobs of the Jobs folder; the chosen one opens and heads the recent list.</summary>
     <Fact>
     Public Sub JobIsOpenedThroughTheOpenDialog()
+        OnOwnThread(AddressOf JobIsOpenedThroughTheOpenDialogOnItsThread)
+    End Sub
+
+    Private Sub JobIsOpenedThroughTheOpenDialogOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Dim jobs As String = Path.Combine(root, "Jobs") & "/"
@@ -47,6 +55,10 @@ Public Class MainWindowTests
     ''' <summary>File > a recent job: the job in that slot opens and moves to the top of the list.</summary>
     <Fact>
     Public Sub RecentJobIsOpenedFromTheFileMenu()
+        OnOwnThread(AddressOf RecentJobIsOpenedFromTheFileMenuOnItsThread)
+    End Sub
+
+    Private Sub RecentJobIsOpenedFromTheFileMenuOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Dim jobs As String = Path.Combine(root, "Jobs") & "/"
@@ -68,6 +80,10 @@ Public Class MainWindowTests
     ''' <summary>File > Import Previous Version Job: an older job is listed, copied into a new file at today's version, opened, and marked converted.</summary>
     <Fact>
     Public Sub PreviousVersionJobIsImportedAndConverted()
+        OnOwnThread(AddressOf PreviousVersionJobIsImportedAndConvertedOnItsThread)
+    End Sub
+
+    Private Sub PreviousVersionJobIsImportedAndConvertedOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Dim jobs As String = Path.Combine(root, "Jobs") & "/"
@@ -99,6 +115,10 @@ Public Class MainWindowTests
     ''' <summary>Help > Enter Product Code: a code that is not a valid product code is refused with the dialog's message, and nothing is saved.</summary>
     <Fact>
     Public Sub InvalidProductCodeIsRefused()
+        OnOwnThread(AddressOf InvalidProductCodeIsRefusedOnItsThread)
+    End Sub
+
+    Private Sub InvalidProductCodeIsRefusedOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Using main As frmMain = NewMain()
@@ -119,6 +139,10 @@ Public Class MainWindowTests
     ''' <summary>Help > About shows the product, its version and that the licence has passed; its link goes to the desktop's opener.</summary>
     <Fact>
     Public Sub AboutShowsTheLicenceAndOpensTheWebsite()
+        OnOwnThread(AddressOf AboutShowsTheLicenceAndOpensTheWebsiteOnItsThread)
+    End Sub
+
+    Private Sub AboutShowsTheLicenceAndOpensTheWebsiteOnItsThread()
         Using f As New frmAbout
             f.Show()
             Assert.Equal("TenSoR", f.Label1.Text)
@@ -135,6 +159,10 @@ Public Class MainWindowTests
     ''' <summary>Help > Index opens TenSoR.chm in the help viewer; the version strip shows the version of today.</summary>
     <Fact>
     Public Sub HelpOpensAndTheVersionStripShowsTodaysVersion()
+        OnOwnThread(AddressOf HelpOpensAndTheVersionStripShowsTodaysVersionOnItsThread)
+    End Sub
+
+    Private Sub HelpOpensAndTheVersionStripShowsTodaysVersionOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Using main As frmMain = NewMain()
@@ -153,6 +181,10 @@ Public Class MainWindowTests
     ''' <summary>File > Exit frees this machine's seat in the audit database and keeps the window's size.</summary>
     <Fact>
     Public Sub ExitFreesTheSeat()
+        OnOwnThread(AddressOf ExitFreesTheSeatOnItsThread)
+    End Sub
+
+    Private Sub ExitFreesTheSeatOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Dim seat As String = "MName='" & Environment.MachineName.GetHashCode.ToString & "' AND UName='" & Environment.UserName.GetHashCode.ToString & "'"
@@ -169,6 +201,10 @@ Public Class MainWindowTests
     ''' <summary>Tools > Edit Contractor: a renamed contractor is saved to the tender database and reaches the open jobs.</summary>
     <Fact>
     Public Sub ContractorIsRenamed()
+        OnOwnThread(AddressOf ContractorIsRenamedOnItsThread)
+    End Sub
+
+    Private Sub ContractorIsRenamedOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         frmMain.t.dsTenSoR.Tables("Contractors").Rows.Add(Nothing, "Acme Roads")
@@ -190,6 +226,10 @@ Public Class MainWindowTests
     ''' <summary>Documents: a shortcut added in Edit Documents is saved, listed in the Documents menu, and opened from it.</summary>
     <Fact>
     Public Sub DocumentShortcutIsAddedAndOpened()
+        OnOwnThread(AddressOf DocumentShortcutIsAddedAndOpenedOnItsThread)
+    End Sub
+
+    Private Sub DocumentShortcutIsAddedAndOpenedOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Dim sDoc As String = Path.Combine(root, "Conditions of Contract.pdf")

@@ -16,6 +16,10 @@ Public Class OptionsTests
     ''' <summary>The Tenders and Jobs folders are chosen; the Audit folder beside Tenders is made; all three are kept for the restart.</summary>
     <Fact>
     Public Sub FoldersAreSetAndTheAuditFolderMade()
+        OnOwnThread(AddressOf FoldersAreSetAndTheAuditFolderMadeOnItsThread)
+    End Sub
+
+    Private Sub FoldersAreSetAndTheAuditFolderMadeOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Dim other As String = Path.Combine(root, "Elsewhere")
@@ -43,6 +47,10 @@ Public Class OptionsTests
     ''' <summary>A folder that doesn't exist is refused with the dialog's message, and the setting kept.</summary>
     <Fact>
     Public Sub MissingFolderIsRefused()
+        OnOwnThread(AddressOf MissingFolderIsRefusedOnItsThread)
+    End Sub
+
+    Private Sub MissingFolderIsRefusedOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Using main As frmMain = NewMain(), f As frmOptions = OpenOptions(main)
@@ -60,6 +68,10 @@ Public Class OptionsTests
     ''' <summary>Job history: the number of jobs kept is saved, and Clear Job History empties the list and the File menu.</summary>
     <Fact>
     Public Sub JobHistoryIsSizedAndCleared()
+        OnOwnThread(AddressOf JobHistoryIsSizedAndClearedOnItsThread)
+    End Sub
+
+    Private Sub JobHistoryIsSizedAndClearedOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Dim aps As New AppSettings(AppSettings.Config.PrivateFile)
@@ -80,6 +92,10 @@ Public Class OptionsTests
     ''' <summary>Schedule colours: a colour chosen for a level is saved where the job sheet's columns and the next Options read it.</summary>
     <Fact>
     Public Sub ScheduleColourIsSavedAndReadBack()
+        OnOwnThread(AddressOf ScheduleColourIsSavedAndReadBackOnItsThread)
+    End Sub
+
+    Private Sub ScheduleColourIsSavedAndReadBackOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Using main As frmMain = NewMain()
@@ -102,6 +118,10 @@ Public Class OptionsTests
     ''' <summary>AutoSave, job-sheet display and running totals are saved, and an open job window's auto-save follows.</summary>
     <Fact>
     Public Sub AutoSaveDisplayAndRunningTotalsAreSaved()
+        OnOwnThread(AddressOf AutoSaveDisplayAndRunningTotalsAreSavedOnItsThread)
+    End Sub
+
+    Private Sub AutoSaveDisplayAndRunningTotalsAreSavedOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Using main As frmMain = NewMain()
@@ -131,6 +151,10 @@ Public Class OptionsTests
     ''' <summary>Report fonts: a font chosen for a report level is saved under that level's keys.</summary>
     <Fact>
     Public Sub ReportFontIsSaved()
+        OnOwnThread(AddressOf ReportFontIsSavedOnItsThread)
+    End Sub
+
+    Private Sub ReportFontIsSavedOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Using main As frmMain = NewMain(), f As frmOptions = OpenOptions(main)
@@ -148,6 +172,10 @@ Public Class OptionsTests
     ''' <summary>Printer margins: the margins entered are saved where the report page reads them.</summary>
     <Fact>
     Public Sub PrinterMarginsAreSavedForTheReports()
+        OnOwnThread(AddressOf PrinterMarginsAreSavedForTheReportsOnItsThread)
+    End Sub
+
+    Private Sub PrinterMarginsAreSavedForTheReportsOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Using main As frmMain = NewMain(), f As frmOptions = OpenOptions(main)

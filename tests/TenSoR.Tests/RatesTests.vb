@@ -33,6 +33,10 @@ Public Class RatesTests
     ''' <summary>Rates Changes > Import: a contractor's workbook is read, its version found, the new contractor added and its rates saved.</summary>
     <Fact>
     Public Sub ContractorsRatesAreImportedFromAWorkbook()
+        OnOwnThread(AddressOf ContractorsRatesAreImportedFromAWorkbookOnItsThread)
+    End Sub
+
+    Private Sub ContractorsRatesAreImportedFromAWorkbookOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Dim t As Global.TenSoR.TenSoR = frmMain.t
@@ -68,6 +72,10 @@ Public Class RatesTests
     ''' <summary>A workbook whose sheet is named after the contractor: the name is the sheet's, without Jet's "$".</summary>
     <Fact>
     Public Sub ContractorIsNamedAfterTheSheet()
+        OnOwnThread(AddressOf ContractorIsNamedAfterTheSheetOnItsThread)
+    End Sub
+
+    Private Sub ContractorIsNamedAfterTheSheetOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         frmMain.t.dsTenSoR.Tables("TheBigTable").Rows.Add(2010100.0, "Excavation", "m3", Nothing, "Excavation", "", Nothing, False, "þ5", Now, 0)
@@ -96,6 +104,10 @@ Public Class RatesTests
     ''' <summary>Tools > SoR > Produce Spreadsheet: the chosen version's schedule is written to a new workbook with a blank Rate column.</summary>
     <Fact>
     Public Sub ScheduleSpreadsheetIsProduced()
+        OnOwnThread(AddressOf ScheduleSpreadsheetIsProducedOnItsThread)
+    End Sub
+
+    Private Sub ScheduleSpreadsheetIsProducedOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Dim t As Global.TenSoR.TenSoR = frmMain.t
