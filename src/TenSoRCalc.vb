@@ -106,55 +106,59 @@ Partial Public Class TenSoR
         Return r Is Nothing OrElse CDec(r) = If(iCurrJobVersion < 6, -999D, -214747.99D)
     End Function
 
-    Private Function IsMarkupItem(ByVal dr As DataRow) As Boolean
-        If iCurrJobVersion < 13 Then Return Array.IndexOf(Series31Codes, CDbl(dr("Code"))) >= 0
+    ''' <summary>pVersion is the version whose rules apply: the job's, or 12 for a version 13 job's old figures.</summary>
+    Private Function IsMarkupItem(ByVal dr As DataRow, ByVal pVersion As Integer) As Boolean
+        If pVersion < 13 Then Return Array.IndexOf(Series31Codes, CDbl(dr("Code"))) >= 0
         Dim sMethod As String = Text(dr, "CalcMethod")
         Return (sMethod = "D" OrElse sMethod = "E") AndAlso Not IsDBNull(Field(dr, "MarkUp")) AndAlso CInt(dr("MarkUp")) > 0
     End Function
 
     ''' <summary>A line's own value: rate x quantity, the quantity for a lump sum, 0 for markers and markup items.</summary>
-    Private Function BaseValue(ByVal dr As DataRow, ByVal pContID As Integer) As Decimal
+    Private Function BaseValue(ByVal dr As DataRow, ByVal pContID As Integer, ByVal pVersion As Integer) As Decimal
         Dim r As Object = RateOf(dr, pContID)
-        If IsMarkupItem(dr) Then Return 0D
-        Dim bLump As Boolean = If(iCurrJobVersion < 13, Array.IndexOf(LumpSumCodes, CDbl(dr("Code"))) >= 0, Text(dr, "CalcMethod") = "B")
+        If IsMarkupItem(dr, pVersion) Then Return 0D
+        Dim bLump As Boolean = If(pVersion < 13, Array.IndexOf(LumpSumCodes, CDbl(dr("Code"))) >= 0, Text(dr, "CalcMethod") = "B")
         If bLump Then Return Qty(dr)
         If IsDQ(r) OrElse IsDD(CDec(r)) Then Return 0D
         Return CDec(r) * Qty(dr)
     End Function
 
     ''' <summary>What one markup item adds per unit of the value it marks up.</summary>
-    Private Function MarkupFactor(ByVal m As DataRow, ByVal pContID As Integer) As Decimal
+    Private Function MarkupFactor(ByVal m As DataRow, ByVal pContID As Integer, ByVal pVersion As Integer) As Decimal
         Dim r As Object = RateOf(m, pContID)
         If IsDQ(r) OrElse IsDD(CDec(r)) Then Return 0D
-        If iCurrJobVersion >= 13 AndAlso Text(m, "CalcMethod") = "E" Then Return CDec(r) / 100D
-        If iCurrJobVersion <= 5 AndAlso CDbl(m("Code")) >= 3130000 Then Return CDec(r) / 100D
+        If pVersion >= 13 AndAlso Text(m, "CalcMethod") = "E" Then Return CDec(r) / 100D
+        If pVersion <= 5 AndAlso CDbl(m("Code")) >= 3130000 Then Return CDec(r) / 100D
         Return CDec(r) * Qty(m) / 10000D
+    End Function
+
+    ''' <summary>A column of the line's subsite row; "" when the subsite is missing.</summary>
+    Private Function OfSubSite(ByVal dr As DataRow, ByVal pColumn As String) As String
+        Dim ss() As DataRow = m_ds.Tables("SubSites").Select("SSiteID='" & CStr(dr("SSiteID")).Replace("'", "''") & "'")
+        Return If(ss.Length = 0, String.Empty, CStr(ss(0)(pColumn)))
     End Function
 
     Private Function SiteOf(ByVal dr As DataRow) As String
         Dim o As Object = Field(dr, "SiteID")
-        If Not IsDBNull(o) Then Return CStr(o)
-        Dim ss() As DataRow = m_ds.Tables("SubSites").Select("SSiteID='" & CStr(dr("SSiteID")).Replace("'", "''") & "'")
-        Return If(ss.Length = 0, String.Empty, CStr(ss(0)("SiteID")))
+        Return If(IsDBNull(o), OfSubSite(dr, "SiteID"), CStr(o))
     End Function
 
     Private Function SubSiteName(ByVal dr As DataRow) As String
-        Dim ss() As DataRow = m_ds.Tables("SubSites").Select("SSiteID='" & CStr(dr("SSiteID")).Replace("'", "''") & "'")
-        Return If(ss.Length = 0, String.Empty, CStr(ss(0)("SSiteName")))
+        Return OfSubSite(dr, "SSiteName")
     End Function
 
     ''' <summary>
     ''' The markup items that mark up a line, in order, for the version's rules. A job-level item with
     ''' a range band is left out unless pJobValue (when given) is inside the band.
     ''' </summary>
-    Private Function MarkupsOf(ByVal dr As DataRow, ByVal pJobValue As Object) As List(Of DataRow)
+    Private Function MarkupsOf(ByVal dr As DataRow, ByVal pJobValue As Object, ByVal pVersion As Integer) As List(Of DataRow)
         Dim l As New List(Of DataRow)
-        If IsMarkupItem(dr) AndAlso iCurrJobVersion < 13 Then Return l
+        If IsMarkupItem(dr, pVersion) AndAlso pVersion < 13 Then Return l
         Dim all() As DataRow = m_ds.Tables("JobSheet").Select(String.Empty, "Item", DataViewRowState.CurrentRows)
-        If iCurrJobVersion < 13 Then
+        If pVersion < 13 Then
             If Array.IndexOf(NeverDDDQCodes, CDbl(dr("Code"))) >= 0 OrElse SubSiteName(dr).ToLower = sNameOfMarkupSSite.ToLower Then Return l
             For Each m As DataRow In all
-                If IsPriced(m) AndAlso IsMarkupItem(m) AndAlso SiteOf(m) = SiteOf(dr) Then l.Add(m)
+                If IsPriced(m) AndAlso IsMarkupItem(m, pVersion) AndAlso SiteOf(m) = SiteOf(dr) Then l.Add(m)
             Next
             Return l
         End If
@@ -162,7 +166,7 @@ Partial Public Class TenSoR
             Dim cmc As New CalcMethodCode(sToken)
             Dim bPresent As Boolean = False
             For Each m As DataRow In all
-                If Not IsPriced(m) OrElse m Is dr OrElse Not IsMarkupItem(m) OrElse CInt(m("MarkUp")) <> cmc.Markup Then Continue For
+                If Not IsPriced(m) OrElse m Is dr OrElse Not IsMarkupItem(m, pVersion) OrElse CInt(m("MarkUp")) <> cmc.Markup Then Continue For
                 Dim bInScope As Boolean
                 Select Case Text(m, "ApplyTo")
                     Case "J" : bInScope = True
@@ -185,9 +189,9 @@ Partial Public Class TenSoR
     ''' <summary>One line's value and the markup it puts on each markup item (versions 13 and 14).</summary>
     Public Function CalculateRowAndMarkup(ByVal pRow As DataRow, ByVal pContID As Integer, ByVal pSiteID As String, ByVal pSSiteID As String) As RowWithMarkup
         Dim rwm As New RowWithMarkup
-        rwm.Value = BaseValue(pRow, pContID)
+        rwm.Value = BaseValue(pRow, pContID, iCurrJobVersion)
         rwm.dictRateAndMarkup = New Dictionary(Of Decimal, Decimal)
-        AddMarkups(pRow, rwm.Value, rwm.dictRateAndMarkup, pContID, Nothing)
+        AddMarkups(pRow, rwm.Value, rwm.dictRateAndMarkup, pContID, Nothing, iCurrJobVersion)
         Return rwm
     End Function
 
@@ -199,15 +203,15 @@ Partial Public Class TenSoR
         pResult.RateCode = pRow("Code")
         pResult.SubSiteID = CStr(pRow("SSiteID"))
         pResult.SiteID = SiteOf(pRow)
-        pResult.Value = If(pBase <> 0D, pBase, BaseValue(pRow, pContID))
+        pResult.Value = If(pBase <> 0D, pBase, BaseValue(pRow, pContID, iCurrJobVersion))
         If pResult.dictRateAndMarkup Is Nothing Then pResult.dictRateAndMarkup = New Dictionary(Of Decimal, Decimal)
-        AddMarkups(pRow, pResult.Value, pResult.dictRateAndMarkup, pContID, Nothing)
+        AddMarkups(pRow, pResult.Value, pResult.dictRateAndMarkup, pContID, Nothing, iCurrJobVersion)
     End Sub
 
-    Private Sub AddMarkups(ByVal pRow As DataRow, ByVal pValue As Decimal, ByVal pDict As Dictionary(Of Decimal, Decimal), ByVal pContID As Integer, ByVal pJobValue As Object)
-        For Each m As DataRow In MarkupsOf(pRow, pJobValue)
+    Private Sub AddMarkups(ByVal pRow As DataRow, ByVal pValue As Decimal, ByVal pDict As Dictionary(Of Decimal, Decimal), ByVal pContID As Integer, ByVal pJobValue As Object, ByVal pVersion As Integer)
+        For Each m As DataRow In MarkupsOf(pRow, pJobValue, pVersion)
             Dim k As Decimal = CDec(m("Code"))
-            pDict(k) = If(pDict.ContainsKey(k), pDict(k), 0D) + pValue * MarkupFactor(m, pContID)
+            pDict(k) = If(pDict.ContainsKey(k), pDict(k), 0D) + pValue * MarkupFactor(m, pContID, pVersion)
         Next
     End Sub
 
@@ -271,26 +275,18 @@ Partial Public Class TenSoR
                 jc.IsDQ = IsDQ(r)
                 jc.IsDD = Not jc.IsDQ AndAlso IsDD(CDec(r))
             End If
-            jc.Value = BaseValue(dr, pContID)
+            jc.Value = BaseValue(dr, pContID, iCurrJobVersion)
             Dim dict As New Dictionary(Of Decimal, Decimal)
-            AddMarkups(dr, jc.Value, dict, pContID, pJobValue)
-            For Each v As Decimal In dict.Values
-                jc.Markup += v
-            Next
+            AddMarkups(dr, jc.Value, dict, pContID, pJobValue, iCurrJobVersion)
+            jc.Markup = dict.Values.Sum()
             jc.Value2 = jc.Value
             jc.Markup2 = jc.Markup
             If iCurrJobVersion = 13 Then
                 ' The old figures of a version 13 job are its Series 31 markups.
-                Dim iVers As Integer = iCurrJobVersion
-                iCurrJobVersion = 12
                 Dim dictOld As New Dictionary(Of Decimal, Decimal)
-                jc.Value = BaseValue(dr, pContID)
-                AddMarkups(dr, jc.Value, dictOld, pContID, Nothing)
-                iCurrJobVersion = iVers
-                jc.Markup = 0D
-                For Each v As Decimal In dictOld.Values
-                    jc.Markup += v
-                Next
+                jc.Value = BaseValue(dr, pContID, 12)
+                AddMarkups(dr, jc.Value, dictOld, pContID, Nothing, 12)
+                jc.Markup = dictOld.Values.Sum()
             End If
             jc.Value += jc.Markup
             jc.Value2 += jc.Markup2
@@ -319,7 +315,7 @@ Partial Public Class TenSoR
                 GetRateWithMarkup(dr, 0D, rwm, iCont)
                 c.IndividualRates.Add(rwm)
                 c.JobValueExcRanges += rwm.Value
-                For Each m As DataRow In MarkupsOf(dr, Nothing)
+                For Each m As DataRow In MarkupsOf(dr, Nothing, iCurrJobVersion)
                     If Text(m, "ApplyTo") <> "J" OrElse GetRanges(CDbl(m("Code"))).NotApplicable Then
                         c.JobValueExcRanges += rwm.dictRateAndMarkup(CDec(m("Code")))
                     End If
