@@ -169,20 +169,17 @@ Namespace Global.System.Data.OleDb
     Public NotInheritable Class OleDbParameter
         Inherits DbParameter
 
-        Private m_Name As String = String.Empty
-        Private m_Value As Object
-        Private m_Source As String = String.Empty
-
         Public Sub New()
         End Sub
 
         Public Sub New(ByVal pName As String, ByVal pValue As Object)
-            m_Name = pName
-            m_Value = pValue
+            ParameterName = pName
+            Value = pValue
         End Sub
 
         Public Sub New(ByVal pName As String, ByVal pType As OleDbType)
-            m_Name = pName
+            ParameterName = pName
+            OleDbType = pType
         End Sub
 
         Public Overrides Property DbType() As DbType
@@ -192,33 +189,9 @@ Namespace Global.System.Data.OleDb
         Public Overrides Property SourceColumnNullMapping() As Boolean
         Public Overrides Property SourceVersion() As DataRowVersion = DataRowVersion.Current
         Public Property OleDbType() As OleDbType
-
-        Public Overrides Property ParameterName() As String
-            Get
-                Return m_Name
-            End Get
-            Set(ByVal value As String)
-                m_Name = value
-            End Set
-        End Property
-
-        Public Overrides Property SourceColumn() As String
-            Get
-                Return m_Source
-            End Get
-            Set(ByVal value As String)
-                m_Source = value
-            End Set
-        End Property
-
+        Public Overrides Property ParameterName() As String = String.Empty
+        Public Overrides Property SourceColumn() As String = String.Empty
         Public Overrides Property Value() As Object
-            Get
-                Return m_Value
-            End Get
-            Set(ByVal value As Object)
-                m_Value = value
-            End Set
-        End Property
 
         Public Overrides Sub ResetDbType()
         End Sub
