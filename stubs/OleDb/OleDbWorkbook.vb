@@ -29,21 +29,26 @@ Namespace Global.System.Data.OleDb
                 Dim bNumber As Boolean = c.DataType IsNot GetType(String) AndAlso c.DataType IsNot GetType(Object) AndAlso c.DataType IsNot GetType(DateTime)
                 defs.Add("[" & c.ColumnName & "] " & If(bNumber, "DOUBLE", "TEXT"))
             Next
-            Using cmd As New SqliteCommand("CREATE TABLE [" & pSheet & "$] (" & String.Join(", ", defs.ToArray) & ")", conn)
+            AddTable(conn, "[" & pSheet & "$]", defs, dt.Rows.Cast(Of DataRow).Select(Function(dr) dr.ItemArray))
+            Dim wb As New OleDbWorkbook(pFile, True)
+            wb.Dirty = True
+            wb.Save(conn)
+            conn.Close()
+        End Sub
+
+        ''' <summary>Creates a table of the given column definitions and inserts the rows, one value a column.</summary>
+        Private Shared Sub AddTable(ByVal conn As SqliteConnection, ByVal pTable As String, ByVal pDefs As List(Of String), ByVal pRows As IEnumerable(Of Object()))
+            Using cmd As New SqliteCommand("CREATE TABLE " & pTable & " (" & String.Join(", ", pDefs.ToArray) & ")", conn)
                 cmd.ExecuteNonQuery()
             End Using
-            For Each dr As DataRow In dt.Rows
-                Using cmd As New SqliteCommand("INSERT INTO [" & pSheet & "$] VALUES (" & String.Join(", ", Linq.Enumerable.Repeat("?", dt.Columns.Count).ToArray) & ")", conn)
-                    For Each v As Object In dr.ItemArray
+            For Each vals As Object() In pRows
+                Using cmd As New SqliteCommand("INSERT INTO " & pTable & " VALUES (" & String.Join(", ", Linq.Enumerable.Repeat("?", pDefs.Count).ToArray) & ")", conn)
+                    For Each v As Object In vals
                         cmd.Parameters.Add(New SqliteParameter With {.Value = v})
                     Next
                     cmd.ExecuteNonQuery()
                 End Using
             Next
-            Dim wb As New OleDbWorkbook(pFile, True)
-            wb.Dirty = True
-            wb.Save(conn)
-            conn.Close()
         End Sub
 
         Private Shared Function CellValue(ByVal c As ICell) As Object
@@ -98,18 +103,7 @@ Namespace Global.System.Data.OleDb
                     If Not bNumber Then rows.ForEach(Sub(v) If TypeOf v(jj) Is Double OrElse TypeOf v(jj) Is Boolean Then v(jj) = Convert.ToString(v(jj), CultureInfo.InvariantCulture))
                 Next
                 If defs.Count = 0 Then Continue For
-                Dim sTable As String = "[" & sh.SheetName & "$]"
-                Using cmd As New SqliteCommand("CREATE TABLE " & sTable & " (" & String.Join(", ", defs.ToArray) & ")", conn)
-                    cmd.ExecuteNonQuery()
-                End Using
-                For Each vals As Object() In rows
-                    Using cmd As New SqliteCommand("INSERT INTO " & sTable & " VALUES (" & String.Join(", ", Linq.Enumerable.Repeat("?", names.Count).ToArray) & ")", conn)
-                        For Each v As Object In vals
-                            cmd.Parameters.Add(New SqliteParameter With {.Value = v})
-                        Next
-                        cmd.ExecuteNonQuery()
-                    End Using
-                Next
+                AddTable(conn, "[" & sh.SheetName & "$]", defs, rows)
             Next
             Return conn
         End Function
