@@ -321,12 +321,7 @@ Partial Public Class TenSoR
         Try
             conn.Open()
             For Each dt As DataTable In m_ds.Tables
-                If CStr(dt.ExtendedProperties("Owner")) <> m_Owner Then Continue For
-                Dim dtNew As New DataTable(dt.TableName)
-                Dim da As New OleDbDataAdapter(CStr(dt.ExtendedProperties("SQLs")), conn)
-                da.MissingSchemaAction = MissingSchemaAction.AddWithKey
-                da.Fill(dtNew)
-                dt.Merge(dtNew, True)
+                If CStr(dt.ExtendedProperties("Owner")) = m_Owner Then LoadTable(conn, dt.TableName, String.Empty, Nothing)
             Next
         Finally
             conn.Close()
