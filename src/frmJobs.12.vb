@@ -297,7 +297,8 @@ Partial Public Class frmJobs
 
             myTBR = New TenSoRTenderByRateReport
             With ProgressBar1
-                myTBR.IsNoValues = (sender Is mnusRptTenderByRateNoValues)
+                ' Items are told apart by their text: on Mono a click on the menu bar passes a merged copy.
+                myTBR.IsNoValues = (CType(sender, MenuItem).Text = mnusRptTenderByRateNoValues.Text)
                 ' The range is 18 more than the number of JobSheet rows, so 40 rows give a maximum
                 ' of 58.
                 .Maximum = 13 + (myTenSorJobs.dsTenSoR.Tables("JobSheet").Rows.Count) + 5
@@ -358,7 +359,7 @@ Partial Public Class frmJobs
 
                 ' Only the full report asks for confirmation. The no-values report always runs for
                 ' the preselected contractor.
-                If sender Is mnusRptTenderByRate Then
+                If CType(sender, MenuItem).Text = mnusRptTenderByRate.Text Then
                     res = MessageBox.Show("The Contractor that is to be used for this report is " & myTBR.ContName.Text & ". Do you want the report to be for this Contractor?", "TenSoR - Report Question.", MessageBoxButtons.YesNoCancel)
                 Else
                     res = DialogResult.Yes

@@ -729,6 +729,9 @@ Public Class frmMain
         ' The Shared FrmMain must be set before any call to RemovePrevFileLinks, which reaches the
         ' menu through it.
         FrmMain = Me
+        For Each c As Control In Controls
+            If TypeOf c Is MdiClient AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then AddHandler c.ControlAdded, AddressOf MdiClient_ControlAdded
+        Next
         mnumFile.Enabled = False
         mnumWindow.Enabled = False
         mnumHelp.Enabled = False
@@ -1834,6 +1837,38 @@ Public Class frmMain
 
     Private Sub frmMain_MdiChildActivate(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.MdiChildActivate
         EnableDisableToolbarButtons()
+    End Sub
+
+    ' Mono raises MdiChildActivate only for a child shown or activated from code, not for one that
+    ' the Window list or a click brings forward; there the child's own Activated does the same.
+    Private Sub MdiClient_ControlAdded(ByVal sender As Object, ByVal e As ControlEventArgs)
+        AddHandler CType(e.Control, Form).Activated, AddressOf frmMain_MdiChildActivate
+    End Sub
+
+    ' Mono merges a child's menu into this one once, at its first activation, and keeps that copy,
+    ' so items the child enables later stay greyed. Dropping the copy before the menu bar is used
+    ' (a click on it, a shortcut or F10) and repainting the bar lets Mono merge the menus as they
+    ' are now.
+    Private Sub ForgetMergedMenu()
+        If ActiveMdiChild Is Nothing OrElse Type.GetType("Mono.Runtime") Is Nothing Then Exit Sub
+        Dim wm As Object = GetType(Form).GetField("window_manager", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(ActiveMdiChild)
+        For Each sCopy As String In New String() {"merged_menu", "maximized_menu"}
+            wm.GetType.GetField(sCopy, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(wm, Nothing)
+        Next
+        ' A maximised child's copy also carries its window buttons.
+        If ActiveMdiChild.WindowState = FormWindowState.Maximized Then wm.GetType.GetMethod("UpdateWindowDecorations").Invoke(wm, New Object() {FormWindowState.Maximized})
+        Dim ncPaint As Message = Message.Create(Handle, &H85, IntPtr.Zero, IntPtr.Zero) ' WM_NCPAINT
+        MyBase.WndProc(ncPaint)
+    End Sub
+
+    Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+        If (keyData And (Keys.Control Or Keys.Alt)) <> 0 OrElse (keyData And Keys.KeyCode) >= Keys.F1 AndAlso (keyData And Keys.KeyCode) <= Keys.F24 Then ForgetMergedMenu()
+        Return MyBase.ProcessCmdKey(msg, keyData)
+    End Function
+
+    Protected Overrides Sub WndProc(ByRef m As Message)
+        If m.Msg = &HA1 Then ForgetMergedMenu() ' WM_NCLBUTTONDOWN
+        MyBase.WndProc(m)
     End Sub
 
     ''' <summary>

@@ -140,4 +140,24 @@ Public Class JobWindowTests
         End Using
     End Sub
 
+    ''' <summary>Ctrl+S in the main window saves the job after a change, though the job's Save was still greyed when Mono first merged the menus.</summary>
+    <Fact>
+    Public Sub CtrlSSavesTheChangedJob()
+        OnOwnThread(AddressOf CtrlSSavesTheChangedJobOnItsThread)
+    End Sub
+
+    Private Sub CtrlSSavesTheChangedJobOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = ShownMainWithJob(root, "KEYS0001.mdb")
+            Dim f As frmJobs = Assert.IsType(Of frmJobs)(main.ActiveMdiChild)
+            CalcTests.Invoke(f, "CreateSite", "Mill Lane")
+            Dim args() As Object = {Message.Create(main.Handle, &H100, New IntPtr(Keys.S), IntPtr.Zero), Keys.Control Or Keys.S}
+            Assert.True(CBool(GetType(frmMain).GetMethod("ProcessCmdKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(main, args)))
+        End Using
+        Dim job As New Global.TenSoR.TenSoR With {.DataPath = Path.Combine(root, "Jobs") & "/", .JobFile = "KEYS0001.mdb"}
+        job.Connect(WhichTensor.JobFile)
+        Assert.Single(job.dsTenSoR.Tables("Sites").Select("SiteName='Mill Lane'"))
+    End Sub
+
 End Class

@@ -252,4 +252,80 @@ Public Class MainWindowTests
         Assert.Equal(sDoc, tender.dsTenSoR.Tables("Documents").Rows.Find("Conditions")("DocPath"))
     End Sub
 
+    ''' <summary>Start-up with "Start with last opened job": the last job opens in its window, maximised when so set; the toolbar then saves and sorts it.</summary>
+    <Fact>
+    Public Sub LastJobIsReopenedAndTheToolbarSavesAndSortsIt()
+        OnOwnThread(AddressOf LastJobIsReopenedAndTheToolbarSavesAndSortsItOnItsThread)
+    End Sub
+
+    Private Sub LastJobIsReopenedAndTheToolbarSavesAndSortsItOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Call New AppSettings(AppSettings.Config.PrivateFile).SaveSetting(TenSoRPrefs.LoadJobsMaxd, "True")
+        Using main As frmMain = ShownMainWithJob(root, "LAST0001.mdb")
+            Dim f As frmJobs = Assert.IsType(Of frmJobs)(main.ActiveMdiChild)
+            Assert.Equal("LAST0001.mdb", f.myTenSorJobs.JobFile)
+            Assert.Equal(FormWindowState.Maximized, f.WindowState)
+            Assert.True(main.tsbbSave.Enabled AndAlso main.tsbbSortRate.Enabled)
+            CalcTests.Invoke(f, "CreateSite", "Station Road")
+            Click(main, "ToolBar_ButtonClick", main.tsbbSave)
+            Assert.False(f.mnusSaveJob.Enabled)
+            Click(main, "ToolBar_ButtonClick", main.tsbbSortRate)
+            Assert.Equal("Code", f.dv.Sort)
+            Click(main, "ToolBar_ButtonClick", main.tsbbSortRate)
+            Assert.Equal("Code DESC", f.dv.Sort)
+            Click(main, "ToolBar_ButtonClick", main.tsbbSortSiteRate)
+            Assert.Equal("SSiteID DESC, Code", f.dv.Sort)
+            Click(main, "ToolBar_ButtonClick", main.tsbbSortSiteRate)
+            Assert.Equal("SSiteID DESC, Code DESC", f.dv.Sort)
+        End Using
+        Dim job As New Global.TenSoR.TenSoR With {.DataPath = Path.Combine(root, "Jobs") & "/", .JobFile = "LAST0001.mdb"}
+        job.Connect(WhichTensor.JobFile)
+        Assert.Single(job.dsTenSoR.Tables("Sites").Select("SiteName='Station Road'"))
+    End Sub
+
+    ''' <summary>Started with /tenderpath: (and /sor), the program keeps the tender folder, makes the Audit folder beside it and the audit database in it.</summary>
+    <Fact>
+    Public Sub TenderPathSwitchSetsTheFolders()
+        Dim root As String = NewTenderFolders()
+        Directory.Delete(Path.Combine(root, "Audit"))
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TenSoR.exe") & """ /sor ""/tenderpath:" & Path.Combine(root, "Tenders") & """") With {.UseShellExecute = False}
+        psi.EnvironmentVariables("XDG_CONFIG_HOME") = Path.Combine(root, "config")
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        Dim audit As String = Path.Combine(root, "Audit", "TenSoRAudit.mdb")
+        Using p As Process = Process.Start(psi)
+            Dim limit As Date = Now.AddSeconds(60)
+            Do Until File.Exists(audit) AndAlso New FileInfo(audit).Length > 0 OrElse Now > limit
+                Threading.Thread.Sleep(200)
+            Loop
+            Threading.Thread.Sleep(1000)
+            p.Kill()
+        End Using
+        Assert.True(File.Exists(audit))
+        Assert.Contains("value=""" & Path.Combine(root, "Tenders") & "\""", File.ReadAllText(Path.Combine(root, "config", "TenSoR", "TenSoR.config")))
+    End Sub
+
+    ''' <summary>Window lists the open windows; choosing one brings it forward with its toolbar and version strip.</summary>
+    <Fact>
+    Public Sub WindowMenuSwitchesBetweenWindows()
+        OnOwnThread(AddressOf WindowMenuSwitchesBetweenWindowsOnItsThread)
+    End Sub
+
+    Private Sub WindowMenuSwitchesBetweenWindowsOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = ShownMainWithJob(root, "WIND0001.mdb")
+            Dim f As frmJobs = CType(main.ActiveMdiChild, frmJobs)
+            Click(main, "mnusSoR_Click")
+            Assert.IsType(Of frmSoR)(main.ActiveMdiChild)
+            Assert.False(main.tsbbSortRate.Enabled)
+            ' Mono lists the windows when it draws the menu.
+            GetType(MenuItem).GetMethod("PopulateWindowMenu", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(main.mnumWindow, Nothing)
+            main.mnumWindow.MenuItems.Cast(Of MenuItem).Single(Function(m) m.Text.EndsWith(f.Text)).PerformClick()
+            Assert.Same(f, main.ActiveMdiChild)
+            Assert.True(main.tsbbSortRate.Enabled)
+            Assert.Equal("Current Rates Version is : 2006/2007; This Job version is : 2006/2007", main.tslblVersionInfo.Text)
+        End Using
+    End Sub
+
 End Class
