@@ -286,6 +286,26 @@ Public Class TensPrintDoc
     End Sub
 
     ''' <summary>
+    ''' Mono's printer graphics places text in points rather than in hundredths of an inch, so text
+    ''' lands out of place or off the page. There each printed page is drawn as the preview draws
+    ''' it, on a picture of the page, and the picture is printed.
+    ''' </summary>
+    Protected Overrides Sub OnPrintPage(ByVal e As PrintPageEventArgs)
+        If Type.GetType("Mono.Runtime") Is Nothing OrElse PrintController Is Nothing OrElse PrintController.IsPreview Then
+            MyBase.OnPrintPage(e)
+            Return
+        End If
+        Using page As New Bitmap(e.PageBounds.Width, e.PageBounds.Height), g As Graphics = Graphics.FromImage(page)
+            g.Clear(Color.White)
+            Dim onPage As New PrintPageEventArgs(g, e.MarginBounds, e.PageBounds, e.PageSettings)
+            MyBase.OnPrintPage(onPage)
+            e.HasMorePages = onPage.HasMorePages
+            e.Cancel = onPage.Cancel
+            e.Graphics.DrawImage(page, e.PageBounds)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The first print goes ahead without a dialog. After that, OK or Yes applies the chosen
     ''' printer and raises BeginPrint, and Cancel, Abort or No cancels the print.
     ''' </summary>

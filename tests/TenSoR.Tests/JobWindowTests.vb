@@ -160,4 +160,53 @@ Public Class JobWindowTests
         Assert.Single(job.dsTenSoR.Tables("Sites").Select("SiteName='Mill Lane'"))
     End Sub
 
+    ''' <summary>Reports > Tender By Rate, answering No and choosing Bravo: the report is priced at Bravo's rates, previewed, and printed to the PDF printer.</summary>
+    <Fact>
+    Public Sub TenderByRateReportIsPrintedForTheChosenContractor()
+        OnOwnThread(AddressOf TenderByRateReportIsPrintedForTheChosenContractorOnItsThread)
+    End Sub
+
+    Private Sub TenderByRateReportIsPrintedForTheChosenContractorOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim pdfs As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "PDF")
+        Dim before As Date = Now
+        Dim report As TenSoRTenderByRateReport = Nothing
+        Using main As frmMain = ShownMainWithJob(root, Nothing)
+            Dim f As New frmJobs
+            PricedJob(root, main, f)
+            Dim answers As New ModalAnswers(ModalAnswers.Press("No"), Sub(d)
+                                                                         CType(d, frmChooseContr).cboContr.SelectedIndex = CType(d, frmChooseContr).cboContr.FindStringExact("Bravo")
+                                                                         Click(d, "cboContr_SelectionChangeCommitted")
+                                                                         ModalAnswers.Press("OK")(d)
+                                                                     End Sub, Sub(d)
+                                                                                  report = CType(CType(d, PrintPreviewDialog).Document, TenSoRTenderByRateReport)
+                                                                                  report.Print()
+                                                                                  d.Close()
+                                                                              End Sub)
+            Using answers
+                f.mnusRptTenderByRate_Click(f.mnusRptTenderByRate, EventArgs.Empty)
+            End Using
+            Assert.StartsWith("The Contractor that is to be used for this report is Alpha.", answers.Seen(0))
+        End Using
+        Assert.Equal("Bravo", report.ContName.Text)
+        Dim line As DataRow = report.DataTable.Select("Code=2010100")(0)
+        Assert.Equal({10.0, 8.0, 80.0}, {CDbl(line("Quantity")), CDbl(line("Rate")), CDbl(line("Value"))})
+        Dim limit As Date = Now.AddSeconds(30)
+        Do Until Directory.Exists(pdfs) AndAlso Directory.GetFiles(pdfs, "*.pdf").Any(Function(p) File.GetLastWriteTime(p) > before) OrElse Now > limit
+            Threading.Thread.Sleep(200)
+        Loop
+        Dim pdf As String = Directory.GetFiles(pdfs, "*.pdf").Single(Function(p) File.GetLastWriteTime(p) > before)
+        Do Until File.ReadAllText(pdf).TrimEnd.EndsWith("%%EOF") OrElse Now > limit
+            Threading.Thread.Sleep(200)
+        Loop
+        ' The first page as a grey picture (PGM): the page number prints at the right of the footer.
+        Dim pgm As String = Path.Combine(root, "page")
+        Process.Start("pdftoppm", "-r 20 -gray -f 1 -l 1 -singlefile """ & pdf & """ """ & pgm & """").WaitForExit()
+        Dim bytes() As Byte = File.ReadAllBytes(pgm & ".pgm")
+        Dim head() As String = Text.Encoding.ASCII.GetString(bytes, 0, 20).Split({ControlChars.Lf, " "c}, 5)
+        Dim w As Integer = CInt(head(1)), h As Integer = CInt(head(2)), start As Integer = bytes.Length - w * h
+        Assert.True(Enumerable.Range(h * 94 \ 100, h * 3 \ 100).Any(Function(y) Enumerable.Range(w * 85 \ 100, w * 10 \ 100).Any(Function(x) bytes(start + y * w + x) < 128)))
+    End Sub
+
 End Class

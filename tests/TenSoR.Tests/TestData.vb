@@ -40,14 +40,15 @@ Friend Module TestData
         Return main
     End Function
 
-    ''' <summary>A main window shown as the start command shows it (its load, then the licence message), with the job in pJob opened as start-up reopens the last job.</summary>
+    ''' <summary>A main window shown as the start command shows it (its load, then the licence message), with the job in pJob, if any, opened as start-up reopens the last job.</summary>
     Friend Function ShownMainWithJob(ByVal root As String, ByVal pJob As String) As Global.TenSoR.frmMain
-        Assert.True(Global.TenSoR.frmMain.t.CreateAccessDatabase(Path.Combine(root, "Jobs") & "/", pJob))
-        Call New Global.TenSoR.AppSettings(Global.TenSoR.AppSettings.Config.PrivateFile).SaveSetting(Global.TenSoR.TenSoRPrefs.LastFileName, pJob)
         Dim main As New Global.TenSoR.frmMain
         Using New ModalAnswers(ModalAnswers.Press("OK"))
             main.Show()
         End Using
+        If pJob Is Nothing Then Return main
+        Assert.True(Global.TenSoR.frmMain.t.CreateAccessDatabase(Path.Combine(root, "Jobs") & "/", pJob))
+        Call New Global.TenSoR.AppSettings(Global.TenSoR.AppSettings.Config.PrivateFile).SaveSetting(Global.TenSoR.TenSoRPrefs.LastFileName, pJob)
         main.GetType.GetMethod("OpenJob", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(main, Nothing)
         Return main
     End Function
