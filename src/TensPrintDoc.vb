@@ -334,4 +334,19 @@ Friend Module PrintUnits
     Friend Function IsMetric() As Boolean
         Return Globalization.RegionInfo.CurrentRegion.IsMetric
     End Function
+
+    ''' <summary>
+    ''' Mono's preview window has a Print button that does nothing, and it leaves the document on
+    ''' its preview controller; there the button prints the document to the printer.
+    ''' </summary>
+    Friend Sub PrintFromPreview(ByVal pPreview As PrintPreviewDialog)
+        If Type.GetType("Mono.Runtime") Is Nothing Then Exit Sub
+        For Each c As Control In pPreview.Controls
+            If TypeOf c Is ToolBar Then AddHandler CType(c, ToolBar).ButtonClick, Sub(sender As Object, e As ToolBarButtonClickEventArgs)
+                                                                                     If Not Equals(e.Button.Tag, 0) Then Exit Sub
+                                                                                     pPreview.Document.PrintController = New StandardPrintController
+                                                                                     pPreview.Document.Print()
+                                                                                 End Sub
+        Next
+    End Sub
 End Module

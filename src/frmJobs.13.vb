@@ -416,6 +416,7 @@ Partial Public Class frmJobs
         Try
 
             prvMy.Document = report
+            PrintFromPreview(prvMy)
             prvMy.WindowState = FormWindowState.Maximized
 
             prvMy.ShowDialog()

@@ -158,6 +158,7 @@ Partial Public Class frmJobs
             ' get their own message. Finally closes the dialog on every path.
             Try
                 PrintPreview.Document = MyTBRpt
+                PrintFromPreview(PrintPreview)
                 PrintPreview.WindowState = FormWindowState.Maximized
                 PrintPreview.ShowDialog()
             Catch PrinterException As System.Drawing.Printing.InvalidPrinterException

@@ -643,6 +643,7 @@ Public Class frmValuations
         Dim dlgPre As New PrintPreviewDialog
         Try
             dlgPre.Document = rptRS
+            PrintFromPreview(dlgPre)
             dlgPre.WindowState = FormWindowState.Maximized
             dlgPre.ShowDialog()
         Catch pex As System.Drawing.Printing.InvalidPrinterException

@@ -160,6 +160,38 @@ Public Class JobWindowTests
         Assert.Single(job.dsTenSoR.Tables("Sites").Select("SiteName='Mill Lane'"))
     End Sub
 
+    ''' <summary>Whether the first page of the PDF printed since pSince has ink in the given part of the page (in hundredths of its width and height).</summary>
+    Private Shared Function InkOnFirstPage(ByVal pSince As Date, ByVal pLeft As Integer, ByVal pTop As Integer, ByVal pWidth As Integer, ByVal pHeight As Integer) As Boolean
+        Dim pdfs As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "PDF")
+        Dim limit As Date = Now.AddSeconds(30)
+        Do Until Directory.Exists(pdfs) AndAlso Directory.GetFiles(pdfs, "*.pdf").Any(Function(p) File.GetLastWriteTime(p) > pSince AndAlso File.ReadAllText(p).TrimEnd.EndsWith("%%EOF")) OrElse Now > limit
+            Threading.Thread.Sleep(200)
+        Loop
+        Dim pdf As String = Directory.GetFiles(pdfs, "*.pdf").Single(Function(p) File.GetLastWriteTime(p) > pSince)
+        ' The page as a grey picture (PGM).
+        Dim pgm As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N"))
+        Process.Start("pdftoppm", "-r 20 -gray -f 1 -l 1 -singlefile """ & pdf & """ """ & pgm & """").WaitForExit()
+        Dim bytes() As Byte = File.ReadAllBytes(pgm & ".pgm")
+        Dim head() As String = Text.Encoding.ASCII.GetString(bytes, 0, 20).Split({ControlChars.Lf, " "c}, 5)
+        Dim w As Integer = CInt(head(1)), h As Integer = CInt(head(2)), start As Integer = bytes.Length - w * h
+        Return Enumerable.Range(h * pTop \ 100, h * pHeight \ 100).Any(Function(y) Enumerable.Range(w * pLeft \ 100, w * pWidth \ 100).Any(Function(x) bytes(start + y * w + x) < 200))
+    End Function
+
+    ''' <summary>Once the preview has drawn the report (handed to pSeen), presses the preview's Print button and closes the preview.</summary>
+    Private Shared Function PrintAndClose(ByVal pSeen As Action(Of TensPrintDoc)) As Action(Of Form)
+        Return Sub(d)
+                   Dim doc As TensPrintDoc = CType(CType(d, PrintPreviewDialog).Document, TensPrintDoc)
+                   pSeen(doc)
+                   Do Until doc.BeenHereOnce
+                       Application.DoEvents()
+                   Loop
+                   Dim bar As ToolBar = d.Controls.OfType(Of ToolBar).First()
+                   Dim print As ToolBarButton = bar.Buttons.Cast(Of ToolBarButton).First(Function(b) Equals(b.Tag, 0))
+                   GetType(ToolBar).GetMethod("OnButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(bar, {New ToolBarButtonClickEventArgs(print)})
+                   d.Close()
+               End Sub
+    End Function
+
     ''' <summary>Reports > Tender By Rate, answering No and choosing Bravo: the report is priced at Bravo's rates, previewed, and printed to the PDF printer.</summary>
     <Fact>
     Public Sub TenderByRateReportIsPrintedForTheChosenContractor()
@@ -169,7 +201,6 @@ Public Class JobWindowTests
     Private Sub TenderByRateReportIsPrintedForTheChosenContractorOnItsThread()
         Dim root As String = NewTenderFolders()
         StartUp(root)
-        Dim pdfs As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "PDF")
         Dim before As Date = Now
         Dim report As TenSoRTenderByRateReport = Nothing
         Using main As frmMain = ShownMainWithJob(root, Nothing)
@@ -179,11 +210,7 @@ Public Class JobWindowTests
                                                                          CType(d, frmChooseContr).cboContr.SelectedIndex = CType(d, frmChooseContr).cboContr.FindStringExact("Bravo")
                                                                          Click(d, "cboContr_SelectionChangeCommitted")
                                                                          ModalAnswers.Press("OK")(d)
-                                                                     End Sub, Sub(d)
-                                                                                  report = CType(CType(d, PrintPreviewDialog).Document, TenSoRTenderByRateReport)
-                                                                                  report.Print()
-                                                                                  d.Close()
-                                                                              End Sub)
+                                                                     End Sub, PrintAndClose(Sub(doc) report = CType(doc, TenSoRTenderByRateReport)), ModalAnswers.Press("OK"))
             Using answers
                 f.mnusRptTenderByRate_Click(f.mnusRptTenderByRate, EventArgs.Empty)
             End Using
@@ -192,21 +219,33 @@ Public Class JobWindowTests
         Assert.Equal("Bravo", report.ContName.Text)
         Dim line As DataRow = report.DataTable.Select("Code=2010100")(0)
         Assert.Equal({10.0, 8.0, 80.0}, {CDbl(line("Quantity")), CDbl(line("Rate")), CDbl(line("Value"))})
-        Dim limit As Date = Now.AddSeconds(30)
-        Do Until Directory.Exists(pdfs) AndAlso Directory.GetFiles(pdfs, "*.pdf").Any(Function(p) File.GetLastWriteTime(p) > before) OrElse Now > limit
-            Threading.Thread.Sleep(200)
-        Loop
-        Dim pdf As String = Directory.GetFiles(pdfs, "*.pdf").Single(Function(p) File.GetLastWriteTime(p) > before)
-        Do Until File.ReadAllText(pdf).TrimEnd.EndsWith("%%EOF") OrElse Now > limit
-            Threading.Thread.Sleep(200)
-        Loop
-        ' The first page as a grey picture (PGM): the page number prints at the right of the footer.
-        Dim pgm As String = Path.Combine(root, "page")
-        Process.Start("pdftoppm", "-r 20 -gray -f 1 -l 1 -singlefile """ & pdf & """ """ & pgm & """").WaitForExit()
-        Dim bytes() As Byte = File.ReadAllBytes(pgm & ".pgm")
-        Dim head() As String = Text.Encoding.ASCII.GetString(bytes, 0, 20).Split({ControlChars.Lf, " "c}, 5)
-        Dim w As Integer = CInt(head(1)), h As Integer = CInt(head(2)), start As Integer = bytes.Length - w * h
-        Assert.True(Enumerable.Range(h * 94 \ 100, h * 3 \ 100).Any(Function(y) Enumerable.Range(w * 85 \ 100, w * 10 \ 100).Any(Function(x) bytes(start + y * w + x) < 128)))
+        ' The page number prints at the right of the footer.
+        Assert.True(InkOnFirstPage(before, 85, 94, 10, 3))
+    End Sub
+
+    ''' <summary>Reports > Ranked Summary: the contractors in rank order with their prices and missing rates, previewed and printed to the PDF printer.</summary>
+    <Fact>
+    Public Sub RankedSummaryIsPrinted()
+        OnOwnThread(AddressOf RankedSummaryIsPrintedOnItsThread)
+    End Sub
+
+    Private Sub RankedSummaryIsPrintedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim before As Date = Now
+        Dim report As TenSoRRankedSummaryReport = Nothing
+        Using main As frmMain = ShownMainWithJob(root, Nothing)
+            Dim f As New frmJobs
+            PricedJob(root, main, f)
+            Using New ModalAnswers(PrintAndClose(Sub(doc) report = CType(doc, TenSoRRankedSummaryReport)), ModalAnswers.Press("OK"))
+                f.mnusRankedSummary_Click(f.mnusRankedSummary, EventArgs.Empty)
+            End Using
+        End Using
+        Assert.Equal({"Alpha", "Bravo"}, report.DataTable.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("ContName"))).ToArray)
+        Assert.Equal({120.0, 80.0}, report.DataTable.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("Price"))).ToArray)
+        Assert.Equal({0, 1}, report.DataTable.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("cntDoesntDo"))).ToArray)
+        ' The page number prints at the right of the footer.
+        Assert.True(InkOnFirstPage(before, 85, 94, 10, 3))
     End Sub
 
 End Class
