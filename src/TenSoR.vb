@@ -23,9 +23,10 @@ Partial Public Class TenSoR
     End Enum
 
     Private m_ds As New DataSet("TenSoR")
-    ' Tables this instance loaded carry this token, so tables merged in from another instance
-    ' (which clone the extended properties) are never written back here.
-    Private ReadOnly m_Owner As String = Guid.NewGuid.ToString
+    ' The file columns of each table this instance loaded. A table merged in from another
+    ' instance is not among them, and a merge into a loaded table keeps its entry, so only this
+    ' instance's own tables are written back here.
+    Private ReadOnly m_FileColumns As New Dictionary(Of DataTable, List(Of String))
     Private m_Which As WhichTensor
     Private m_TenderPath As String = String.Empty
     Private m_TenderFile As String = String.Empty
@@ -197,8 +198,7 @@ Partial Public Class TenSoR
             If dc.AutoIncrement Then dc.AutoIncrementSeed = If(dt.Rows.Count = 0, 1, CLng(dt.Compute("MAX(" & dc.ColumnName & ")", "")) + 1)
         Next
         dt.ExtendedProperties("SQLs") = sSQL
-        dt.ExtendedProperties("Owner") = m_Owner
-        dt.ExtendedProperties("Columns") = cols
+        m_FileColumns(dt) = cols
     End Sub
 
     Public Sub Disconnect()
@@ -227,7 +227,7 @@ Partial Public Class TenSoR
         If conn Is Nothing OrElse Not m_IsConnected Then Exit Sub
         Dim owned As New List(Of DataTable)
         For Each dt As DataTable In m_ds.Tables
-            If CStr(dt.ExtendedProperties("Owner")) = m_Owner Then owned.Add(dt)
+            If m_FileColumns.ContainsKey(dt) Then owned.Add(dt)
         Next
         owned.Sort(Function(a, b) Depth(a).CompareTo(Depth(b)))
         Dim bWasOpen As Boolean = conn.State = ConnectionState.Open
@@ -237,14 +237,14 @@ Partial Public Class TenSoR
                 If IsReplacedWhole(owned(i)) Then
                     Execute(conn, "DELETE FROM [" & owned(i).TableName & "]", New List(Of Object))
                 Else
-                    WriteRows(conn, owned(i), DataRowState.Deleted)
+                    WriteRows(conn, owned(i), m_FileColumns(owned(i)), DataRowState.Deleted)
                 End If
             Next
             For Each dt As DataTable In owned
-                If Not IsReplacedWhole(dt) Then WriteRows(conn, dt, DataRowState.Modified)
+                If Not IsReplacedWhole(dt) Then WriteRows(conn, dt, m_FileColumns(dt), DataRowState.Modified)
             Next
             For Each dt As DataTable In owned
-                WriteRows(conn, dt, If(IsReplacedWhole(dt), DataRowState.Added Or DataRowState.Modified Or DataRowState.Unchanged, DataRowState.Added))
+                WriteRows(conn, dt, m_FileColumns(dt), If(IsReplacedWhole(dt), DataRowState.Added Or DataRowState.Modified Or DataRowState.Unchanged, DataRowState.Added))
             Next
             For Each dt As DataTable In owned
                 dt.AcceptChanges()
@@ -267,8 +267,7 @@ Partial Public Class TenSoR
         End Select
     End Function
 
-    Private Shared Sub WriteRows(ByVal conn As OleDbConnection, ByVal dt As DataTable, ByVal pStates As DataRowState)
-        Dim cols As List(Of String) = CType(dt.ExtendedProperties("Columns"), List(Of String))
+    Private Shared Sub WriteRows(ByVal conn As OleDbConnection, ByVal dt As DataTable, ByVal cols As List(Of String), ByVal pStates As DataRowState)
         Dim keys() As DataColumn = dt.PrimaryKey
         If keys.Length = 0 Then keys = (From c As DataColumn In dt.Columns Where cols.Contains(c.ColumnName) Select c).ToArray
         For Each dr As DataRow In dt.Rows
@@ -321,7 +320,7 @@ Partial Public Class TenSoR
         Try
             conn.Open()
             For Each dt As DataTable In m_ds.Tables
-                If CStr(dt.ExtendedProperties("Owner")) = m_Owner Then LoadTable(conn, dt.TableName, String.Empty, Nothing)
+                If m_FileColumns.ContainsKey(dt) Then LoadTable(conn, dt.TableName, String.Empty, Nothing)
             Next
         Finally
             conn.Close()

@@ -111,11 +111,11 @@ Partial Public Class frmJobs
                 End Try
 
                 Try
-                    ' This loops over the array Select returned, not over Rows, so removing rows
-                    ' does not disturb the loop. These Rates rows are removed outright rather than
-                    ' marked deleted.
+                    ' This loops over the array Select returned, not over Rows, so deleting rows
+                    ' does not disturb the loop. The rows are marked deleted, so saving the job
+                    ' deletes them from the file.
                     For Each myrowrates In myrowCurrRate
-                        myTenSorJobs.dsTenSoR.Tables("Rates").Rows.Remove(myrowrates)
+                        myrowrates.Delete()
                     Next
                 Catch ex As Exception
                     MessageBox.Show("Unable to remove the entered rate prices from TenSoR.", "TenSoR Error", MessageBoxButtons.OK)

@@ -248,4 +248,88 @@ Public Class JobWindowTests
         Assert.True(InkOnFirstPage(before, 85, 94, 10, 3))
     End Sub
 
+    ''' <summary>Rates > Add Job Specific Rates under Series 20, named in its dialog; the new code is 2000000.001.</summary>
+    Private Shared Sub AddJobSpecificRate(ByVal f As frmJobs)
+        f.TreeView1.SelectedNode = f.FindSelNode(f.TreeView1.Nodes(0), 2000000)
+        Using New ModalAnswers(Sub(d)
+                                   CType(d, frmSetJSRItem).txtDescription.Text = "Traffic management"
+                                   CType(d, frmSetJSRItem).txtUnit.Text = "item"
+                                   ModalAnswers.Press("OK")(d)
+                               End Sub)
+            f.mnusAddJobRate_Click(Nothing, EventArgs.Empty)
+        End Using
+        ' Rates > Show the Job Specific Rates selects it.
+        f.mnusShowJSRs_Click(Nothing, EventArgs.Empty)
+        Assert.Equal(2000000.001, CDbl(f.CurrNode.Tag))
+    End Sub
+
+    ''' <summary>A job specific rate is added, shown, and priced for each contractor (a rate of 1,234.5 keeps its thousands); its schedule rate is their mean.</summary>
+    <Fact>
+    Public Sub JobSpecificRateIsAddedAndPriced()
+        OnOwnThread(AddressOf JobSpecificRateIsAddedAndPricedOnItsThread)
+    End Sub
+
+    Private Sub JobSpecificRateIsAddedAndPricedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            PricedJob(root, main, f)
+            AddJobSpecificRate(f)
+            Dim t As Global.TenSoR.TenSoR = f.myTenSorJobs
+            Assert.Equal("Traffic management", t.dsTenSoR.Tables("TheBigTable").Select("Coding=2000000.001")(0)("Description"))
+            Using New ModalAnswers(Sub(d)
+                                       ' Alpha (all rates, dearer) is listed first, then Bravo.
+                                       d.Controls.Find("txtContRate0", True)(0).Text = "1,234.5"
+                                       d.Controls.Find("txtContRate1", True)(0).Text = "1500"
+                                       ModalAnswers.Press("OK")(d)
+                                   End Sub)
+                f.mnusPriceJobRate_Click(Nothing, EventArgs.Empty)
+            End Using
+            Dim rate As Func(Of String, Double) = Function(c) CDbl(t.Decrypt(t.dsTenSoR.Tables("Rates").Select("Coding=2000000.001 AND ContID=" & t.dsTenSoR.Tables("Contractors").Select("ContName='" & c & "'")(0)("ContID"))(0)("Rate")))
+            Assert.Equal({1234.5, 1500.0}, {rate("Alpha"), rate("Bravo")})
+            Assert.Equal(1367.25, CDbl(t.Decrypt(t.dsTenSoR.Tables("TheBigTable").Select("Coding=2000000.001")(0)("Rate"))))
+            f.mnusSaveJob_Click(Nothing, EventArgs.Empty)
+        End Using
+        Dim job As New Global.TenSoR.TenSoR With {.DataPath = Path.Combine(root, "Jobs") & "\", .JobFile = "CALC.mdb"}
+        job.Connect(WhichTensor.JobFile)
+        Assert.Equal(2, job.dsTenSoR.Tables("Rates").Select("Coding=2000000.001").Length)
+    End Sub
+
+    ''' <summary>A job specific rate is edited, then deleted with its prices, and stays deleted once the job is saved and reopened.</summary>
+    <Fact>
+    Public Sub JobSpecificRateIsEditedAndDeleted()
+        OnOwnThread(AddressOf JobSpecificRateIsEditedAndDeletedOnItsThread)
+    End Sub
+
+    Private Sub JobSpecificRateIsEditedAndDeletedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            PricedJob(root, main, f)
+            AddJobSpecificRate(f)
+            Dim t As Global.TenSoR.TenSoR = f.myTenSorJobs
+            t.dsTenSoR.Tables("Rates").Rows.Add(2000000.001, t.dsTenSoR.Tables("Contractors").Rows(0)("ContID"), 5, t.Encrypt(99), Now)
+            f.mnusSaveJob_Click(Nothing, EventArgs.Empty)
+            Using New ModalAnswers(Sub(d)
+                                       CType(d, frmSetJSRItem).txtDescription.Text = "Traffic lights"
+                                       ModalAnswers.Press("OK")(d)
+                                   End Sub)
+                f.mnusEditJSRItem_Click(Nothing, EventArgs.Empty)
+            End Using
+            Assert.Equal("Traffic lights", t.dsTenSoR.Tables("TheBigTable").Select("Coding=2000000.001")(0)("Description"))
+            Dim answers As New ModalAnswers(ModalAnswers.Press("Yes"), ModalAnswers.Press("OK"))
+            Using answers
+                f.mnusDelJSRItem_Click(Nothing, EventArgs.Empty)
+            End Using
+            Assert.Equal("Rate 'Traffic lights' deleted.", answers.Seen(1))
+            f.mnusSaveJob_Click(Nothing, EventArgs.Empty)
+        End Using
+        Dim job As New Global.TenSoR.TenSoR With {.DataPath = Path.Combine(root, "Jobs") & "\", .JobFile = "CALC.mdb"}
+        job.Connect(WhichTensor.JobFile)
+        Assert.Empty(job.dsTenSoR.Tables("TheBigTable").Select("Coding=2000000.001"))
+        Assert.Empty(job.dsTenSoR.Tables("Rates").Select("Coding=2000000.001"))
+    End Sub
+
 End Class
