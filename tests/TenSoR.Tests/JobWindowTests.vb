@@ -332,4 +332,229 @@ Public Class JobWindowTests
         Assert.Empty(job.dsTenSoR.Tables("Rates").Select("Coding=2000000.001"))
     End Sub
 
+    ''' <summary>Tools > Job Details > Edit sets the description, road names and engineer (three letters) and names the job's tree; View shows them with the version.</summary>
+    <Fact>
+    Public Sub JobDetailsAreEditedAndViewed()
+        OnOwnThread(AddressOf JobDetailsAreEditedAndViewedOnItsThread)
+    End Sub
+
+    Private Sub JobDetailsAreEditedAndViewedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As frmJobs = EmptyJob(root, main)
+            Using New ModalAnswers(Sub(d)
+                                       CType(d, frmSetJobDetails).txtDescription.Text = "Resurfacing"
+                                       CType(d, frmSetJobDetails).txtRoadNames.Text = "Mill Lane"
+                                       CType(d, frmSetJobDetails).txtEngineer.Text = "ABCD"
+                                       ModalAnswers.Press("OK")(d)
+                                   End Sub)
+                f.mnussJobDetailsEdit_Click(Nothing, EventArgs.Empty)
+            End Using
+            Dim details As DataRow = f.myTenSorJobs.dsTenSoR.Tables("JobDetails").Rows(0)
+            Assert.Equal({"Resurfacing", "Mill Lane", "ABC"}, {details("Description"), details("RoadNames"), details("Engineer")})
+            Assert.Equal("Mill Lane - Resurfacing", f.tvSites.Nodes(0).Text)
+            Dim answers As New ModalAnswers(ModalAnswers.Press("OK"))
+            Using answers
+                f.mnussJobDetailsView_Click(Nothing, EventArgs.Empty)
+            End Using
+            Assert.Contains(": Mill Lane", answers.Seen(0))
+            Assert.Contains(": 2006/2007(5)", answers.Seen(0))
+        End Using
+    End Sub
+
+    ''' <summary>SoR right-click > Delete This Rate from > High Street/North: that line goes, the other stays.</summary>
+    <Fact>
+    Public Sub RateIsRemovedFromASubsite()
+        OnOwnThread(AddressOf RateIsRemovedFromASubsiteOnItsThread)
+    End Sub
+
+    Private Sub RateIsRemovedFromASubsiteOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            PricedJob(root, main, f)
+            f.CurrNode = f.FindSelNode(f.TreeView1.Nodes(0), 2010200)
+            f.popSoR_Popup(f.popSoR, EventArgs.Empty)
+            Dim item As MenuItem = Assert.Single(f.mnusDelRate.MenuItems.Cast(Of MenuItem))
+            Assert.Equal("High Street/North", item.Text)
+            item.PerformClick()
+            Dim sheet As DataTable = f.myTenSorJobs.dsTenSoR.Tables("JobSheet")
+            Assert.Empty(sheet.Select("Code=2010200"))
+            Assert.Single(sheet.Select("Code=2010100"))
+        End Using
+    End Sub
+
+    ''' <summary>SoR right-click > Find all 2010100's lists its lines; Nudge to 2010200 re-codes the clicked line.</summary>
+    <Fact>
+    Public Sub RateLinesAreFoundAndNudged()
+        OnOwnThread(AddressOf RateLinesAreFoundAndNudgedOnItsThread)
+    End Sub
+
+    Private Sub RateLinesAreFoundAndNudgedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            PricedJob(root, main, f)
+            Dim line As DataRow = f.myTenSorJobs.dsTenSoR.Tables("JobSheet").Select("Code=2010100")(0)
+            f.CurrNode = f.FindSelNode(f.TreeView1.Nodes(0), 2010100)
+            f.mnusFindAllRate_Click(Nothing, EventArgs.Empty)
+            Assert.Equal(1, f.dv.Count)
+            Dim nudge As MenuItem = Assert.Single(f.popFindAll.MenuItems.Cast(Of MenuItem))
+            Assert.Equal("Nudge to 2010200 - Backfill", nudge.Text)
+            nudge.PerformClick()
+            Assert.Equal(2010200.0, CDbl(line("Code")))
+            Assert.True(f.mnusSaveJob.Enabled)
+        End Using
+    End Sub
+
+    ''' <summary>SoR right-click > Total all 2010100's: the quantity across the job, valued at the contractors' average rate.</summary>
+    <Fact>
+    Public Sub RateIsTotalledAcrossTheJob()
+        OnOwnThread(AddressOf RateIsTotalledAcrossTheJobOnItsThread)
+    End Sub
+
+    Private Sub RateIsTotalledAcrossTheJobOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            PricedJob(root, main, f)
+            f.CurrNode = f.FindSelNode(f.TreeView1.Nodes(0), 2010100)
+            Dim answers As New ModalAnswers(ModalAnswers.Press("OK"))
+            Using answers
+                f.mnusTotThisRate_Click(Nothing, EventArgs.Empty)
+            End Using
+            ' Alpha 10 and Bravo 8 average 9; 10 of them make 90.
+            Assert.Equal("The total quantity of this rate is 10" & ControlChars.Lf & "The value of that total at the current average is 90.000", answers.Seen(0))
+        End Using
+    End Sub
+
+    ''' <summary>Sites > Copy SubSite, then Paste SubSite onto the site: a "Copy(1) of North" with North's lines (its heading too); Cut takes North away.</summary>
+    <Fact>
+    Public Sub SubSiteIsCopiedCutAndPasted()
+        OnOwnThread(AddressOf SubSiteIsCopiedCutAndPastedOnItsThread)
+    End Sub
+
+    Private Sub SubSiteIsCopiedCutAndPastedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            Dim ss() As String = PricedJob(root, main, f)
+            Dim job As DataSet = f.myTenSorJobs.dsTenSoR
+            f.tvSites.SelectedNode = Node(f, "North")
+            f.mnusCopySite_Click(Nothing, EventArgs.Empty)
+            f.tvSites.SelectedNode = Node(f, "High Street")
+            Assert.True(f.mnusPasteSite.Enabled)
+            f.mnusPasteSite_Click(Nothing, EventArgs.Empty)
+            Dim copy As String = CStr(job.Tables("SubSites").Select("SSiteName='Copy(1) of North'")(0)("SSiteID"))
+            Assert.Equal({2000000.0, 2010100.0, 2010200.0}, job.Tables("JobSheet").Select("SSiteID='" & copy & "'", "Code").Select(Function(r) CDbl(r("Code"))).ToArray)
+            Assert.Equal(6, job.Tables("JobSheet").Rows.Count)
+            f.tvSites.SelectedNode = Node(f, "North")
+            f.mnusCutSite_Click(Nothing, EventArgs.Empty)
+            Assert.Empty(job.Tables("SubSites").Select("SSiteID='" & ss(0) & "'"))
+            Assert.Empty(job.Tables("JobSheet").Select("SSiteID='" & ss(0) & "'"))
+        End Using
+    End Sub
+
+    ''' <summary>Sites > Tidy SubSite: after asking, the line with no quantity goes and the priced one stays with its heading.</summary>
+    <Fact>
+    Public Sub SubSiteIsTidied()
+        OnOwnThread(AddressOf SubSiteIsTidiedOnItsThread)
+    End Sub
+
+    Private Sub SubSiteIsTidiedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            PricedJob(root, main, f)
+            Dim sheet As DataTable = f.myTenSorJobs.dsTenSoR.Tables("JobSheet")
+            sheet.Select("Code=2010200")(0)("Quantity") = 0
+            f.tvSites.SelectedNode = Node(f, "North")
+            Dim answers As New ModalAnswers(ModalAnswers.Press("Yes"), ModalAnswers.Press("OK"))
+            Using answers
+                Click(f, "mnusTidySubSite_Click")
+            End Using
+            Assert.Equal("This will delete 1 rate(s) and 0 heading(s). It cannot be undone. Do you want to proceed?", answers.Seen(0))
+            Assert.Equal({2000000.0, 2010100.0}, sheet.Select("", "Code").Select(Function(r) CDbl(r("Code"))).ToArray)
+        End Using
+    End Sub
+
+    ''' <summary>Selecting a subsite, its site and the job's root shows the lines of that part of the job.</summary>
+    <Fact>
+    Public Sub JobIsBrowsedBySiteAndSubSite()
+        OnOwnThread(AddressOf JobIsBrowsedBySiteAndSubSiteOnItsThread)
+    End Sub
+
+    Private Sub JobIsBrowsedBySiteAndSubSiteOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            Dim ss() As String = PricedJob(root, main, f)
+            CalcTests.Invoke(f, "CreateSite", "Mill Lane")
+            Dim mill As String = CStr(f.myTenSorJobs.dsTenSoR.Tables("Sites").Select("SiteName='Mill Lane'")(0)("SiteID"))
+            CalcTests.Invoke(f, "CreateSubSite", "West", mill)
+            Dim west As String = CStr(f.myTenSorJobs.dsTenSoR.Tables("SubSites").Select("SSiteName='West'")(0)("SSiteID"))
+            CalcTests.Invoke(f, "AddCodeToJobsheet", f.FindSelNode(f.TreeView1.Nodes(0), 2010100), west)
+            Dim shown As Func(Of TreeNode, Integer) = Function(n)
+                                                         f.tvSites.SelectedNode = n
+                                                         Return f.dv.Count
+                                                     End Function
+            Assert.Equal(3, shown(Node(f, "North")))
+            Assert.Equal(2, shown(Node(f, "West")))
+            Assert.Equal(3, shown(Node(f, "High Street")))
+            Assert.Equal(5, shown(f.tvSites.Nodes(0)))
+        End Using
+    End Sub
+
+    ''' <summary>Typing "code : text" in the rate box of a subsite and pressing Enter adds that rate; a code not in the schedule adds nothing.</summary>
+    <Fact>
+    Public Sub RateIsAddedByTypingItsCode()
+        OnOwnThread(AddressOf RateIsAddedByTypingItsCodeOnItsThread)
+    End Sub
+
+    Private Sub RateIsAddedByTypingItsCodeOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            CalcTests.AddItem(frmMain.t, 5, 2000000, "S", "Series 20", 0)
+            Dim ss() As String = CalcTests.OpenJobWithSite(f, main, root)
+            f.tvSites.SelectedNode = Node(f, "North")
+            Dim sheet As DataTable = f.myTenSorJobs.dsTenSoR.Tables("JobSheet")
+            For Each typed As String In {"9999999 : Nothing", "2000000 : Series 20"}
+                f.txtDirectCodeEntry.Text = typed
+                f.GetType.GetMethod("txtDirectCodeEntry_KeyUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f.txtDirectCodeEntry, New KeyEventArgs(Keys.Enter)})
+            Next
+            Assert.Equal(2000000.0, CDbl(Assert.Single(sheet.Select("SSiteID='" & ss(0) & "'"))("Code")))
+        End Using
+    End Sub
+
+    ''' <summary>Sites > Sort Site lists the sites by name.</summary>
+    <Fact>
+    Public Sub SitesAreSorted()
+        OnOwnThread(AddressOf SitesAreSortedOnItsThread)
+    End Sub
+
+    Private Sub SitesAreSortedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As frmJobs = EmptyJob(root, main)
+            For Each site As String In {"Zeta Road", "Acre Lane"}
+                CalcTests.Invoke(f, "CreateSite", site)
+            Next
+            Dim sites As Func(Of String()) = Function() f.tvSites.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray
+            Assert.Equal({"Zeta Road", "Acre Lane"}, sites())
+            Click(f, "mnusSortSite_Click")
+            Assert.True(f.mnusSortSite.Checked)
+            Assert.Equal({"Acre Lane", "Zeta Road"}, sites())
+        End Using
+    End Sub
+
 End Class
