@@ -400,10 +400,11 @@ Public Class ContractorJobCalc2017
     Public IndividualRates As New List(Of RowWithMarkup2017)
 End Class
 
-Public Class RowWithMarkup
+''' <summary>A value: one that is never set, as the MiniBill of a job before version 13 leaves it, reads as 0.</summary>
+Public Structure RowWithMarkup
     Public Value As Decimal
     Public dictRateAndMarkup As Dictionary(Of Decimal, Decimal)
-End Class
+End Structure
 
 Public Class RowWithMarkup2017
     Public RateCode As Object

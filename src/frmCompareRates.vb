@@ -205,6 +205,8 @@ Partial Public Class frmCompareRates
       ' This is created fresh for every run, so markup rows from an earlier run are never reused.
       dictSiteTOSSiteTOMarkUpRate = New Dictionary(Of String, Dictionary(Of String, Dictionary(Of Decimal, DataRow)))
       t.CheckCalculations()
+      ' The spreadsheets read the chosen contractor's rates through ThisRate, as the reports do.
+      t.dsTenSoR.Tables("JobSheet").Columns("ThisRate").Expression = "Col" & tWhichContr
       If ChooseThis_Step1_CopyTemplates() Then
         ' From version 15 the MiniBill is built through the Minibill_Job object model. Earlier
         ' jobs use the row-by-row builder.

@@ -557,4 +557,61 @@ Public Class JobWindowTests
         End Using
     End Sub
 
+    ''' <summary>SoR right-click > Find in this node: the rate whose text holds the words is expanded and selected.</summary>
+    <Fact>
+    Public Sub RateIsFoundInTheSchedule()
+        OnOwnThread(AddressOf RateIsFoundInTheScheduleOnItsThread)
+    End Sub
+
+    Private Sub RateIsFoundInTheScheduleOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            PricedJob(root, main, f)
+            f.CurrNode = f.TreeView1.Nodes(0)
+            Using New ModalAnswers(ModalAnswers.Type("backfill"))
+                f.mnusFindInThisNode_Click(Nothing, EventArgs.Empty)
+            End Using
+            Assert.Equal(2010200.0, CDbl(f.TreeView1.SelectedNode.Tag))
+            Assert.True(f.TreeView1.SelectedNode.Parent.IsExpanded)
+        End Using
+    End Sub
+
+    ''' <summary>Compare > Produce Spreadsheet for Alpha: the MiniBill and BoQ workbooks, with and without rates, list the job's lines; the priced BoQ carries Alpha's rates and values.</summary>
+    <Fact>
+    Public Sub MiniBillAndBoQSpreadsheetsAreProduced()
+        OnOwnThread(AddressOf MiniBillAndBoQSpreadsheetsAreProducedOnItsThread)
+    End Sub
+
+    Private Sub MiniBillAndBoQSpreadsheetsAreProducedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        For Each template As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "data", "Tenders"), "Template*.xls")
+            File.Copy(template, Path.Combine(root, "Tenders", Path.GetFileName(template)))
+        Next
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            PricedJob(root, main, f)
+            Dim answers As New ModalAnswers(Sub(d)
+                                                Dim cmp As frmCompareRates = CType(d, frmCompareRates)
+                                                Dim dv As DataView = CType(cmp.dgJobResults.DataSource, DataView)
+                                                cmp.dgJobResults.CurrentRowIndex = Enumerable.Range(0, dv.Count).First(Function(i) CStr(dv(i)("ContName")) = "Alpha")
+                                                cmp.btnChooseThis.PerformClick()
+                                            End Sub, ModalAnswers.Press("Yes"), ModalAnswers.Press("No"))
+            Using answers
+                f.mnusCompareRates_Click(Nothing, EventArgs.Empty)
+            End Using
+        End Using
+        Dim ss As String = Path.Combine(root, "Jobs", "JobSS")
+        Assert.Equal({"CALC BoQ(Rates).xls", "CALC BoQ.xls", "CALC MiniBill(Rates).xls", "CALC MiniBill.xls"}, Directory.GetFiles(ss).Select(Function(p) Path.GetFileName(p)).OrderBy(Function(n) n, StringComparer.Ordinal).ToArray)
+        Using fs As New FileStream(Path.Combine(ss, "CALC BoQ(Rates).xls"), FileMode.Open)
+            Dim sh = New NPOI.HSSF.UserModel.HSSFWorkbook(fs).GetSheet("BoQ")
+            Dim rows = Enumerable.Range(0, sh.LastRowNum + 1).Select(Function(i) sh.GetRow(i)).Where(Function(r) r IsNot Nothing).ToList
+            Dim head = rows(0).Cells.Select(Function(c) c.ToString).ToList
+            Dim line = rows.First(Function(r) r.GetCell(head.IndexOf("Rate Code")) IsNot Nothing AndAlso r.GetCell(head.IndexOf("Rate Code")).ToString = "2010100")
+            Assert.Equal({"10", "10", "100"}, {line.GetCell(head.IndexOf("Qty")).ToString, line.GetCell(head.IndexOf("Rate")).ToString, line.GetCell(head.IndexOf("Value")).ToString})
+        End Using
+    End Sub
+
 End Class
