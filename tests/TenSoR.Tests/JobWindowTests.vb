@@ -614,4 +614,42 @@ Public Class JobWindowTests
         End Using
     End Sub
 
+    ''' <summary>Opening a job with a line whose code is not in its schedule version asks for another code; the accepted one replaces it and is saved.</summary>
+    <Fact>
+    Public Sub UnknownRateIsNudgedWhenTheJobOpens()
+        OnOwnThread(AddressOf UnknownRateIsNudgedWhenTheJobOpensOnItsThread)
+    End Sub
+
+    Private Sub UnknownRateIsNudgedWhenTheJobOpensOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim t As Global.TenSoR.TenSoR = frmMain.t
+        CalcTests.AddItem(t, 5, 2000000, "S", "Series 20", 0)
+        CalcTests.AddItem(t, 5, 2010100, "", "Excavation", 2000000)
+        CalcTests.AddItem(t, 5, 2010200, "", "Backfill", 2000000)
+        t.Update()
+        Using main As frmMain = NewMain()
+            Dim f As frmJobs = EmptyJob(root, main)
+            CalcTests.Invoke(f, "CreateSite", "Mill Lane")
+            CalcTests.Invoke(f, "CreateSubSite", "East", CStr(f.myTenSorJobs.dsTenSoR.Tables("Sites").Rows(0)("SiteID")))
+            Dim sub1 As String = CStr(f.myTenSorJobs.dsTenSoR.Tables("SubSites").Select("SSiteName='East'")(0)("SSiteID"))
+            f.myTenSorJobs.dsTenSoR.Tables("JobSheet").Rows.Add("RATE-1", 2010150.0, "", 3, sub1, DBNull.Value, DBNull.Value, DBNull.Value, Now)
+            f.mnusSaveJob_Click(Nothing, EventArgs.Empty)
+        End Using
+        Using main As frmMain = NewMain()
+            Dim answers As New ModalAnswers(Sub(d)
+                                                Dim nudge As frmRateNudge = CType(d, frmRateNudge)
+                                                nudge.cboAlternatives.SelectedIndex = nudge.cboAlternatives.FindString("2010200")
+                                                nudge.btnAccept.PerformClick()
+                                            End Sub)
+            Using answers
+                Dim f As New frmJobs With {.MdiParent = main}
+                f.MenuItem1_Click(Nothing, EventArgs.Empty)
+            End Using
+        End Using
+        Dim job As New Global.TenSoR.TenSoR With {.DataPath = Path.Combine(root, "Jobs") & "\", .JobFile = "SITES.mdb"}
+        job.Connect(WhichTensor.JobFile)
+        Assert.Equal(2010200.0, CDbl(job.dsTenSoR.Tables("JobSheet").Rows.Find("RATE-1")("Code")))
+    End Sub
+
 End Class

@@ -328,4 +328,35 @@ Public Class MainWindowTests
         End Using
     End Sub
 
+    ''' <summary>Tools > Edit Contractor > Delete Contractor, removing all versions: the contractor and its rates leave the tender database; another stays.</summary>
+    <Fact>
+    Public Sub ContractorIsDeletedWithItsRates()
+        OnOwnThread(AddressOf ContractorIsDeletedWithItsRatesOnItsThread)
+    End Sub
+
+    Private Sub ContractorIsDeletedWithItsRatesOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim ids As Dictionary(Of String, Integer) = CalcTests.AddContractors(frmMain.t, 5, {2010100}, New Dictionary(Of String, Double()) From {{"Charlie", {7}}, {"Delta", {9}}})
+        Using main As frmMain = NewMain()
+            Using New ModalAnswers(Sub(d)
+                                       Dim ed As frmDLGEditContractor = CType(d, frmDLGEditContractor)
+                                       ed.dgvContractors.ClearSelection()
+                                       ed.dgvContractors.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("ContName").Value) = "Charlie").Selected = True
+                                       ed.btnDeleteContractor.PerformClick()
+                                       ModalAnswers.Press("OK")(d)
+                                   End Sub, ModalAnswers.Press("OK"), Sub(d)
+                                                                         CType(d, frmDLGRemoveVersion).cboPrevVersions.SelectedItem = "All Versions"
+                                                                         ModalAnswers.Press("OK")(d)
+                                                                     End Sub)
+                Click(main, "mnusEditContractor_Click")
+            End Using
+        End Using
+        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
+        tender.Connect(WhichTensor.TenderFile)
+        Assert.Equal({"Delta"}, tender.dsTenSoR.Tables("Contractors").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("ContName"))).ToArray)
+        Assert.Empty(tender.dsTenSoR.Tables("Rates").Select("ContID=" & ids("Charlie")))
+        Assert.Single(tender.dsTenSoR.Tables("Rates").Select("ContID=" & ids("Delta")))
+    End Sub
+
 End Class
