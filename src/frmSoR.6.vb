@@ -162,8 +162,8 @@ Partial Public Class frmSoR
                 drNewSoRVer("DateFrom") = dlgImportSoR.VersionDate
                 
                 If PerformImport() Then
-                    ' the New Version has been successfully created
-                    myT.dsTenSoR.Tables("VersDates").Rows.Add(drNewSoRVer)
+                    ' the New Version has been successfully created, unless no file was chosen
+                    If myT.dsTenSoR.Tables("TheBigTable").Select("Notes='þ" & drNewSoRVer("Vers") & "'").Length > 0 Then myT.dsTenSoR.Tables("VersDates").Rows.Add(drNewSoRVer)
                 Else
                     ForceClose = True
                     Me.Close()
@@ -298,8 +298,8 @@ Partial Public Class frmSoR
         Dim sErr As String
         Dim oleCmd As OleDb.OleDbCommand
         
-        ' Cancelling the file dialog or failing to open a file leaves this True, so the caller
-        ' still adds the version row. Only a read failure returns False.
+        ' Cancelling the file dialog or failing to open a file leaves this True; the caller adds
+        ' the version row only if items were read. Only a read failure returns False.
         PerformImport = True
         
         With dlgOpen
@@ -322,10 +322,10 @@ Partial Public Class frmSoR
                     Me.Cursor = Cursors.WaitCursor
                     For Each sFileToRead In aFilesPicked
                         
-                        ' The working copy is named after the original with "(", ")" and "-"
-                        ' removed plus ".tensor". For example, "Rates (2)-A.xls" becomes "Rates
-                        ' 2A.xls.tensor". An existing copy of that name is overwritten.
-                        sFileCreated = sFileToRead.Replace("(", "").Replace(")", "").Replace("-", "") & ".tensor"
+                        ' The working copy sits beside the original, named after it with "(", ")"
+                        ' and "-" removed plus ".tensor". For example, "Rates (2)-A.xls" becomes
+                        ' "Rates 2A.xls.tensor". An existing copy of that name is overwritten.
+                        sFileCreated = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(sFileToRead), System.IO.Path.GetFileName(sFileToRead).Replace("(", "").Replace(")", "").Replace("-", "")) & ".tensor"
                         System.IO.File.Copy(sFileToRead, sFileCreated, True)
                         Do
                         Loop Until System.IO.File.Exists(sFileCreated) = True

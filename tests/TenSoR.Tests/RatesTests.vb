@@ -131,4 +131,101 @@ Public Class RatesTests
         End Using
     End Sub
 
+    ''' <summary>SoR > Create New Version by copying 2006/2007, then Save: the new version and its copied items are in the tender database.</summary>
+    <Fact>
+    Public Sub NewVersionIsCopiedAndSaved()
+        OnOwnThread(AddressOf NewVersionIsCopiedAndSavedOnItsThread)
+    End Sub
+
+    Private Sub NewVersionIsCopiedAndSavedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim t As Global.TenSoR.TenSoR = frmMain.t
+        t.dsTenSoR.Tables("TheBigTable").Rows.Add(2000000.0, "Series 20", Nothing, Nothing, "Series 20", "S", Nothing, False, "þ5", Now, 0)
+        t.dsTenSoR.Tables("TheBigTable").Rows.Add(2010100.0, "Excavation", "m3", Nothing, "Dig", "", Nothing, False, "þ5", Now, 2000000)
+        t.Update()
+        Using main As frmMain = NewMain()
+            Dim f As frmSoR = OpenSoR(main)
+            Using New ModalAnswers(ModalAnswers.Press("Create New Version"), Sub(d)
+                                                                                  Dim nv As frmDLGNewSoRVersion = CType(d, frmDLGNewSoRVersion)
+                                                                                  nv.txtVersionDescr.Text = "2027/2028"
+                                                                                  nv.cboPrevVersions.SelectedIndex = nv.cboPrevVersions.FindStringExact("2006/2007")
+                                                                                  ModalAnswers.Press("OK")(d)
+                                                                              End Sub)
+                Click(f, "mnusCreateNewVersion_Click")
+            End Using
+            Click(f, "mnusSaveSoRChanges_Click")
+        End Using
+        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
+        tender.Connect(WhichTensor.TenderFile)
+        Dim vers As Integer = CInt(Assert.Single(tender.dsTenSoR.Tables("VersDates").Select("Descr='2027/2028'"))("Vers"))
+        Assert.Equal({"Series 20", "Excavation"}, tender.dsTenSoR.Tables("TheBigTable").Select("Notes='þ" & vers & "'", "Coding").Select(Function(r) CStr(r("Description"))).ToArray)
+    End Sub
+
+    ''' <summary>SoR > Remove Version of a future version, then Save: the version and its items leave the tender database; 2006/2007 stays.</summary>
+    <Fact>
+    Public Sub VersionIsRemovedAndSaved()
+        OnOwnThread(AddressOf VersionIsRemovedAndSavedOnItsThread)
+    End Sub
+
+    Private Sub VersionIsRemovedAndSavedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim t As Global.TenSoR.TenSoR = frmMain.t
+        t.dsTenSoR.Tables("VersDates").Rows.Add(6, "2030/2031", Now.AddYears(3))
+        t.dsTenSoR.Tables("TheBigTable").Rows.Add(2010100.0, "Excavation", "m3", Nothing, "Dig", "", Nothing, False, "þ5", Now, 0)
+        t.dsTenSoR.Tables("TheBigTable").Rows.Add(2010100.0, "Excavation", "m3", Nothing, "Dig", "", Nothing, False, "þ6", Now, 0)
+        t.Update()
+        Dim answers As New ModalAnswers(Sub(d)
+                                            CType(d, frmDLGRemoveVersion).cboPrevVersions.SelectedItem = "2030/2031"
+                                            ModalAnswers.Press("OK")(d)
+                                        End Sub, ModalAnswers.Press("OK"))
+        Using main As frmMain = NewMain()
+            Dim f As frmSoR = OpenSoR(main)
+            Using answers
+                Click(f, "mnusRemoveVersion_Click")
+            End Using
+            Click(f, "mnusSaveSoRChanges_Click")
+        End Using
+        Assert.Equal("Removal of '2030/2031' done.", answers.Seen(1))
+        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
+        tender.Connect(WhichTensor.TenderFile)
+        Assert.Empty(tender.dsTenSoR.Tables("VersDates").Select("Vers=6"))
+        Assert.Equal({"þ5"}, tender.dsTenSoR.Tables("TheBigTable").Select("Coding=2010100").Select(Function(r) CStr(r("Notes"))).ToArray)
+    End Sub
+
+    ''' <summary>SoR > Create New Version > Import Spreadsheet: no version when the file choice is cancelled; the items of a schedule workbook (a header row, then codes) become a new version, saved to the tender database.</summary>
+    <Fact>
+    Public Sub NewVersionIsImportedFromAWorkbook()
+        OnOwnThread(AddressOf NewVersionIsImportedFromAWorkbookOnItsThread)
+    End Sub
+
+    Private Sub NewVersionIsImportedFromAWorkbookOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim sFile As String = RatesWorkbook(Path.Combine(root, "SoR 2031.xls"), "Sheet1", New Object()() {
+            New Object() {"Schedule of Rates 2031"}, New Object() {"Coding", "Description", "Unit", "Heading"},
+            New Object() {2000000.0, "Series 20", Nothing, "S"}, New Object() {2010100.0, "Excavation", "m3"}})
+        Using main As frmMain = NewMain()
+            Dim f As frmSoR = OpenSoR(main)
+            Using New ModalAnswers(ModalAnswers.Press("Import Spreadsheet"), ModalAnswers.Press("OK"), ModalAnswers.Press("Cancel"))
+                Click(f, "mnusCreateNewVersion_Click")
+            End Using
+            Using New ModalAnswers(ModalAnswers.Press("Import Spreadsheet"), Sub(d)
+                                                                                  CType(d, frmDLGEditSoRVersion).txtVersionDescr.Text = "2031/2032"
+                                                                                  ModalAnswers.Press("OK")(d)
+                                                                              End Sub, ModalAnswers.Choose(sFile))
+                Click(f, "mnusCreateNewVersion_Click")
+            End Using
+            Click(f, "mnusSaveSoRChanges_Click")
+        End Using
+        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
+        tender.Connect(WhichTensor.TenderFile)
+        Assert.Equal(6, tender.dsTenSoR.Tables("VersDates").Rows.Count)
+        Dim vers As Integer = CInt(Assert.Single(tender.dsTenSoR.Tables("VersDates").Select("Descr='2031/2032'"))("Vers"))
+        Dim items() As DataRow = tender.dsTenSoR.Tables("TheBigTable").Select("Notes='þ" & vers & "'", "Coding")
+        Assert.Equal({"Series 20", "Excavation"}, items.Select(Function(r) CStr(r("Description"))).ToArray)
+        Assert.Equal({0.0, 2000000.0}, items.Select(Function(r) CDbl(r("CodeParent"))).ToArray)
+    End Sub
+
 End Class
