@@ -228,4 +228,81 @@ Public Class RatesTests
         Assert.Equal({0.0, 2000000.0}, items.Select(Function(r) CDbl(r("CodeParent"))).ToArray)
     End Sub
 
+    ''' <summary>Rates Changes > Correct Import Data: a contractor's rate for a code of version 7 is set to a new value, then marked Disqualified, and saved each time.</summary>
+    <Fact>
+    Public Sub TenderedRateIsCorrected()
+        OnOwnThread(AddressOf TenderedRateIsCorrectedOnItsThread)
+    End Sub
+
+    Private Sub TenderedRateIsCorrectedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim t As Global.TenSoR.TenSoR = frmMain.t
+        t.dsTenSoR.Tables("VersDates").Rows.Add(6, "2007/2008", New Date(2007, 9, 1))
+        t.dsTenSoR.Tables("VersDates").Rows.Add(7, "2008/2009", New Date(2008, 9, 1))
+        CalcTests.AddItem(t, 7, 2010100, "", "Excavation", 0)
+        Dim ids As Dictionary(Of String, Integer) = CalcTests.AddContractors(t, 7, {2010100}, New Dictionary(Of String, Double()) From {{"Acme", {10}}})
+        Dim stored As Func(Of Double) = Function()
+                                           Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
+                                           tender.Connect(WhichTensor.TenderFile)
+                                           tender.LoadRatesVersionIfWeNeedTo(7)
+                                           Return CDbl(tender.Decrypt(tender.dsTenSoR.Tables("Rates").Select("Version=7 AND ContID=" & ids("Acme"))(0)("Rate")))
+                                       End Function
+        Dim values As New List(Of Double)
+        Using f As frmRatesChange = OpenRatesChange()
+            Using New ModalAnswers(Sub(d)
+                                       Dim c As frmCorrectImportData = CType(d, frmCorrectImportData)
+                                       c.txtPassword.Text = "errorinimport"
+                                       c.btnPassword.PerformClick()
+                                       c.cboVersion.SelectedItem = "2008/2009"
+                                       c.cboContractor.SelectedIndex = 0
+                                       c.cboRate.SelectedIndex = 0
+                                       c.rbValue.Checked = True
+                                       c.udValue.Value = 12.75D
+                                       c.btnApply.PerformClick()
+                                       values.Add(stored())
+                                       c.rbDQ.Checked = True
+                                       c.btnApply.PerformClick()
+                                       values.Add(stored())
+                                       c.btnOK.PerformClick()
+                                   End Sub)
+                Click(f, "mnusCorrectImportData_Click")
+            End Using
+        End Using
+        Assert.Equal({12.75, -214747.99}, values.ToArray)
+    End Sub
+
+    ''' <summary>Rates Changes > Export Spreadsheet: a contractor's rates of version 7 go to a workbook in schedule order, a blank line before the series, the disqualified rate flagged.</summary>
+    <Fact>
+    Public Sub ContractorsRatesAreExportedToAWorkbook()
+        OnOwnThread(AddressOf ContractorsRatesAreExportedToAWorkbookOnItsThread)
+    End Sub
+
+    Private Sub ContractorsRatesAreExportedToAWorkbookOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim t As Global.TenSoR.TenSoR = frmMain.t
+        t.dsTenSoR.Tables("VersDates").Rows.Add(6, "2007/2008", New Date(2007, 9, 1))
+        t.dsTenSoR.Tables("VersDates").Rows.Add(7, "2008/2009", New Date(2008, 9, 1))
+        CalcTests.AddItem(t, 7, 2000000, "S", "Series 20", 0)
+        CalcTests.AddItem(t, 7, 2010100, "", "Excavation", 2000000)
+        CalcTests.AddItem(t, 7, 2010200, "", "Backfill", 2000000)
+        CalcTests.AddContractors(t, 7, {2010100, 2010200}, New Dictionary(Of String, Double()) From {{"Acme", {10.5, -214747.99}}})
+        Using f As frmRatesChange = OpenRatesChange()
+            Click(f, "mnusExportSpreadsheet_Click")
+            Using export As ZaldeTec.frmMivolinExport = Application.OpenForms.OfType(Of ZaldeTec.frmMivolinExport).Single()
+                export.cboVersions.SelectedItem = "2008/2009"
+                export.cboContractors.SelectedIndex = 0
+                Using New ModalAnswers(ModalAnswers.Press("No"))
+                    export.btnExport.PerformClick()
+                End Using
+            End Using
+        End Using
+        Using fs As New FileStream(Path.Combine(root, "Jobs", "Tender for Acme Version 7.xls"), FileMode.Open)
+            Dim sh = New HSSFWorkbook(fs).GetSheet("Acme")
+            Dim rows As List(Of String) = Enumerable.Range(0, sh.LastRowNum + 1).Select(Function(i) If(sh.GetRow(i) Is Nothing, "", String.Join("|", sh.GetRow(i).Cells.Select(Function(c) c.ToString)))).ToList
+            Assert.Equal({"Code|Description|Unit|Rate|Flagged", "||||", "||||", "2000000|Series 20|nr||", "2010100|Excavation|nr|10.5|", "2010200|Backfill|nr||NULL"}, rows.ToArray)
+        End Using
+    End Sub
+
 End Class
