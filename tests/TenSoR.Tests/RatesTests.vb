@@ -305,4 +305,75 @@ Public Class RatesTests
         End Using
     End Sub
 
+    ''' <summary>Version 7 items of work types A and B, and Acme's rates for them; versions 6 to 8 exist.</summary>
+    Private Shared Sub MivolinVersions(ByVal t As Global.TenSoR.TenSoR)
+        For v As Integer = 6 To 8
+            t.dsTenSoR.Tables("VersDates").Rows.Add(v, (2001 + v) & "/" & (2002 + v), New Date(2001 + v, 9, 1))
+        Next
+        For Each v As Integer In {7, 8}
+            t.dsTenSoR.Tables("TheBigTable").Rows.Add(2010100.0, "Excavation", "m3", Nothing, "Dig", "", Nothing, False, "þ" & v, Now, 0, "A")
+            t.dsTenSoR.Tables("TheBigTable").Rows.Add(2010200.0, "Backfill", "m3", Nothing, "Fill", "", Nothing, False, "þ" & v, Now, 0, "B")
+        Next
+        CalcTests.AddContractors(t, 7, {2010100, 2010200}, New Dictionary(Of String, Double()) From {{"Acme", {10, 20}}})
+    End Sub
+
+    ''' <summary>Rates Changes > Mivolin > Check Current Percentages: version 7 lists its work types A and B; the percentage set for A is saved.</summary>
+    <Fact>
+    Public Sub MivolinPercentagesAreSet()
+        OnOwnThread(AddressOf MivolinPercentagesAreSetOnItsThread)
+    End Sub
+
+    Private Sub MivolinPercentagesAreSetOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        MivolinVersions(frmMain.t)
+        Using f As frmRatesChange = OpenRatesChange()
+            Using New ModalAnswers(Sub(d)
+                                       Dim m As frmMivolin = CType(d, frmMivolin)
+                                       m.cboVersions.SelectedItem = "2008/2009"
+                                       Dim items As List(Of cMivolinItem) = m.pnlItems.Controls.OfType(Of cMivolinItem).ToList
+                                       Assert.Equal({"A", "B"}, items.Select(Function(i) i.Band).OrderBy(Function(b) b).ToArray)
+                                       items.Single(Function(i) i.Band = "A").Percentage = 5
+                                       m.btnOK.PerformClick()
+                                   End Sub)
+                Click(f, "mnusCheckPercentages_Click")
+            End Using
+        End Using
+        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
+        tender.Connect(WhichTensor.TenderFile)
+        Assert.Equal({5.0, 0.0}, tender.dsTenSoR.Tables("Mivolin").Select("Vers=7", "Banding").Select(Function(r) CDbl(r("PC"))).ToArray)
+    End Sub
+
+    ''' <summary>Rates Changes > Mivolin > Do Mivolin Uplift from 2008/2009 for Acme: each rate goes up by its work type's percentage for the next version.</summary>
+    <Fact>
+    Public Sub RatesAreUpliftedIntoTheNextVersion()
+        OnOwnThread(AddressOf RatesAreUpliftedIntoTheNextVersionOnItsThread)
+    End Sub
+
+    Private Sub RatesAreUpliftedIntoTheNextVersionOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim t As Global.TenSoR.TenSoR = frmMain.t
+        MivolinVersions(t)
+        t.dsTenSoR.Tables("Mivolin").Rows.Add(8, "A", 10)
+        t.dsTenSoR.Tables("Mivolin").Rows.Add(8, "B", 0)
+        t.Update()
+        Dim answers As New ModalAnswers(Sub(d)
+                                            Dim u As frmMivolinUplift = CType(d, frmMivolinUplift)
+                                            u.cboVersOLD.SelectedItem = "2008/2009"
+                                            u.tvWhichContr.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Acme").Checked = True
+                                            u.btnUplift.PerformClick()
+                                        End Sub, ModalAnswers.Press("OK"), ModalAnswers.Press("OK"))
+        Using f As frmRatesChange = OpenRatesChange()
+            Using answers
+                Click(f, "mnusDoMivolinUplift_Click")
+            End Using
+        End Using
+        Assert.StartsWith("Uplift done.", answers.Seen(2))
+        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
+        tender.Connect(WhichTensor.TenderFile)
+        tender.LoadRatesVersionIfWeNeedTo(8)
+        Assert.Equal({11.0, 20.0}, tender.dsTenSoR.Tables("Rates").Select("Version=8", "Coding").Select(Function(r) CDbl(tender.Decrypt(r("Rate")))).ToArray)
+    End Sub
+
 End Class
