@@ -652,4 +652,35 @@ Public Class JobWindowTests
         Assert.Equal(2010200.0, CDbl(job.dsTenSoR.Tables("JobSheet").Rows.Find("RATE-1")("Code")))
     End Sub
 
+    ''' <summary>Compare: the contractors come ranked; right-clicking Bravo, who doesn't do Backfill, drills into that missing rate.</summary>
+    <Fact>
+    Public Sub ContractorsAreComparedAndMissingRatesShown()
+        OnOwnThread(AddressOf ContractorsAreComparedAndMissingRatesShownOnItsThread)
+    End Sub
+
+    Private Sub ContractorsAreComparedAndMissingRatesShownOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim ranked As New List(Of String), drill As New List(Of String)
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            PricedJob(root, main, f)
+            Using New ModalAnswers(Sub(d)
+                                       Dim cmp As frmCompareRates = CType(d, frmCompareRates)
+                                       Dim dv As DataView = CType(cmp.dgJobResults.DataSource, DataView)
+                                       ranked.AddRange(Enumerable.Range(0, dv.Count).Select(Function(i) CStr(dv(i)("ContName"))))
+                                       Dim cell As Rectangle = cmp.dgJobResults.GetCellBounds(ranked.IndexOf("Bravo"), 1)
+                                       GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(cmp.dgJobResults, {New MouseEventArgs(MouseButtons.Right, 1, cell.X + 2, cell.Y + 2, 0)})
+                                       Assert.Same(cmp.popDrillDown, cmp.dgJobResults.ContextMenu)
+                                       Click(cmp, "popDrillDown_Popup", cmp.popDrillDown)
+                                       drill.AddRange(cmp.popDrillDown.MenuItems.Cast(Of MenuItem).Select(Function(m) m.Text))
+                                       cmp.btnExit.PerformClick()
+                                   End Sub)
+                f.mnusCompareRates_Click(Nothing, EventArgs.Empty)
+            End Using
+        End Using
+        Assert.Equal({"Alpha", "Bravo"}, ranked.ToArray)
+        Assert.Equal({"Bravo", "-", "DD - 1 of 2010200 (Backfill)", "-", "Done"}, drill.ToArray)
+    End Sub
+
 End Class

@@ -359,4 +359,32 @@ Public Class MainWindowTests
         Assert.Single(tender.dsTenSoR.Tables("Rates").Select("ContID=" & ids("Delta")))
     End Sub
 
+    ''' <summary>Tools > Edit Contractor: Alpha's ranking for version 15 is changed on its spinner and saved.</summary>
+    <Fact>
+    Public Sub ContractorRankingIsSet()
+        OnOwnThread(AddressOf ContractorRankingIsSetOnItsThread)
+    End Sub
+
+    Private Sub ContractorRankingIsSetOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        CalcTests.AddContractors(frmMain.t, 5, {2010100}, New Dictionary(Of String, Double()) From {{"Alpha", {7}}, {"Bravo", {9}}})
+        Using main As frmMain = NewMain()
+            Using New ModalAnswers(Sub(d)
+                                       Dim ed As frmDLGEditContractor = CType(d, frmDLGEditContractor)
+                                       ed.dgvContractors.ClearSelection()
+                                       ed.dgvContractors.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("ContName").Value) = "Alpha").Selected = True
+                                       Dim rank As cMivolinItem = Assert.Single(ed.pnlRankings.Controls.OfType(Of cMivolinItem))
+                                       Assert.Equal("15", rank.Band)
+                                       rank.NumericUpDown1.Value = 3
+                                       ModalAnswers.Press("OK")(d)
+                                   End Sub)
+                Click(main, "mnusEditContractor_Click")
+            End Using
+        End Using
+        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
+        tender.Connect(WhichTensor.TenderFile)
+        Assert.Equal("#15þ3", tender.dsTenSoR.Tables("Contractors").Select("ContName='Alpha'")(0)("Rankings"))
+    End Sub
+
 End Class
