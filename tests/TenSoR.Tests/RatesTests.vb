@@ -376,4 +376,43 @@ Public Class RatesTests
         Assert.Equal({11.0, 20.0}, tender.dsTenSoR.Tables("Rates").Select("Version=8", "Coding").Select(Function(r) CDbl(tender.Decrypt(r("Rate")))).ToArray)
     End Sub
 
+    ''' <summary>Tools > SoR: an item edited in the child rows is saved, and saved again after a second edit; the version's description is edited and saved.</summary>
+    <Fact>
+    Public Sub ScheduleItemsAndVersionAreEditedAndSaved()
+        OnOwnThread(AddressOf ScheduleItemsAndVersionAreEditedAndSavedOnItsThread)
+    End Sub
+
+    Private Sub ScheduleItemsAndVersionAreEditedAndSavedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim t As Global.TenSoR.TenSoR = frmMain.t
+        t.dsTenSoR.Tables("TheBigTable").Rows.Add(2000000.0, "Series 20", Nothing, Nothing, "Series 20", "S", Nothing, False, "þ5", Now, 0)
+        t.dsTenSoR.Tables("TheBigTable").Rows.Add(2010100.0, "Excavation", "m3", Nothing, "Dig", "", Nothing, False, "þ5", Now, 2000000)
+        t.Update()
+        Dim stored As Func(Of String, Object) = Function(pSelect)
+                                                   Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
+                                                   tender.Connect(WhichTensor.TenderFile)
+                                                   Return tender.dsTenSoR.Tables(pSelect.Split(":"c)(0)).Select(pSelect.Split(":"c)(1))(0)(pSelect.Split(":"c)(2))
+                                               End Function
+        Using main As frmMain = NewMain()
+            Dim f As frmSoR = OpenSoR(main)
+            f.cboVersions.SelectedItem = "2006/2007"
+            Dim parent As DataView = CType(f.DataGrid1.DataSource, DataView), child As DataView = CType(f.DataGrid2.DataSource, DataView)
+            f.DataGrid1.CurrentRowIndex = Enumerable.Range(0, parent.Count).First(Function(i) CDbl(parent(i)("Coding")) = 2000000)
+            For Each text As String In {"Excavate", "Excavate by hand"}
+                child(0)("Description") = text
+                Click(f, "mnusSaveSoRChanges_Click")
+                Assert.Equal(text, stored("TheBigTable:Coding=2010100:Description"))
+            Next
+            Using New ModalAnswers(Sub(d)
+                                       CType(d, frmDLGEditSoRVersion).txtVersionDescr.Text = "2006/07"
+                                       ModalAnswers.Press("OK")(d)
+                                   End Sub)
+                Click(f, "mnusEditVersion_Click")
+            End Using
+            Click(f, "mnusSaveSoRChanges_Click")
+        End Using
+        Assert.Equal("2006/07", stored("VersDates:Vers=5:Descr"))
+    End Sub
+
 End Class
