@@ -138,6 +138,18 @@ Partial Public Class frmSoR
         SettingDisplay = False
     End Sub
 
+    ''' <summary>
+    ''' MarkedUpBy with the whole entry pFrom (a group and its ending, as "7>") replaced by pTo. An
+    ''' entry of another group that ends the same way, as "17>", stays.
+    ''' </summary>
+    Private Function ReplaceMarkUpEntry(ByVal pMarkedUpBy As String, ByVal pFrom As String, ByVal pTo As String) As String
+        Dim s As String = String.Empty
+        For Each sEntry As String In myT.getIndividualMarkups(pMarkedUpBy)
+            s &= If(sEntry = pFrom, pTo, sEntry)
+        Next
+        Return s
+    End Function
+
     Private Sub RefreshScreen(ByVal iCurrRow As Integer)
         If selectedDG Is DataGrid1 Then
             With myBMB
@@ -264,11 +276,11 @@ Partial Public Class frmSoR
                             Dim dRV As DataRowView
                             For Each dRV In dv
                                 If iNew = -999 Then
-                                    dRV("MarkedUpBy") = dRV("MarkedUpBy").ToString.Replace(strOriginal & "|", String.Empty).Replace(strOriginal & ">", String.Empty)
+                                    dRV("MarkedUpBy") = ReplaceMarkUpEntry(ReplaceMarkUpEntry(dRV("MarkedUpBy").ToString, strOriginal & "|", String.Empty), strOriginal & ">", String.Empty)
                                 Else
                                     ' Renaming group 7 to 9 turns "3|7>" into "3|9>". With no new
                                     ' group, the branch above turns it into "3|".
-                                    dRV("MarkedUpBy") = dRV("MarkedUpBy").ToString.Replace(strOriginal & "|", iNew.ToString("#") & "|").Replace(strOriginal & ">", iNew.ToString("#") & ">")
+                                    dRV("MarkedUpBy") = ReplaceMarkUpEntry(ReplaceMarkUpEntry(dRV("MarkedUpBy").ToString, strOriginal & "|", iNew.ToString("#") & "|"), strOriginal & ">", iNew.ToString("#") & ">")
                                 End If
                             Next dRV
                         End If
@@ -336,7 +348,7 @@ Partial Public Class frmSoR
                     If dRV("Heads").ToString.Trim = String.Empty AndAlso dRV("Coding") <> fCoding Then
                         ' A rate counts as affected when its MarkedUpBy holds this group with
                         ' either ending.
-                        If dRV("MarkedUpBy").ToString.Contains(strValue & "|") Or dRV("MarkedUpBy").ToString.Contains(strValue & ">") Then
+                        If myT.getIndividualMarkups(dRV("MarkedUpBy").ToString).Contains(strValue & "|") Or myT.getIndividualMarkups(dRV("MarkedUpBy").ToString).Contains(strValue & ">") Then
                             lbMarkUps_Affects.Items.Add(String.Format(dRV("Coding"), "0000000"))
                             iRatesAffected += 1
                         Else
@@ -402,7 +414,7 @@ Partial Public Class frmSoR
                     dr = dv(0)
                     ' The group is appended with ">" only once, so repeated moves do not duplicate
                     ' the entry.
-                    If Not dr("MarkedUpBy").ToString.Contains(strMark) Then
+                    If Not myT.getIndividualMarkups(dr("MarkedUpBy").ToString).Contains(strMark) Then
                         dr("MarkedUpBy") = dr("MarkedUpBy").ToString & strMark
                     End If
                 End If
@@ -439,12 +451,12 @@ Partial Public Class frmSoR
                     strMark = selectedDV(i)("MarkUp") & ">"
                     ' Both endings are removed, so the rate leaves the list whichever way it was
                     ' added.
-                    If dr("MarkedUpBy").ToString.Contains(strMark) Then
-                        dr("MarkedUpBy") = dr("MarkedUpBy").ToString.Replace(strMark, String.Empty)
+                    If myT.getIndividualMarkups(dr("MarkedUpBy").ToString).Contains(strMark) Then
+                        dr("MarkedUpBy") = ReplaceMarkUpEntry(dr("MarkedUpBy").ToString, strMark, String.Empty)
                     End If
                     strMark = selectedDV(i)("MarkUp") & "|"
-                    If dr("MarkedUpBy").ToString.Contains(strMark) Then
-                        dr("MarkedUpBy") = dr("MarkedUpBy").ToString.Replace(strMark, String.Empty)
+                    If myT.getIndividualMarkups(dr("MarkedUpBy").ToString).Contains(strMark) Then
+                        dr("MarkedUpBy") = ReplaceMarkUpEntry(dr("MarkedUpBy").ToString, strMark, String.Empty)
                     End If
                 End If
             Next

@@ -142,7 +142,7 @@ Partial Public Class frmSoR
                 s = selectedDV.Item(idx).Item("MarkedUpBy").ToString
                 ' New entries always take the ">" separator; btnMarkUps_MakeExclusive_Click
                 ' switches it to "|" and back.
-                If Not s.Contains(cd) Then
+                If Not myT.getIndividualMarkups(s).Contains(cd & ">") AndAlso Not myT.getIndividualMarkups(s).Contains(cd & "|") Then
                     'Add the markupby code to the markedup by string.
                     s &= cd & ">"
                 End If
@@ -166,7 +166,7 @@ Partial Public Class frmSoR
                 'Get the existing markedup by string.
                 s = selectedDV.Item(idx).Item("MarkedUpBy").ToString
                 'In case it is already there, remove it.
-                s = s.Replace(cd & ">", String.Empty).Replace(cd & "|", String.Empty)
+                s = ReplaceMarkUpEntry(ReplaceMarkUpEntry(s, cd & ">", String.Empty), cd & "|", String.Empty)
                 selectedDV.Item(idx).Item("MarkedUpBy") = s
             Next
         Catch ex As Exception
@@ -211,10 +211,10 @@ Partial Public Class frmSoR
             ridx = selectedDG.CurrentRowIndex
             ' A markup held as "12>" becomes "12|", and "12|" becomes "12>". The parsing above
             ' strips " & stop", so both list forms yield the bare code.
-            If selectedDV.Item(selectedDG.CurrentRowIndex).Item("MarkedUpBy").ToString.Contains(sMarkup & ">") Then
-                selectedDV.Item(selectedDG.CurrentRowIndex).Item("MarkedUpBy") = selectedDV.Item(selectedDG.CurrentRowIndex).Item("MarkedUpBy").ToString.Replace(sMarkup & ">", sMarkup & "|")
+            If myT.getIndividualMarkups(selectedDV.Item(selectedDG.CurrentRowIndex).Item("MarkedUpBy").ToString).Contains(sMarkup & ">") Then
+                selectedDV.Item(selectedDG.CurrentRowIndex).Item("MarkedUpBy") = ReplaceMarkUpEntry(selectedDV.Item(selectedDG.CurrentRowIndex).Item("MarkedUpBy").ToString, sMarkup & ">", sMarkup & "|")
             Else
-                selectedDV.Item(selectedDG.CurrentRowIndex).Item("MarkedUpBy") = selectedDV.Item(selectedDG.CurrentRowIndex).Item("MarkedUpBy").ToString.Replace(sMarkup & "|", sMarkup & ">")
+                selectedDV.Item(selectedDG.CurrentRowIndex).Item("MarkedUpBy") = ReplaceMarkUpEntry(selectedDV.Item(selectedDG.CurrentRowIndex).Item("MarkedUpBy").ToString, sMarkup & "|", sMarkup & ">")
             End If
         Catch ex As Exception
             If System.Diagnostics.Debugger.IsAttached Then Stop

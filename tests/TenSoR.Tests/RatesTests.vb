@@ -415,4 +415,32 @@ Public Class RatesTests
         Assert.Equal("2006/07", stored("VersDates:Vers=5:Descr"))
     End Sub
 
+    ''' <summary>Tools > SoR, mark-up group 7: it affects the rate marked up by 7, not the one marked up by 17; moved to "affects", that rate gains 7 beside its 17.</summary>
+    <Fact>
+    Public Sub MarkUpGroupAffectsItsOwnRates()
+        OnOwnThread(AddressOf MarkUpGroupAffectsItsOwnRatesOnItsThread)
+    End Sub
+
+    Private Sub MarkUpGroupAffectsItsOwnRatesOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim t As Global.TenSoR.TenSoR = frmMain.t
+        CalcTests.AddItem(t, 5, 2000000, "S", "Series 20", 0)
+        CalcTests.AddItem(t, 5, 2010100, "", "Traffic", 2000000, "A", 7)
+        CalcTests.AddItem(t, 5, 2010200, "", "Excavation", 2000000, "A", Nothing, "7>")
+        CalcTests.AddItem(t, 5, 2010300, "", "Backfill", 2000000, "A", Nothing, "17>")
+        t.Update()
+        Using main As frmMain = NewMain()
+            Dim f As frmSoR = OpenSoR(main)
+            f.cboVersions.SelectedItem = "2006/2007"
+            Dim parent As DataView = CType(f.DataGrid1.DataSource, DataView)
+            f.DataGrid1.CurrentRowIndex = Enumerable.Range(0, parent.Count).First(Function(i) CDbl(parent(i)("Coding")) = 2010100)
+            f.ShowMarkUp(f.DataGrid1)
+            Assert.Equal({"2010200"}, f.lbMarkUps_Affects.Items.Cast(Of Object).Select(Function(o) o.ToString).ToArray)
+            f.lbMarkUps_NotAffects.SelectedItem = f.lbMarkUps_NotAffects.Items.Cast(Of Object).Single(Function(o) o.ToString = "2010300")
+            Click(f, "btnMarkUps_MoveToAffects_Click")
+            Assert.Equal("17>7>", CStr(parent.Table.Select("Coding=2010300")(0)("MarkedUpBy")))
+        End Using
+    End Sub
+
 End Class
