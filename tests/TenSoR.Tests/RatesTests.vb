@@ -443,4 +443,96 @@ Public Class RatesTests
         End Using
     End Sub
 
+    ''' <summary>Tools > SoR, right-click a rate: Make it a Heading (under its series), then Promote the rate below it to a rate heading under that heading.</summary>
+    <Fact>
+    Public Sub ScheduleRowsChangeHeadingLevel()
+        OnOwnThread(AddressOf ScheduleRowsChangeHeadingLevelOnItsThread)
+    End Sub
+
+    Private Sub ScheduleRowsChangeHeadingLevelOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim t As Global.TenSoR.TenSoR = frmMain.t
+        CalcTests.AddItem(t, 5, 2000000, "S", "Series 20", 0)
+        CalcTests.AddItem(t, 5, 2010000, "", "Earthworks", 2000000)
+        CalcTests.AddItem(t, 5, 2010100, "", "Excavation", 2000000)
+        t.Update()
+        Using main As frmMain = NewMain()
+            Dim f As frmSoR = OpenSoR(main)
+            f.cboVersions.SelectedItem = "2006/2007"
+            Dim parent As DataView = CType(f.DataGrid1.DataSource, DataView)
+            Dim row As Func(Of Double, DataRow) = Function(c) parent.Table.Select("Coding=" & c & " AND Notes='þ5'")(0)
+            f.DataGrid1.CurrentRowIndex = Enumerable.Range(0, parent.Count).First(Function(i) CDbl(parent(i)("Coding")) = 2010000)
+            Click(f, "mnuMakeMeAHeading_Click")
+            Assert.Equal({"H", "2000000"}, {CStr(row(2010000)("Heads")), CStr(row(2010000)("CodeParent"))})
+            f.DataGrid1.CurrentRowIndex = Enumerable.Range(0, parent.Count).First(Function(i) CDbl(parent(i)("Coding")) = 2010100)
+            Click(f, "mnuPromote_Click")
+            Assert.Equal({"RH", "2010000"}, {CStr(row(2010100)("Heads")), CStr(row(2010100)("CodeParent"))})
+        End Using
+    End Sub
+
+    ''' <summary>Tools > SoR, a rate's mark-up settings: made a new mark-up group, given calculation method C and "applies to" Site; the next rate copies them with Copy Calculation/Markup from previous Row.</summary>
+    <Fact>
+    Public Sub RateMarkUpSettingsAreSetAndCopied()
+        OnOwnThread(AddressOf RateMarkUpSettingsAreSetAndCopiedOnItsThread)
+    End Sub
+
+    Private Sub RateMarkUpSettingsAreSetAndCopiedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim t As Global.TenSoR.TenSoR = frmMain.t
+        CalcTests.AddItem(t, 5, 2000000, "S", "Series 20", 0)
+        CalcTests.AddItem(t, 5, 2010100, "", "Traffic", 2000000, "A", 4)
+        CalcTests.AddItem(t, 5, 2010200, "", "Lights", 2000000, "A")
+        CalcTests.AddItem(t, 5, 2010300, "", "Signs", 2000000, "A")
+        t.Update()
+        Using main As frmMain = NewMain()
+            Dim f As frmSoR = OpenSoR(main)
+            f.cboVersions.SelectedItem = "2006/2007"
+            Dim parent As DataView = CType(f.DataGrid1.DataSource, DataView)
+            Dim row As Func(Of Double, DataRow) = Function(c) parent.Table.Select("Coding=" & c & " AND Notes='þ5'")(0)
+            Dim pick As Action(Of Double) = Sub(c)
+                                                f.DataGrid1.CurrentRowIndex = Enumerable.Range(0, parent.Count).First(Function(i) CDbl(parent(i)("Coding")) = c)
+                                                f.ShowMarkUp(f.DataGrid1)
+                                            End Sub
+            pick(2010200)
+            f.cboMarkUps_MarkUpGroup.SelectedItem = "Make into New Mark Up item"
+            f.cboMarkUps_CalcMethod.SelectedIndex = f.cboMarkUps_CalcMethod.Items.Cast(Of Object).ToList.FindIndex(Function(o) o.ToString.StartsWith("C -"))
+            f.cboMarkUps_ApplyTo.SelectedItem = "S - Site"
+            Assert.Equal({"5", "C", "S"}, {CStr(row(2010200)("MarkUp")), CStr(row(2010200)("CalcMethod")), CStr(row(2010200)("ApplyTo"))})
+            pick(2010300)
+            Click(f, "mnuCopyCalcMarkupFromPrevRow_Click")
+            Assert.Equal({"5", "C", "S"}, {CStr(row(2010300)("MarkUp")), CStr(row(2010300)("CalcMethod")), CStr(row(2010300)("ApplyTo"))})
+        End Using
+    End Sub
+
+    ''' <summary>Tools > SoR: choosing the version titles the window and lists its rows; typing a parent code and Enter filters to that parent's rows.</summary>
+    <Fact>
+    Public Sub ScheduleIsBrowsedAndFiltered()
+        OnOwnThread(AddressOf ScheduleIsBrowsedAndFilteredOnItsThread)
+    End Sub
+
+    Private Sub ScheduleIsBrowsedAndFilteredOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim t As Global.TenSoR.TenSoR = frmMain.t
+        CalcTests.AddItem(t, 4, 2000000, "S", "Old series", 0)
+        CalcTests.AddItem(t, 5, 2000000, "S", "Series 20", 0)
+        CalcTests.AddItem(t, 5, 2010100, "", "Excavation", 2000000)
+        CalcTests.AddItem(t, 5, 3000000, "S", "Series 30", 0)
+        t.Update()
+        Using main As frmMain = NewMain()
+            Dim f As frmSoR = OpenSoR(main)
+            f.cboVersions.SelectedItem = "2006/2007"
+            Click(f, "cboVersions_SelectionChangeCommitted")
+            Assert.StartsWith("Schedule : 2006/2007", f.Text)
+            Dim parent As DataView = CType(f.DataGrid1.DataSource, DataView)
+            Dim codes As Func(Of Double()) = Function() Enumerable.Range(0, parent.Count).Select(Function(i) CDbl(parent(i)("Coding"))).OrderBy(Function(c) c).ToArray
+            Assert.Equal({2000000.0, 2010100.0, 3000000.0}, codes())
+            f.cboParent.Text = "2000000"
+            f.GetType.GetMethod("cboParent_KeyUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f.cboParent, New KeyEventArgs(Keys.Enter)})
+            Assert.Equal({2010100.0}, codes())
+        End Using
+    End Sub
+
 End Class
