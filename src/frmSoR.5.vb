@@ -58,8 +58,10 @@ Partial Public Class frmSoR
 
                     For Each drv In MarkupFilteredDV
                         'Look for extra issues
-                        If .FindString("(" & drv.Item("MarkUp")) > -1 Then
-                            .Items(.FindString("(" & drv.Item("MarkUp"))) &= drv.Item("Coding") & " - "
+                        ' An entry starts "(12)" or "(12 & stop)"; "(1" alone would also find "(12".
+                        Dim iFound As Integer = Math.Max(.FindString("(" & drv.Item("MarkUp") & ")"), .FindString("(" & drv.Item("MarkUp") & " &"))
+                        If iFound > -1 Then
+                            .Items(iFound) &= drv.Item("Coding") & " - "
                         Else
                             If CMfromStored.AllowAnother Then
                                 'Not sure this case exists
@@ -105,8 +107,8 @@ Partial Public Class frmSoR
                         'do nothing as this is a text/subheading row
                         'basically signals the start of the indirects?
                     Else
-                        If .FindString("(" & drv.Item("MarkUp")) > -1 Then
-                            .Items(.FindString("(" & drv.Item("MarkUp"))) &= drv.Item("Coding") & " - "
+                        If .FindString("(" & drv.Item("MarkUp") & ")") > -1 Then
+                            .Items(.FindString("(" & drv.Item("MarkUp") & ")")) &= drv.Item("Coding") & " - "
                         Else
                             .Items.Add("(" & drv.Item("MarkUp") & ")" & " - " & drv.Item("Coding") & " - ")
                         End If

@@ -535,4 +535,37 @@ Public Class RatesTests
         End Using
     End Sub
 
+    ''' <summary>Tools > SoR, a rate marked up by 17: group 1 is added to what affects it and listed on its own, then toggled from stopping to letting further mark-ups on; 17 is left as it was.</summary>
+    <Fact>
+    Public Sub MarkUpsAffectingARateAreChosen()
+        OnOwnThread(AddressOf MarkUpsAffectingARateAreChosenOnItsThread)
+    End Sub
+
+    Private Sub MarkUpsAffectingARateAreChosenOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim t As Global.TenSoR.TenSoR = frmMain.t
+        CalcTests.AddItem(t, 5, 2000000, "S", "Series 20", 0)
+        CalcTests.AddItem(t, 5, 2010100, "", "Traffic", 2000000, "A", 1)
+        CalcTests.AddItem(t, 5, 2010200, "", "Lights", 2000000, "A", 17)
+        CalcTests.AddItem(t, 5, 2010300, "", "Excavation", 2000000, "A", Nothing, "17>")
+        t.Update()
+        Using main As frmMain = NewMain()
+            Dim f As frmSoR = OpenSoR(main)
+            f.cboVersions.SelectedItem = "2006/2007"
+            Dim parent As DataView = CType(f.DataGrid1.DataSource, DataView)
+            f.DataGrid1.CurrentRowIndex = Enumerable.Range(0, parent.Count).First(Function(i) CDbl(parent(i)("Coding")) = 2010300)
+            f.ShowMarkUp(f.DataGrid1)
+            f.lbMarkUps_NotAffectedBy.SelectedItem = f.lbMarkUps_NotAffectedBy.Items.Cast(Of Object).Single(Function(o) o.ToString.StartsWith("(1)"))
+            Click(f, "btnMarkUps_MoveToAffectedBy_Click")
+            Dim rate As DataRow = parent.Table.Select("Coding=2010300 AND Notes='þ5'")(0)
+            Assert.Equal("17>1>", rate("MarkedUpBy"))
+            f.ShowMarkUp(f.DataGrid1)
+            Assert.Equal({"(17 & stop) - 2010200 - ", "(1 & stop) - 2010100 - "}, f.lbMarkUps_AffectedBy.Items.Cast(Of Object).Select(Function(o) o.ToString).ToArray)
+            f.lbMarkUps_AffectedBy.SelectedIndex = 1
+            Click(f, "btnMarkUps_MakeExclusive_Click")
+            Assert.Equal("17>1|", rate("MarkedUpBy"))
+        End Using
+    End Sub
+
 End Class
