@@ -568,4 +568,24 @@ Public Class RatesTests
         End Using
     End Sub
 
+    ''' <summary>Rates Changes > Import: a file named .xls that is not a workbook is refused with the window's own message.</summary>
+    <Fact>
+    Public Sub FileThatIsNotAWorkbookIsRefused()
+        OnOwnThread(AddressOf FileThatIsNotAWorkbookIsRefusedOnItsThread)
+    End Sub
+
+    Private Sub FileThatIsNotAWorkbookIsRefusedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim sFile As String = Path.Combine(root, "notes.xls")
+        File.WriteAllText(sFile, "Rates to follow")
+        Dim answers As New ModalAnswers(ModalAnswers.Choose(sFile), ModalAnswers.Press("OK"))
+        Using f As frmRatesChange = OpenRatesChange()
+            Using answers
+                f.btnImportSpread.PerformClick()
+            End Using
+        End Using
+        Assert.StartsWith("Sorry. The following error occurred: ", answers.Seen(1))
+    End Sub
+
 End Class
