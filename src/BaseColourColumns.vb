@@ -101,6 +101,11 @@ Inherits BaseTextBoxColumn
     ''' table must have a Heads column.
     ''' </summary>
     Protected Overrides Sub Paint(ByVal g As System.Drawing.Graphics, ByVal bounds As System.Drawing.Rectangle, ByVal source As System.Windows.Forms.CurrencyManager, ByVal rowNum As Integer, ByVal backBrush As System.Drawing.Brush, ByVal foreBrush As System.Drawing.Brush, ByVal alignToRight As Boolean)
+        ' Mono paints the grid's empty new-row line through here too; it has no row to colour.
+        If rowNum >= source.Count Then
+            MyBase.Paint(g, bounds, source, rowNum, backBrush, foreBrush, alignToRight)
+            Exit Sub
+        End If
         Dim CurRow As DataRow = CType(source.List, DataView).Item(rowNum).Row
         Dim Seldet As Boolean
         ' A selected row is recognised by a back brush that matches the selection colour. It keeps
