@@ -683,4 +683,47 @@ Public Class JobWindowTests
         Assert.Equal({"Bravo", "-", "DD - 1 of 2010200 (Backfill)", "-", "Done"}, drill.ToArray)
     End Sub
 
+    ''' <summary>Compare > Produce Spreadsheet for a version 15 job: the priced MiniBill carries the site mark-up line and the job, site and subsite totals.</summary>
+    <Fact>
+    Public Sub Version15MiniBillCarriesMarkUpsAndTotals()
+        OnOwnThread(AddressOf Version15MiniBillCarriesMarkUpsAndTotalsOnItsThread)
+    End Sub
+
+    Private Sub Version15MiniBillCarriesMarkUpsAndTotalsOnItsThread()
+        Dim root As String = NewTenderFolders()
+        For Each template As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "data", "Tenders"), "Template*.xls")
+            File.Copy(template, Path.Combine(root, "Tenders", Path.GetFileName(template)))
+        Next
+        StartUp(root)
+        Dim t As Global.TenSoR.TenSoR = frmMain.t
+        t.dsTenSoR.Tables("VersDates").Rows.Add(15, "2026/2027", New Date(2026, 9, 1))
+        CalcTests.AddItem(t, 15, 1000000, "S", "Series 1", 0)
+        CalcTests.AddItem(t, 15, 1000100, "", "Kerb", 1000000, "A", Nothing, "1>")
+        CalcTests.AddItem(t, 15, 1000500, "", "Site markup", 1000000, "D", 1, "", "S")
+        CalcTests.AddContractors(t, 15, {1000100, 1000500}, New Dictionary(Of String, Double()) From {{"Alpha", {10, 500}}, {"Bravo", {12, 1000}}})
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            Dim ss() As String = CalcTests.OpenJobWithSite(f, main, root)
+            CalcTests.PriceJob(f, New Dictionary(Of Double, Object()) From {{1000100, {ss(0), 10}}, {1000500, {ss(1), 1}}})
+            Dim answers As New ModalAnswers(Sub(d)
+                                                Dim cmp As frmCompareRates = CType(d, frmCompareRates)
+                                                Dim dv As DataView = CType(cmp.dgJobResults.DataSource, DataView)
+                                                cmp.dgJobResults.CurrentRowIndex = Enumerable.Range(0, dv.Count).First(Function(i) CStr(dv(i)("ContName")) = "Alpha")
+                                                cmp.btnChooseThis.PerformClick()
+                                            End Sub, ModalAnswers.Press("Yes"), ModalAnswers.Press("No"))
+            Using answers
+                f.mnusCompareRates_Click(Nothing, EventArgs.Empty)
+            End Using
+        End Using
+        Using fs As New FileStream(Path.Combine(root, "Jobs", "JobSS", "CALC MiniBill(Rates).xls"), FileMode.Open)
+            Dim sh = New NPOI.HSSF.UserModel.HSSFWorkbook(fs).GetSheet("MiniBill")
+            Dim rows As List(Of String) = Enumerable.Range(1, sh.LastRowNum).Select(Function(i) String.Join("|", sh.GetRow(i).Cells.Select(Function(c) c.ToString))).ToList
+            ' Kerb 10 x 10 = 100 in North; the site mark-up 500/10000 of it, 5; 105 for the site and the job.
+            Assert.Contains("||1000500|Site markup|Site markup|1|nr||500|5.00", rows)
+            Assert.Contains("||1000100|Kerb|Kerb|10|nr||10|100", rows)
+            Assert.EndsWith("105.00", rows.First(Function(r) r.StartsWith("High Street|")).TrimEnd("|"c))
+            Assert.EndsWith("100.00", rows.First(Function(r) r.StartsWith("|North|")).TrimEnd("|"c))
+        End Using
+    End Sub
+
 End Class
