@@ -393,8 +393,9 @@ Partial Public Class frmJobs
         Console.WriteLine()
 
         Me.iCountOfContr = myTenSorJobs.dsTenSoR.Tables("Contractors").Rows.Count
-        ' ReDim with the count gives count+1 slots (0 to count) and keeps existing entries.
-        ReDim Preserve aryContrs(Me.iCountOfContr)
+        ' ReDim with the count gives count+1 slots (0 to count) and keeps existing entries. Slot 1
+        ' is there even with no contractors, as the sum boxes read it to say nothing is priced.
+        ReDim Preserve aryContrs(Math.Max(Me.iCountOfContr, 1))
         Me.ProgressBar1.Value += 1
         ToolTip1.SetToolTip(Me.ProgressBar1, "Loading Schedule of Rates")
 

@@ -726,4 +726,24 @@ Public Class JobWindowTests
         End Using
     End Sub
 
+    ''' <summary>File > Close Job on a new job with a site and no lines, before any contractor has tendered: the window closes.</summary>
+    <Fact>
+    Public Sub NewJobClosesBeforeAnyContractorHasTendered()
+        OnOwnThread(AddressOf NewJobClosesBeforeAnyContractorHasTenderedOnItsThread)
+    End Sub
+
+    Private Sub NewJobClosesBeforeAnyContractorHasTenderedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As frmJobs = EmptyJob(root, main)
+            CalcTests.Invoke(f, "CreateSite", "Mill Lane")
+            f.mnusSaveJob_Click(Nothing, EventArgs.Empty)
+            Dim closed As Boolean = False
+            AddHandler f.FormClosed, Sub() closed = True
+            Click(f, "MenuItem7_Click")
+            Assert.True(closed)
+        End Using
+    End Sub
+
 End Class
