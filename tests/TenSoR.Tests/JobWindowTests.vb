@@ -43,8 +43,7 @@ Public Class JobWindowTests
             Dim line As DataRow = v.myTenSorJobs.dsTenSoR.Tables("JobSheet").Select("Code=2010100")(0)
             line("Valuation") = 4
             v.mnusSaveJob_Click(Nothing, EventArgs.Empty)
-            Dim job As New Global.TenSoR.TenSoR With {.DataPath = Path.Combine(root, "Jobs") & "\", .JobFile = "CALC.mdb"}
-            job.Connect(WhichTensor.JobFile)
+            Dim job As Global.TenSoR.TenSoR = SavedJob(root, "CALC.mdb")
             Assert.True(CBool(job.dsTenSoR.Tables("JobDetails").Rows(0)("Awarded")))
             Assert.Equal(alpha, CInt(job.dsTenSoR.Tables("JobDetails").Rows(0)("AwardedTo")))
             Assert.Equal(1, CInt(job.dsTenSoR.Tables("ValDetail").Rows(0)("ValuationNo")))
@@ -155,8 +154,7 @@ Public Class JobWindowTests
             Dim args() As Object = {Message.Create(main.Handle, &H100, New IntPtr(Keys.S), IntPtr.Zero), Keys.Control Or Keys.S}
             Assert.True(CBool(GetType(frmMain).GetMethod("ProcessCmdKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(main, args)))
         End Using
-        Dim job As New Global.TenSoR.TenSoR With {.DataPath = Path.Combine(root, "Jobs") & "/", .JobFile = "KEYS0001.mdb"}
-        job.Connect(WhichTensor.JobFile)
+        Dim job As Global.TenSoR.TenSoR = SavedJob(root, "KEYS0001.mdb")
         Assert.Single(job.dsTenSoR.Tables("Sites").Select("SiteName='Mill Lane'"))
     End Sub
 
@@ -291,8 +289,7 @@ Public Class JobWindowTests
             Assert.Equal(1367.25, CDbl(t.Decrypt(t.dsTenSoR.Tables("TheBigTable").Select("Coding=2000000.001")(0)("Rate"))))
             f.mnusSaveJob_Click(Nothing, EventArgs.Empty)
         End Using
-        Dim job As New Global.TenSoR.TenSoR With {.DataPath = Path.Combine(root, "Jobs") & "\", .JobFile = "CALC.mdb"}
-        job.Connect(WhichTensor.JobFile)
+        Dim job As Global.TenSoR.TenSoR = SavedJob(root, "CALC.mdb")
         Assert.Equal(2, job.dsTenSoR.Tables("Rates").Select("Coding=2000000.001").Length)
     End Sub
 
@@ -326,8 +323,7 @@ Public Class JobWindowTests
             Assert.Equal("Rate 'Traffic lights' deleted.", answers.Seen(1))
             f.mnusSaveJob_Click(Nothing, EventArgs.Empty)
         End Using
-        Dim job As New Global.TenSoR.TenSoR With {.DataPath = Path.Combine(root, "Jobs") & "\", .JobFile = "CALC.mdb"}
-        job.Connect(WhichTensor.JobFile)
+        Dim job As Global.TenSoR.TenSoR = SavedJob(root, "CALC.mdb")
         Assert.Empty(job.dsTenSoR.Tables("TheBigTable").Select("Coding=2000000.001"))
         Assert.Empty(job.dsTenSoR.Tables("Rates").Select("Coding=2000000.001"))
     End Sub
@@ -647,8 +643,7 @@ Public Class JobWindowTests
                 f.MenuItem1_Click(Nothing, EventArgs.Empty)
             End Using
         End Using
-        Dim job As New Global.TenSoR.TenSoR With {.DataPath = Path.Combine(root, "Jobs") & "\", .JobFile = "SITES.mdb"}
-        job.Connect(WhichTensor.JobFile)
+        Dim job As Global.TenSoR.TenSoR = SavedJob(root, "SITES.mdb")
         Assert.Equal(2010200.0, CDbl(job.dsTenSoR.Tables("JobSheet").Rows.Find("RATE-1")("Code")))
     End Sub
 

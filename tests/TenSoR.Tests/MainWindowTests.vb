@@ -217,8 +217,7 @@ Public Class MainWindowTests
                 Click(main, "mnusEditContractor_Click")
             End Using
         End Using
-        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
-        tender.Connect(WhichTensor.TenderFile)
+        Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
         Assert.Equal("Acme Highways", tender.dsTenSoR.Tables("Contractors").Rows(0)("ContName"))
         Assert.False(tender.dsTenSoR.Tables("Contractors").Columns.Contains("MaxVersion"))
     End Sub
@@ -247,8 +246,7 @@ Public Class MainWindowTests
             Threading.Thread.Sleep(500)
             Assert.Contains("xdg-open: " & sDoc, File.ReadAllText(shown))
         End Using
-        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
-        tender.Connect(WhichTensor.TenderFile)
+        Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
         Assert.Equal(sDoc, tender.dsTenSoR.Tables("Documents").Rows.Find("Conditions")("DocPath"))
     End Sub
 
@@ -279,8 +277,7 @@ Public Class MainWindowTests
             Click(main, "ToolBar_ButtonClick", main.tsbbSortSiteRate)
             Assert.Equal("SSiteID DESC, Code DESC", f.dv.Sort)
         End Using
-        Dim job As New Global.TenSoR.TenSoR With {.DataPath = Path.Combine(root, "Jobs") & "/", .JobFile = "LAST0001.mdb"}
-        job.Connect(WhichTensor.JobFile)
+        Dim job As Global.TenSoR.TenSoR = SavedJob(root, "LAST0001.mdb")
         Assert.Single(job.dsTenSoR.Tables("Sites").Select("SiteName='Station Road'"))
     End Sub
 
@@ -352,8 +349,7 @@ Public Class MainWindowTests
                 Click(main, "mnusEditContractor_Click")
             End Using
         End Using
-        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
-        tender.Connect(WhichTensor.TenderFile)
+        Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
         Assert.Equal({"Delta"}, tender.dsTenSoR.Tables("Contractors").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("ContName"))).ToArray)
         Assert.Empty(tender.dsTenSoR.Tables("Rates").Select("ContID=" & ids("Charlie")))
         Assert.Single(tender.dsTenSoR.Tables("Rates").Select("ContID=" & ids("Delta")))
@@ -382,8 +378,7 @@ Public Class MainWindowTests
                 Click(main, "mnusEditContractor_Click")
             End Using
         End Using
-        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
-        tender.Connect(WhichTensor.TenderFile)
+        Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
         Assert.Equal("#15þ3", tender.dsTenSoR.Tables("Contractors").Select("ContName='Alpha'")(0)("Rankings"))
     End Sub
 

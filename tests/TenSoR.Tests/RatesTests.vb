@@ -61,8 +61,7 @@ Public Class RatesTests
             End Using
             Assert.StartsWith("Couldn't find the contractor 'Acme Roads'", answers.Seen(0))
         End Using
-        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
-        tender.Connect(WhichTensor.TenderFile)
+        Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
         Dim id As Object = Assert.Single(tender.dsTenSoR.Tables("Contractors").Select("ContName='Acme Roads'"))("ContID")
         Dim rate As Func(Of Double, Double) = Function(c) CDbl(tender.Decrypt(tender.dsTenSoR.Tables("Rates").Select("Version=5 AND ContID=" & id & " AND Coding=" & c)(0)("Rate")))
         Assert.Equal({12.5, 1234.5, -999.0}, {rate(2010100), rate(2010200), rate(2010300)})
@@ -156,8 +155,7 @@ Public Class RatesTests
             End Using
             Click(f, "mnusSaveSoRChanges_Click")
         End Using
-        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
-        tender.Connect(WhichTensor.TenderFile)
+        Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
         Dim vers As Integer = CInt(Assert.Single(tender.dsTenSoR.Tables("VersDates").Select("Descr='2027/2028'"))("Vers"))
         Assert.Equal({"Series 20", "Excavation"}, tender.dsTenSoR.Tables("TheBigTable").Select("Notes='þ" & vers & "'", "Coding").Select(Function(r) CStr(r("Description"))).ToArray)
     End Sub
@@ -188,8 +186,7 @@ Public Class RatesTests
             Click(f, "mnusSaveSoRChanges_Click")
         End Using
         Assert.Equal("Removal of '2030/2031' done.", answers.Seen(1))
-        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
-        tender.Connect(WhichTensor.TenderFile)
+        Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
         Assert.Empty(tender.dsTenSoR.Tables("VersDates").Select("Vers=6"))
         Assert.Equal({"þ5"}, tender.dsTenSoR.Tables("TheBigTable").Select("Coding=2010100").Select(Function(r) CStr(r("Notes"))).ToArray)
     End Sub
@@ -219,8 +216,7 @@ Public Class RatesTests
             End Using
             Click(f, "mnusSaveSoRChanges_Click")
         End Using
-        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
-        tender.Connect(WhichTensor.TenderFile)
+        Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
         Assert.Equal(6, tender.dsTenSoR.Tables("VersDates").Rows.Count)
         Dim vers As Integer = CInt(Assert.Single(tender.dsTenSoR.Tables("VersDates").Select("Descr='2031/2032'"))("Vers"))
         Dim items() As DataRow = tender.dsTenSoR.Tables("TheBigTable").Select("Notes='þ" & vers & "'", "Coding")
@@ -243,8 +239,7 @@ Public Class RatesTests
         CalcTests.AddItem(t, 7, 2010100, "", "Excavation", 0)
         Dim ids As Dictionary(Of String, Integer) = CalcTests.AddContractors(t, 7, {2010100}, New Dictionary(Of String, Double()) From {{"Acme", {10}}})
         Dim stored As Func(Of Double) = Function()
-                                           Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
-                                           tender.Connect(WhichTensor.TenderFile)
+                                           Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
                                            tender.LoadRatesVersionIfWeNeedTo(7)
                                            Return CDbl(tender.Decrypt(tender.dsTenSoR.Tables("Rates").Select("Version=7 AND ContID=" & ids("Acme"))(0)("Rate")))
                                        End Function
@@ -339,8 +334,7 @@ Public Class RatesTests
                 Click(f, "mnusCheckPercentages_Click")
             End Using
         End Using
-        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
-        tender.Connect(WhichTensor.TenderFile)
+        Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
         Assert.Equal({5.0, 0.0}, tender.dsTenSoR.Tables("Mivolin").Select("Vers=7", "Banding").Select(Function(r) CDbl(r("PC"))).ToArray)
     End Sub
 
@@ -370,8 +364,7 @@ Public Class RatesTests
             End Using
         End Using
         Assert.StartsWith("Uplift done.", answers.Seen(2))
-        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
-        tender.Connect(WhichTensor.TenderFile)
+        Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
         tender.LoadRatesVersionIfWeNeedTo(8)
         Assert.Equal({11.0, 20.0}, tender.dsTenSoR.Tables("Rates").Select("Version=8", "Coding").Select(Function(r) CDbl(tender.Decrypt(r("Rate")))).ToArray)
     End Sub
@@ -390,8 +383,7 @@ Public Class RatesTests
         t.dsTenSoR.Tables("TheBigTable").Rows.Add(2010100.0, "Excavation", "m3", Nothing, "Dig", "", Nothing, False, "þ5", Now, 2000000)
         t.Update()
         Dim stored As Func(Of String, Object) = Function(pSelect)
-                                                   Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
-                                                   tender.Connect(WhichTensor.TenderFile)
+                                                   Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
                                                    Return tender.dsTenSoR.Tables(pSelect.Split(":"c)(0)).Select(pSelect.Split(":"c)(1))(0)(pSelect.Split(":"c)(2))
                                                End Function
         Using main As frmMain = NewMain()

@@ -53,6 +53,20 @@ Friend Module TestData
         Return main
     End Function
 
+    ''' <summary>The tender database as saved in the test's folders.</summary>
+    Friend Function SavedTender(ByVal root As String) As Global.TenSoR.TenSoR
+        Dim tender As New Global.TenSoR.TenSoR With {.TenderPath = Path.Combine(root, "Tenders") & "/", .TenderFile = "ContTenders.mde"}
+        tender.Connect(Global.TenSoR.WhichTensor.TenderFile)
+        Return tender
+    End Function
+
+    ''' <summary>A job file as saved in the test's Jobs folder.</summary>
+    Friend Function SavedJob(ByVal root As String, ByVal pJobFile As String) As Global.TenSoR.TenSoR
+        Dim job As New Global.TenSoR.TenSoR With {.DataPath = Path.Combine(root, "Jobs") & "/", .JobFile = pJobFile}
+        job.Connect(Global.TenSoR.WhichTensor.JobFile)
+        Return job
+    End Function
+
     Friend Sub CreateHandles(ByVal c As Control)
         c.Handle.ToInt64()
         For Each child As Control In c.Controls
