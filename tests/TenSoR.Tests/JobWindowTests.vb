@@ -741,4 +741,31 @@ Public Class JobWindowTests
         End Using
     End Sub
 
+    ''' <summary>Reports > BoQ Only: the report comes without values for the best contractor, without asking which.</summary>
+    <Fact>
+    Public Sub BoQOnlyReportIsShownWithoutValues()
+        OnOwnThread(AddressOf BoQOnlyReportIsShownWithoutValuesOnItsThread)
+    End Sub
+
+    Private Sub BoQOnlyReportIsShownWithoutValuesOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim report As TenSoRTenderByRateReport = Nothing
+        Using main As frmMain = ShownMainWithJob(root, Nothing)
+            Dim f As New frmJobs
+            PricedJob(root, main, f)
+            Dim answers As New ModalAnswers(Sub(d)
+                                                report = CType(CType(d, PrintPreviewDialog).Document, TenSoRTenderByRateReport)
+                                                d.Close()
+                                            End Sub)
+            Using answers
+                ' As Mono's merged menu bar passes it: a copy of the item.
+                f.mnusRptTenderByRate_Click(f.mnusRptTenderByRateNoValues.CloneMenu, EventArgs.Empty)
+            End Using
+            Assert.Equal(1, answers.Seen.Count)
+        End Using
+        Assert.True(report.IsNoValues)
+        Assert.Equal("Alpha", report.ContName.Text)
+    End Sub
+
 End Class
