@@ -291,7 +291,7 @@ Public Class TensPrintDoc
     ''' it, on a picture of the page, and the picture is printed.
     ''' </summary>
     Protected Overrides Sub OnPrintPage(ByVal e As PrintPageEventArgs)
-        If Type.GetType("Mono.Runtime") Is Nothing OrElse PrintController Is Nothing OrElse PrintController.IsPreview Then
+        If Not OnMono OrElse PrintController Is Nothing OrElse PrintController.IsPreview Then
             MyBase.OnPrintPage(e)
             Return
         End If
@@ -329,7 +329,11 @@ Public Class TensPrintDoc
     End Sub
 End Class
 
-Friend Module PrintUnits
+''' <summary>What differs between the machines the program runs on.</summary>
+Friend Module Host
+    ''' <summary>Whether the program runs on Mono, whose Windows Forms and printing differ from Windows'.</summary>
+    Friend ReadOnly OnMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+
     ''' <summary>Whether this machine's region measures in millimetres rather than inches.</summary>
     Friend Function IsMetric() As Boolean
         Return Globalization.RegionInfo.CurrentRegion.IsMetric
@@ -340,7 +344,7 @@ Friend Module PrintUnits
     ''' its preview controller; there the button prints the document to the printer.
     ''' </summary>
     Friend Sub PrintFromPreview(ByVal pPreview As PrintPreviewDialog)
-        If Type.GetType("Mono.Runtime") Is Nothing Then Exit Sub
+        If Not OnMono Then Exit Sub
         For Each c As Control In pPreview.Controls
             If TypeOf c Is ToolBar Then AddHandler CType(c, ToolBar).ButtonClick, Sub(sender As Object, e As ToolBarButtonClickEventArgs)
                                                                                      If Not Equals(e.Button.Tag, 0) Then Exit Sub

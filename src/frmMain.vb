@@ -730,7 +730,7 @@ Public Class frmMain
         ' menu through it.
         FrmMain = Me
         For Each c As Control In Controls
-            If TypeOf c Is MdiClient AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then AddHandler c.ControlAdded, AddressOf MdiClient_ControlAdded
+            If TypeOf c Is MdiClient AndAlso OnMono Then AddHandler c.ControlAdded, AddressOf MdiClient_ControlAdded
         Next
         mnumFile.Enabled = False
         mnumWindow.Enabled = False
@@ -1850,7 +1850,7 @@ Public Class frmMain
     ' (a click on it, a shortcut or F10) and repainting the bar lets Mono merge the menus as they
     ' are now.
     Private Sub ForgetMergedMenu()
-        If ActiveMdiChild Is Nothing OrElse Type.GetType("Mono.Runtime") Is Nothing Then Exit Sub
+        If ActiveMdiChild Is Nothing OrElse Not OnMono Then Exit Sub
         Dim wm As Object = GetType(Form).GetField("window_manager", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(ActiveMdiChild)
         For Each sCopy As String In New String() {"merged_menu", "maximized_menu"}
             wm.GetType.GetField(sCopy, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(wm, Nothing)
