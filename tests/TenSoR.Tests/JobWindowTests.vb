@@ -582,9 +582,7 @@ Public Class JobWindowTests
 
     Private Sub MiniBillAndBoQSpreadsheetsAreProducedOnItsThread()
         Dim root As String = NewTenderFolders()
-        For Each template As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "data", "Tenders"), "Template*.xls")
-            File.Copy(template, Path.Combine(root, "Tenders", Path.GetFileName(template)))
-        Next
+        CopyTemplates(root)
         StartUp(root)
         Using main As frmMain = NewMain()
             Dim f As New frmJobs
@@ -686,9 +684,7 @@ Public Class JobWindowTests
 
     Private Sub Version15MiniBillCarriesMarkUpsAndTotalsOnItsThread()
         Dim root As String = NewTenderFolders()
-        For Each template As String In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "data", "Tenders"), "Template*.xls")
-            File.Copy(template, Path.Combine(root, "Tenders", Path.GetFileName(template)))
-        Next
+        CopyTemplates(root)
         StartUp(root)
         Dim t As Global.TenSoR.TenSoR = frmMain.t
         t.dsTenSoR.Tables("VersDates").Rows.Add(15, "2026/2027", New Date(2026, 9, 1))

@@ -100,6 +100,12 @@ Public Class RatesTests
         Return f
     End Function
 
+    ''' <summary>Makes the schedule row of this code the current one in the upper grid, as a click on it does.</summary>
+    Private Shared Sub SelectScheduleRow(ByVal f As frmSoR, ByVal pCode As Double)
+        Dim rows As DataView = CType(f.DataGrid1.DataSource, DataView)
+        f.DataGrid1.CurrentRowIndex = Enumerable.Range(0, rows.Count).First(Function(i) CDbl(rows(i)("Coding")) = pCode)
+    End Sub
+
     ''' <summary>Tools > SoR > Produce Spreadsheet: the chosen version's schedule is written to a new workbook with a blank Rate column.</summary>
     <Fact>
     Public Sub ScheduleSpreadsheetIsProduced()
@@ -389,8 +395,8 @@ Public Class RatesTests
         Using main As frmMain = NewMain()
             Dim f As frmSoR = OpenSoR(main)
             f.cboVersions.SelectedItem = "2006/2007"
-            Dim parent As DataView = CType(f.DataGrid1.DataSource, DataView), child As DataView = CType(f.DataGrid2.DataSource, DataView)
-            f.DataGrid1.CurrentRowIndex = Enumerable.Range(0, parent.Count).First(Function(i) CDbl(parent(i)("Coding")) = 2000000)
+            Dim child As DataView = CType(f.DataGrid2.DataSource, DataView)
+            SelectScheduleRow(f, 2000000)
             For Each text As String In {"Excavate", "Excavate by hand"}
                 child(0)("Description") = text
                 Click(f, "mnusSaveSoRChanges_Click")
@@ -426,7 +432,7 @@ Public Class RatesTests
             Dim f As frmSoR = OpenSoR(main)
             f.cboVersions.SelectedItem = "2006/2007"
             Dim parent As DataView = CType(f.DataGrid1.DataSource, DataView)
-            f.DataGrid1.CurrentRowIndex = Enumerable.Range(0, parent.Count).First(Function(i) CDbl(parent(i)("Coding")) = 2010100)
+            SelectScheduleRow(f, 2010100)
             f.ShowMarkUp(f.DataGrid1)
             Assert.Equal({"2010200"}, f.lbMarkUps_Affects.Items.Cast(Of Object).Select(Function(o) o.ToString).ToArray)
             f.lbMarkUps_NotAffects.SelectedItem = f.lbMarkUps_NotAffects.Items.Cast(Of Object).Single(Function(o) o.ToString = "2010300")
@@ -454,10 +460,10 @@ Public Class RatesTests
             f.cboVersions.SelectedItem = "2006/2007"
             Dim parent As DataView = CType(f.DataGrid1.DataSource, DataView)
             Dim row As Func(Of Double, DataRow) = Function(c) parent.Table.Select("Coding=" & c & " AND Notes='þ5'")(0)
-            f.DataGrid1.CurrentRowIndex = Enumerable.Range(0, parent.Count).First(Function(i) CDbl(parent(i)("Coding")) = 2010000)
+            SelectScheduleRow(f, 2010000)
             Click(f, "mnuMakeMeAHeading_Click")
             Assert.Equal({"H", "2000000"}, {CStr(row(2010000)("Heads")), CStr(row(2010000)("CodeParent"))})
-            f.DataGrid1.CurrentRowIndex = Enumerable.Range(0, parent.Count).First(Function(i) CDbl(parent(i)("Coding")) = 2010100)
+            SelectScheduleRow(f, 2010100)
             Click(f, "mnuPromote_Click")
             Assert.Equal({"RH", "2010000"}, {CStr(row(2010100)("Heads")), CStr(row(2010100)("CodeParent"))})
         End Using
@@ -484,7 +490,7 @@ Public Class RatesTests
             Dim parent As DataView = CType(f.DataGrid1.DataSource, DataView)
             Dim row As Func(Of Double, DataRow) = Function(c) parent.Table.Select("Coding=" & c & " AND Notes='þ5'")(0)
             Dim pick As Action(Of Double) = Sub(c)
-                                                f.DataGrid1.CurrentRowIndex = Enumerable.Range(0, parent.Count).First(Function(i) CDbl(parent(i)("Coding")) = c)
+                                                SelectScheduleRow(f, c)
                                                 f.ShowMarkUp(f.DataGrid1)
                                             End Sub
             pick(2010200)
@@ -546,7 +552,7 @@ Public Class RatesTests
             Dim f As frmSoR = OpenSoR(main)
             f.cboVersions.SelectedItem = "2006/2007"
             Dim parent As DataView = CType(f.DataGrid1.DataSource, DataView)
-            f.DataGrid1.CurrentRowIndex = Enumerable.Range(0, parent.Count).First(Function(i) CDbl(parent(i)("Coding")) = 2010300)
+            SelectScheduleRow(f, 2010300)
             f.ShowMarkUp(f.DataGrid1)
             f.lbMarkUps_NotAffectedBy.SelectedItem = f.lbMarkUps_NotAffectedBy.Items.Cast(Of Object).Single(Function(o) o.ToString.StartsWith("(1)"))
             Click(f, "btnMarkUps_MoveToAffectedBy_Click")

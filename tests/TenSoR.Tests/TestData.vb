@@ -12,10 +12,19 @@ Friend Module TestData
         Directory.CreateDirectory(Path.Combine(root, "Jobs"))
         ' Each test keeps its settings file in its own folder.
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(root, "config"))
-        Dim shipped As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "data", "Tenders", "ContTenders.mde")
-        File.Copy(shipped, Path.Combine(tenders, "ContTenders.mde"))
+        File.Copy(Path.Combine(ShippedTenders, "ContTenders.mde"), Path.Combine(tenders, "ContTenders.mde"))
         Return root
     End Function
+
+    ''' <summary>The repository's tender folder, with the built database and the spreadsheet templates.</summary>
+    Friend ReadOnly ShippedTenders As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "data", "Tenders")
+
+    ''' <summary>Copies the spreadsheet templates that Compare Rates fills into the test's tender folder.</summary>
+    Friend Sub CopyTemplates(ByVal root As String)
+        For Each template As String In Directory.GetFiles(ShippedTenders, "Template*.xls")
+            File.Copy(template, Path.Combine(root, "Tenders", Path.GetFileName(template)))
+        Next
+    End Sub
 
     ''' <summary>Points the settings at the folders and runs frmMain's loader thread as frmMain_Load does.</summary>
     Friend Sub StartUp(ByVal root As String)
