@@ -95,7 +95,8 @@ Partial Public Class TenSoR
     ''' <summary>The contractor's rate for the line; Nothing when it has none (disqualifying).</summary>
     Private Function RateOf(ByVal dr As DataRow, ByVal pContID As Integer) As Object
         Dim o As Object = Field(dr, "Col" & pContID)
-        Return If(IsDBNull(o), Nothing, CDec(o))
+        ' Boxed, so that no rate stays Nothing (a Decimal If would make it 0).
+        Return If(IsDBNull(o), Nothing, CObj(CDec(o)))
     End Function
 
     Private Function IsDD(ByVal r As Decimal) As Boolean

@@ -334,6 +334,29 @@ Friend Module Host
     ''' <summary>Whether the program runs on Mono, whose Windows Forms and printing differ from Windows'.</summary>
     Friend ReadOnly OnMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
 
+    ''' <summary>
+    ''' When an empty list gets its first row, Mono's CurrencyManager raises PositionChanged before
+    ''' ItemChanged, so Mono's DataGrid moves its current cell to a row it has not made yet: the
+    ''' move throws before the grid makes its rows and leaves its "setting current cell" flag set,
+    ''' and the grid takes no more cell edits. There a refresh of the list makes the rows (the grid
+    ''' ignores the move while the flag is set), and then the flag is cleared.
+    ''' </summary>
+    Friend Sub ReleaseCurrentCell(ByVal pGrid As DataGrid)
+        If Not OnMono Then Exit Sub
+        Dim flag As Reflection.FieldInfo = GetType(DataGrid).GetField("setting_current_cell", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        If Not CBool(flag.GetValue(pGrid)) Then Exit Sub
+        CType(pGrid.BindingContext(pGrid.DataSource, pGrid.DataMember), CurrencyManager).Refresh()
+        flag.SetValue(pGrid, False)
+    End Sub
+
+    ''' <summary>
+    ''' Mono's DataGrid keeps its selected rows when it is bound to another list, and a click in it
+    ''' then fails on a selected row that the new list doesn't have. There this drops the selection.
+    ''' </summary>
+    Friend Sub DropSelection(ByVal pGrid As DataGrid)
+        If OnMono Then CType(GetType(DataGrid).GetField("selected_rows", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(pGrid), Hashtable).Clear()
+    End Sub
+
     ''' <summary>Whether this machine's region measures in millimetres rather than inches.</summary>
     Friend Function IsMetric() As Boolean
         Return Globalization.RegionInfo.CurrentRegion.IsMetric

@@ -77,7 +77,14 @@ Partial Public Class frmJobs
         End If
         ' Code is written last. Changing it takes the row out of this Code-filtered view, which
         ' shifts the rows after it up by one.
+        Dim drNudged As DataRow = myDRV2.Row
         myDRV2.Item("Code") = dblNudgedCode
+        ' The line takes its new code's rates and mark-ups as the lines do when the job is loaded.
+        For Each drContr As DataRow In myTenSorJobs.dsTenSoR.Tables("Contractors").Rows
+            If drNudged.Table.Columns.Contains("Col" & drContr.Item("ContID").ToString) Then drNudged.Item("Col" & drContr.Item("ContID").ToString) = DBNull.Value
+        Next
+        SetThisRateCol()
+        SetThisMarkUp_CalcMethods()
         '=======================================
         'Move back up to previous entry to stay on same row on screen
         If myBMB.Count > 0 Then : myBMB.Position -= 1 : End If
@@ -108,6 +115,11 @@ Partial Public Class frmJobs
                 dgJobSheet.ContextMenu = Nothing
                 '
         End Select
+    End Sub
+    '
+    Private Sub dgJobSheet_DataSourceChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dgJobSheet.DataSourceChanged
+        ' Each view of the job sheet starts with no rows selected, as on Windows.
+        DropSelection(dgJobSheet)
     End Sub
     '
     Friend Sub dgJobSheet_Mousemove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles dgJobSheet.MouseMove
@@ -444,6 +456,8 @@ Partial Public Class frmJobs
                         '
                     End If
                     myTenSorJobs.dsTenSoR.Tables("JobSheet").Rows.Add(mydrJobSheet)
+                    ' On Mono the first row of an empty view leaves the job sheet taking no edits.
+                    ReleaseCurrentCell(dgJobSheet)
                 End If
 
                 ' The climb stops below the first root node of TreeView1. Parents are added with

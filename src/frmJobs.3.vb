@@ -32,6 +32,8 @@ Partial Public Class frmJobs
             ' Setting the sort also re-sorts dv at once, so dv must already be assigned before
             ' this is set.
             Me.dv.Sort = Value
+            ' Mono's DataGrid repaints on a reset of its list only when the number of rows changes.
+            dgJobSheet.Invalidate()
         End Set
     End Property
 

@@ -395,14 +395,57 @@ Public Class JobWindowTests
             Dim f As New frmJobs
             PricedJob(root, main, f)
             Dim line As DataRow = f.myTenSorJobs.dsTenSoR.Tables("JobSheet").Select("Code=2010100")(0)
+            Dim press As Action(Of MouseButtons, Rectangle) = Sub(b, r) GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.dgJobSheet, {New MouseEventArgs(b, 1, r.X + 2, r.Y + 2, 0)})
+            ' The last line is selected by its row header before Find all shows the one line, which is right-clicked.
+            Dim last As Rectangle = f.dgJobSheet.GetCellBounds(f.dv.Count - 1, 0)
+            press(MouseButtons.Left, New Rectangle(0, last.Y, 0, 0))
             f.CurrNode = f.FindSelNode(f.TreeView1.Nodes(0), 2010100)
             f.mnusFindAllRate_Click(Nothing, EventArgs.Empty)
             Assert.Equal(1, f.dv.Count)
+            press(MouseButtons.Right, f.dgJobSheet.GetCellBounds(0, 1))
+            Assert.Same(f.popFindAll, f.dgJobSheet.ContextMenu)
             Dim nudge As MenuItem = Assert.Single(f.popFindAll.MenuItems.Cast(Of MenuItem))
             Assert.Equal("Nudge to 2010200 - Backfill", nudge.Text)
             nudge.PerformClick()
             Assert.Equal(2010200.0, CDbl(line("Code")))
             Assert.True(f.mnusSaveJob.Enabled)
+            ' The nudged line is priced at once at Backfill's rates: Alpha 10 x 4 + 5 x 4.
+            f.dv.RowFilter = String.Empty
+            f.RateSumRoutine(-999)
+            Dim alpha As Object = f.myTenSorJobs.dsTenSoR.Tables("Contractors").Select("ContName='Alpha'")(0)("ContID")
+            Assert.Equal(60D, CDec(f.myTenSorJobs.dsTenSoR.Tables("JobResults").Select("ContID=" & alpha)(0)("Price")))
+        End Using
+    End Sub
+
+    ''' <summary>A contractor with no rate for a line is disqualified and ranked last also once the job is saved and reopened.</summary>
+    <Fact>
+    Public Sub MissingRateDisqualifiesOnAReopenedJob()
+        OnOwnThread(AddressOf MissingRateDisqualifiesOnAReopenedJobOnItsThread)
+    End Sub
+
+    Private Sub MissingRateDisqualifiesOnAReopenedJobOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim t As Global.TenSoR.TenSoR = frmMain.t
+        CalcTests.AddItem(t, 5, 2000000, "S", "Series 20", 0)
+        CalcTests.AddItem(t, 5, 2010100, "", "Excavation", 2000000)
+        CalcTests.AddItem(t, 5, 2010200, "", "Backfill", 2000000)
+        Dim ids = CalcTests.AddContractors(t, 5, {2010100, 2010200}, New Dictionary(Of String, Double()) From {{"Alpha", {10, 4}}, {"Charlie", {8, Double.NaN}}})
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            Dim ss() As String = CalcTests.OpenJobWithSite(f, main, root)
+            CalcTests.PriceJob(f, New Dictionary(Of Double, Object()) From {{2010100, {ss(0), 10}}, {2010200, {ss(0), 5}}})
+            f.mnusSaveJob_Click(Nothing, EventArgs.Empty)
+        End Using
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs With {.MdiParent = main}
+            f.MenuItem1_Click(Nothing, EventArgs.Empty)
+            f.dv.RowFilter = String.Empty
+            f.RateSumRoutine(-999)
+            Dim charlie As DataRow = f.myTenSorJobs.dsTenSoR.Tables("JobResults").Select("ContID=" & ids("Charlie"))(0)
+            Assert.Equal({80D, 1}, {CDec(charlie("Price")), CInt(charlie("cntDisQual"))})
+            f.CalcBestContrs()
+            Assert.Equal({ids("Alpha"), ids("Charlie")}, {f.iBestContrs(0), f.iBestContrs(1)})
         End Using
     End Sub
 
@@ -529,6 +572,40 @@ Public Class JobWindowTests
             Next
             Assert.Equal(2000000.0, CDbl(Assert.Single(sheet.Select("SSiteID='" & ss(0) & "'"))("Code")))
         End Using
+    End Sub
+
+    ''' <summary>On a new job, quantities typed into the job sheet's cells after its first lines come from the schedule are taken and saved.</summary>
+    <Fact>
+    Public Sub QuantitiesAreTypedIntoANewJobSheet()
+        OnOwnThread(AddressOf QuantitiesAreTypedIntoANewJobSheetOnItsThread)
+    End Sub
+
+    Private Sub QuantitiesAreTypedIntoANewJobSheetOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        CalcTests.AddItem(frmMain.t, 5, 2000000, "S", "Series 20", 0)
+        CalcTests.AddItem(frmMain.t, 5, 2010100, "", "Excavation", 2000000)
+        CalcTests.AddItem(frmMain.t, 5, 2010200, "", "Backfill", 2000000)
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            Dim ss() As String = CalcTests.OpenJobWithSite(f, main, root)
+            f.tvSites.SelectedNode = Node(f, "North")
+            CalcTests.Invoke(f, "AddCodeToJobsheet", f.FindSelNode(f.TreeView1.Nodes(0), 2010100), ss(0))
+            CalcTests.Invoke(f, "AddCodeToJobsheet", f.FindSelNode(f.TreeView1.Nodes(0), 2010200), ss(0))
+            Dim columns As GridColumnStylesCollection = f.dgJobSheet.TableStyles("JobSheet").GridColumnStyles
+            Dim qty As Integer = columns.IndexOf(columns("Quantity"))
+            ' As a user types: the cell is made current, a key starts the edit, and moving on commits it.
+            For Each typed In {New With {.Row = 1, .Text = "7"}, New With {.Row = 2, .Text = "3"}}
+                f.dgJobSheet.CurrentCell = New DataGridCell(typed.Row, qty)
+                Dim box As TextBox = CType(columns(qty), DataGridTextBoxColumn).TextBox
+                GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New KeyPressEventArgs(typed.Text(0))})
+                box.Text = typed.Text
+            Next
+            f.dgJobSheet.CurrentCell = New DataGridCell(0, qty)
+            f.mnusSaveJob_Click(Nothing, EventArgs.Empty)
+        End Using
+        Dim sheet As DataTable = SavedJob(root, "CALC.mdb").dsTenSoR.Tables("JobSheet")
+        Assert.Equal({7.0, 3.0}, {CDbl(sheet.Select("Code=2010100")(0)("Quantity")), CDbl(sheet.Select("Code=2010200")(0)("Quantity"))})
     End Sub
 
     ''' <summary>Sites > Sort Site lists the sites by name.</summary>
