@@ -15,7 +15,7 @@ Partial Public Class TenSoR
     Private Const sNOTSETYET As String = "<not set yet>"
 
     Public Enum TenSoRBitFields
-        RptSaveLastChoices = TenSoRPrefs.RptSaveLastChoices
+        RptSaveLastChoices = TenSoRPrefs.RptBackColoursOff
     End Enum
 
     Public Enum AppDirs

@@ -175,7 +175,6 @@ Friend Enum TenSoRPrefs
     ImportPath = 51
     OldSortType = 52
     NewRegKeyTimeFrom2007 = 53
-    RptSaveLastChoices = 54
 
 End Enum
 #End Region

@@ -357,6 +357,15 @@ Friend Module Host
         If OnMono Then CType(GetType(DataGrid).GetField("selected_rows", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(pGrid), Hashtable).Clear()
     End Sub
 
+    ''' <summary>
+    ''' A folder as the argument of a program started. Mono splits the arguments as a shell does,
+    ''' where the "\" that ends a folder is an unfinished escape and the start fails; in single
+    ''' quotes the folder stands as written.
+    ''' </summary>
+    Friend Function FolderArgument(ByVal pFolder As String) As String
+        Return If(OnMono, "'" & pFolder & "'", pFolder)
+    End Function
+
     ''' <summary>Whether this machine's region measures in millimetres rather than inches.</summary>
     Friend Function IsMetric() As Boolean
         Return Globalization.RegionInfo.CurrentRegion.IsMetric

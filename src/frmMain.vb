@@ -698,7 +698,7 @@ Public Class frmMain
                         Try
                             System.IO.Directory.CreateDirectory(System.IO.Path.Combine(di.Parent.FullName, "Audit").TrimEnd("\") & "\")
                         Catch ex As Exception
-                            System.Diagnostics.Process.Start("explorer.exe", sPossibleEnvPath)
+                            System.Diagnostics.Process.Start("explorer.exe", FolderArgument(sPossibleEnvPath))
                             MessageBox.Show("Windows says the Tender path supplied as a Shortcut Argument doesn't exist. Likely it's just waiting for the Network to connect. Please check the opened folder [TenSoR asked Windows to open '" & sPossibleEnvPath & "'], and restart TenSoR.(Error:NetworkPathErrorFML001)", "TenSoR Required path", MessageBoxButtons.OK)
                             bIsFinishedLoading = True
                         End Try
@@ -866,7 +866,7 @@ Public Class frmMain
             bNeedsPathInfo = True
             Exit Sub
         ElseIf Not System.IO.Directory.Exists(tAud.AuditPath) Then
-            System.Diagnostics.Process.Start("explorer.exe", tAud.AuditPath)
+            System.Diagnostics.Process.Start("explorer.exe", FolderArgument(tAud.AuditPath))
             sMessageToShowAfterThread = "Windows says the stored Audit path doesn't exist. Likely it's just waiting for the Network to connect. Please check the opened folder [TenSoR asked Windows to open '" & tAud.AuditPath & "'], and restart TenSoR.(Error:WinDidntLookProperly001)"
             bNeedsPathInfo = True
             bIsFinishedLoading = True
@@ -1001,7 +1001,7 @@ Public Class frmMain
             bNeedsPathInfo = True
             Exit Sub
         ElseIf Not System.IO.Directory.Exists(t.TenderPath) Then
-            System.Diagnostics.Process.Start("explorer.exe", t.TenderPath)
+            System.Diagnostics.Process.Start("explorer.exe", FolderArgument(t.TenderPath))
             sMessageToShowAfterThread = "Windows says the stored Tenders path doesn't exist. Likely it's just waiting for the Network to connect. Please check the opened folder [TenSoR asked Windows to open '" & t.TenderPath & "'], and restart TenSoR.(Error:WinDidntLookProperly002)"
             bNeedsPathInfo = True
             bIsFinishedLoading = True
@@ -1757,9 +1757,9 @@ Public Class frmMain
                                                 tsbbSave.Click, tsbbReports.Click, tsbbCompare.Click, tsbbHelp.Click, tsbbSortRate.Click, tsbbSortSiteRate.Click
 
         If sender Is tsbbNew Then
-            mnusNewJob.PerformClick()
+            If mnusNewJob.Enabled Then mnusNewJob.PerformClick()
         ElseIf sender Is tsbbOpen Then
-            mnusOpenJob.PerformClick()
+            If mnusOpenJob.Enabled Then mnusOpenJob.PerformClick()
         ElseIf sender Is tsbbSave Then
             If TypeOf ActiveMdiChild Is frmJobs Then
                 If CType(ActiveMdiChild, frmJobs).mnusSaveJob.Enabled Then CType(ActiveMdiChild, frmJobs).mnusSaveJob.PerformClick()

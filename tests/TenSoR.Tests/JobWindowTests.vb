@@ -608,6 +608,34 @@ Public Class JobWindowTests
         Assert.Equal({7.0, 3.0}, {CDbl(sheet.Select("Code=2010100")(0)("Quantity")), CDbl(sheet.Select("Code=2010200")(0)("Quantity"))})
     End Sub
 
+    ''' <summary>Options' "Do not show Back Colours in Reports." ticked: the report's Series lines are printed without the back colour chosen for them.</summary>
+    <Fact>
+    Public Sub ReportBackColoursAreLeftOutWhenOptionsSaySo()
+        OnOwnThread(AddressOf ReportBackColoursAreLeftOutWhenOptionsSaySoOnItsThread)
+    End Sub
+
+    Private Sub ReportBackColoursAreLeftOutWhenOptionsSaySoOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Call New AppSettings(AppSettings.Config.PrivateFile).SaveSetting(TenSoRPrefs.RptSeriesColourB, Color.Yellow.ToArgb.ToString)
+        Dim report As TenSoRTenderByRateReport = Nothing
+        Using main As frmMain = ShownMainWithJob(root, Nothing)
+            Using options As frmOptions = OptionsTests.OpenOptions(main)
+                options.cbShowBackColoursInReport.Checked = True
+                options.btnApply.PerformClick()
+            End Using
+            Dim f As New frmJobs
+            PricedJob(root, main, f)
+            Using New ModalAnswers(Sub(d)
+                                       report = CType(CType(d, PrintPreviewDialog).Document, TenSoRTenderByRateReport)
+                                       d.Close()
+                                   End Sub)
+                f.mnusRptTenderByRate_Click(f.mnusRptTenderByRateNoValues, EventArgs.Empty)
+            End Using
+        End Using
+        Assert.Equal(Color.Transparent.ToArgb, CType(report.colS.BBrush, SolidBrush).Color.ToArgb)
+    End Sub
+
     ''' <summary>Sites > Sort Site lists the sites by name.</summary>
     <Fact>
     Public Sub SitesAreSorted()

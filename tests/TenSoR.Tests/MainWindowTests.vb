@@ -382,4 +382,66 @@ Public Class MainWindowTests
         Assert.Equal("#15þ3", tender.dsTenSoR.Tables("Contractors").Select("ContName='Alpha'")(0)("Rankings"))
     End Sub
 
+    ''' <summary>A stored Audit folder that is gone: start-up asks the file manager to show it and says so, instead of stopping.</summary>
+    <Fact>
+    Public Sub MissingAuditFolderIsShownAndReported()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim gone As String = Path.Combine(root, "Gone") & "\"
+        Call New AppSettings(AppSettings.Config.PrivateFile).SaveSetting(TenSoRPrefs.AuditPath, gone)
+        Dim failure As Exception = Nothing
+        Try
+            Using f As New frmMain
+                Dim thr As New Threading.Thread(Sub()
+                                                    Try
+                                                        GetType(frmMain).GetMethod("ThreadController", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, Nothing)
+                                                    Catch ex As Exception
+                                                        failure = ex
+                                                    End Try
+                                                End Sub)
+                thr.Start()
+                thr.Join()
+            End Using
+            Assert.Null(failure)
+            Assert.EndsWith("(Error:WinDidntLookProperly001)", frmMain.sMessageToShowAfterThread)
+            Dim shown As String = Path.Combine(Path.GetTempPath(), "tensor-shown.log")
+            Dim limit As Date = Now.AddSeconds(10)
+            Do Until File.Exists(shown) AndAlso File.ReadAllText(shown).Contains("explorer.exe: " & gone) OrElse Now > limit
+                Threading.Thread.Sleep(100)
+            Loop
+            Assert.Contains("explorer.exe: " & gone, File.ReadAllText(shown))
+        Finally
+            frmMain.sMessageToShowAfterThread = String.Empty
+            frmMain.bNeedsPathInfo = False
+        End Try
+    End Sub
+
+    ''' <summary>A first start with no folders: Tools stays open for Options, and the toolbar's New and Open do nothing while New Job and Open Job are locked.</summary>
+    <Fact>
+    Public Sub ToolbarNewAndOpenFollowTheLockedMenus()
+        OnOwnThread(AddressOf ToolbarNewAndOpenFollowTheLockedMenusOnItsThread)
+    End Sub
+
+    Private Sub ToolbarNewAndOpenFollowTheLockedMenusOnItsThread()
+        NewTenderFolders()
+        Try
+            Dim answers As New ModalAnswers(ModalAnswers.Press("OK"), ModalAnswers.Press("OK"))
+            Using main As New frmMain
+                Using answers
+                    main.Show()
+                End Using
+                Assert.EndsWith("(Error:TC001)", answers.Seen(0))
+                Assert.True(main.tsbbNew.Enabled AndAlso Not main.mnusNewJob.Enabled AndAlso Not main.mnusOpenJob.Enabled)
+                Using New ModalAnswers()
+                    Click(main, "ToolBar_ButtonClick", main.tsbbNew)
+                    Click(main, "ToolBar_ButtonClick", main.tsbbOpen)
+                End Using
+                Assert.Empty(main.MdiChildren)
+            End Using
+        Finally
+            frmMain.sMessageToShowAfterThread = String.Empty
+            frmMain.bNeedsPathInfo = False
+        End Try
+    End Sub
+
 End Class

@@ -4,7 +4,7 @@ Imports TenSoR
 ''' <summary>The pages of Tools > Options, driven through the dialog's own controls.</summary>
 Public Class OptionsTests
 
-    Private Shared Function OpenOptions(ByVal main As frmMain) As frmOptions
+    Friend Shared Function OpenOptions(ByVal main As frmMain) As frmOptions
         main.GetType.GetMethod("mnusOptions_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(main, New Object() {Nothing, EventArgs.Empty})
         Return Application.OpenForms.OfType(Of frmOptions).Last()
     End Function
