@@ -1848,9 +1848,10 @@ Public Class frmMain
     ' Mono merges a child's menu into this one once, at its first activation, and keeps that copy,
     ' so items the child enables later stay greyed. Dropping the copy before the menu bar is used
     ' (a click on it, a shortcut or F10) and repainting the bar lets Mono merge the menus as they
-    ' are now.
+    ' are now, after the child's MenuStart (which Mono doesn't raise) has updated its items.
     Private Sub ForgetMergedMenu()
         If ActiveMdiChild Is Nothing OrElse Not OnMono Then Exit Sub
+        GetType(Form).GetMethod("OnMenuStart", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ActiveMdiChild, New Object() {EventArgs.Empty})
         Dim wm As Object = GetType(Form).GetField("window_manager", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(ActiveMdiChild)
         For Each sCopy As String In New String() {"merged_menu", "maximized_menu"}
             wm.GetType.GetField(sCopy, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(wm, Nothing)

@@ -163,10 +163,11 @@ Partial Public Class frmSoR
 
             DataGrid1.SetDataBinding(myDV, "")
             DataGrid2.SetDataBinding(myChildDV, "")
-            ' Same source and empty member as the grid bindings, so these managers follow the
-            ' grids' current rows.
-            myBMB = Me.BindingContext(myDV, "")
-            myChildBMB = Me.BindingContext(myChildDV, "")
+            ' Same source and empty member as the grid bindings, taken from the grids' own binding
+            ' context (on Mono the SplitContainer holding them has its own), so these managers
+            ' follow the grids' current rows.
+            myBMB = DataGrid1.BindingContext(myDV, "")
+            myChildBMB = DataGrid2.BindingContext(myChildDV, "")
         Catch ex As Exception
             If Debugger.IsAttached Then Debugger.Break()
             GARRADEX.Logging.WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod, ex.Message, False)
@@ -256,6 +257,8 @@ Partial Public Class frmSoR
             frmMain.t.dsTenSoR.Merge(myT.dsTenSoR.Tables("Mivolin"))
             ' Update runs only after all five merges, and ResetVersionNumber only after Update.
             frmMain.t.Update()
+            ' The form's copy is saved too, so the next merge finds each row by its saved key.
+            myT.dsTenSoR.AcceptChanges()
 
             frmMain.t.ResetVersionNumber(Now)
         Catch ex As Exception
@@ -326,7 +329,9 @@ Partial Public Class frmSoR
         End If
     End Sub
 
-    Private Sub myBMB_CurrentChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles myBMB.CurrentChanged
+    ' On Mono the manager raises CurrentChanged before the PositionChanged that moves the grid, so
+    ' this also runs on PositionChanged, when the grid's current row is the manager's.
+    Private Sub myBMB_CurrentChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles myBMB.CurrentChanged, myBMB.PositionChanged
         Dim dv As DataView
         Try
             dv = myChildDV

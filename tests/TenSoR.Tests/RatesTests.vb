@@ -392,7 +392,7 @@ Public Class RatesTests
                                                    Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
                                                    Return tender.dsTenSoR.Tables(pSelect.Split(":"c)(0)).Select(pSelect.Split(":"c)(1))(0)(pSelect.Split(":"c)(2))
                                                End Function
-        Using main As frmMain = NewMain()
+        Using main As frmMain = ShownMainWithJob(root, Nothing)
             Dim f As frmSoR = OpenSoR(main)
             f.cboVersions.SelectedItem = "2006/2007"
             Dim child As DataView = CType(f.DataGrid2.DataSource, DataView)
@@ -402,13 +402,21 @@ Public Class RatesTests
                 Click(f, "mnusSaveSoRChanges_Click")
                 Assert.Equal(text, stored("TheBigTable:Coding=2010100:Description"))
             Next
+            ' An item re-coded twice in the window is saved both times.
+            For Each code As Double In {2010150, 2010160}
+                child(0)("Coding") = code
+                Click(f, "mnusSaveSoRChanges_Click")
+                Assert.Equal("Excavate by hand", stored("TheBigTable:Coding=" & code & ":Description"))
+            Next
             Using New ModalAnswers(Sub(d)
                                        CType(d, frmDLGEditSoRVersion).txtVersionDescr.Text = "2006/07"
                                        ModalAnswers.Press("OK")(d)
                                    End Sub)
                 Click(f, "mnusEditVersion_Click")
             End Using
-            Click(f, "mnusSaveSoRChanges_Click")
+            ' Ctrl+S through the menu bar saves the edited version.
+            Dim args() As Object = {Message.Create(main.Handle, &H100, New IntPtr(Keys.S), IntPtr.Zero), Keys.Control Or Keys.S}
+            Assert.True(CBool(GetType(frmMain).GetMethod("ProcessCmdKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(main, args)))
         End Using
         Assert.Equal("2006/07", stored("VersDates:Vers=5:Descr"))
     End Sub
@@ -527,6 +535,11 @@ Public Class RatesTests
             Dim parent As DataView = CType(f.DataGrid1.DataSource, DataView)
             Dim codes As Func(Of Double()) = Function() Enumerable.Range(0, parent.Count).Select(Function(i) CDbl(parent(i)("Coding"))).OrderBy(Function(c) c).ToArray
             Assert.Equal({2000000.0, 2010100.0, 3000000.0}, codes())
+            ' A row made current in the upper grid shows its children below.
+            SelectScheduleRow(f, 3000000)
+            Assert.Equal("ChildRows of 3000000 - Series 30", f.DataGrid2.CaptionText)
+            SelectScheduleRow(f, 2000000)
+            Assert.Equal(1, CType(f.DataGrid2.DataSource, DataView).Count)
             f.cboParent.Text = "2000000"
             f.GetType.GetMethod("cboParent_KeyUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f.cboParent, New KeyEventArgs(Keys.Enter)})
             Assert.Equal({2010100.0}, codes())
