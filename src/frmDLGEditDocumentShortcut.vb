@@ -12,6 +12,30 @@ Public Class frmDLGEditDocumentShortcut
         ' DefaultView is one shared view per table, so clearing its filter here also shows every
         ' row to anything else bound to it.
         CType(dgvDocumentShortcuts.DataSource, DataView).RowFilter = String.Empty
+        ' Mono's grid commits the view's pending new row before it has a label, and then loses its
+        ' place in the rows, so there the new row is a real row with an empty label.
+        If OnMono Then
+            dgvDocumentShortcuts.AllowUserToAddRows = False
+            AddEmptyRow()
+        End If
+    End Sub
+
+    ''' <summary>On Mono (see Load) the row that has no label yet: one while the dialog is open, none once it closes.</summary>
+    Private Sub AddEmptyRow()
+        With frmMain.t.dsTenSoR.Tables("Documents")
+            If .Select("DocLabel = ''").Length = 0 Then .Rows.Add(String.Empty)
+        End With
+    End Sub
+
+    Private Sub dgvDocumentShortcuts_CellEndEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvDocumentShortcuts.CellEndEdit
+        If OnMono Then AddEmptyRow()
+    End Sub
+
+    Private Sub frmDLGEditDocumentShortcut_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        If Not OnMono Then Exit Sub
+        For Each dr As DataRow In frmMain.t.dsTenSoR.Tables("Documents").Select("DocLabel = ''")
+            dr.Delete()
+        Next
     End Sub
 
     ''' <summary>
@@ -43,6 +67,9 @@ Public Class frmDLGEditDocumentShortcut
     End Sub
 
     Private Sub SetPathForThisRowToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SetPathForThisRowToolStripMenuItem.Click
+        ' Mono's grid begins an edit on the right-click that opens this menu, and ending it later would
+        ' write the cell's old text over the path chosen here.
+        dgvDocumentShortcuts.EndEdit()
         Dim Path As New FolderBrowserDialog
 
         Path.RootFolder = Environment.SpecialFolder.Desktop

@@ -222,7 +222,7 @@ Public Class MainWindowTests
         Assert.False(tender.dsTenSoR.Tables("Contractors").Columns.Contains("MaxVersion"))
     End Sub
 
-    ''' <summary>Documents: a shortcut added in Edit Documents is saved, listed in the Documents menu, and opened from it.</summary>
+    ''' <summary>Documents: shortcuts added in Edit Documents' grid, one path typed and one set through Set Path, are saved, listed in the Documents menu, and opened from it.</summary>
     <Fact>
     Public Sub DocumentShortcutIsAddedAndOpened()
         OnOwnThread(AddressOf DocumentShortcutIsAddedAndOpenedOnItsThread)
@@ -234,9 +234,32 @@ Public Class MainWindowTests
         Dim sDoc As String = Path.Combine(root, "Conditions of Contract.pdf")
         Using main As frmMain = NewMain()
             Using New ModalAnswers(Sub(f)
-                                       frmMain.t.dsTenSoR.Tables("Documents").Rows.Add("Conditions", sDoc, Nothing)
+                                       Dim g As DataGridView = CType(f, frmDLGEditDocumentShortcut).dgvDocumentShortcuts
+                                       Dim clickCell As Action(Of Integer, Integer, MouseButtons) = Sub(c, r, button)
+                                                                                                      Dim b As Rectangle = g.GetCellDisplayRectangle(c, r, False)
+                                                                                                      For Each m As String In {"OnMouseDown", "OnMouseUp"}
+                                                                                                          GetType(DataGridView).GetMethod(m, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g, {New MouseEventArgs(button, 1, b.X + 2, b.Y + 2, 0)})
+                                                                                                      Next
+                                                                                                  End Sub
+                                       Dim typeIn As Action(Of String, Keys) = Sub(s, k)
+                                                                                 g.BeginEdit(True)
+                                                                                 g.EditingControl.Text = s
+                                                                                 g.NotifyCurrentCellDirty(True)
+                                                                                 GetType(DataGridView).GetMethod("ProcessDataGridViewKey", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g, {New KeyEventArgs(k)})
+                                                                             End Sub
+                                       clickCell(0, g.Rows.Count - 1, MouseButtons.Left)
+                                       typeIn("Conditions", Keys.Tab)
+                                       typeIn(sDoc, Keys.Enter)
+                                       clickCell(0, g.Rows.Count - 1, MouseButtons.Left)
+                                       typeIn("Drawings", Keys.Enter)
+                                       ' The path cell is selected, then right-clicked for the menu.
+                                       clickCell(1, 1, MouseButtons.Left)
+                                       clickCell(1, 1, MouseButtons.Right)
+                                       CType(f, frmDLGEditDocumentShortcut).SetPathForThisRowToolStripMenuItem.PerformClick()
+                                       CType(f, frmDLGEditDocumentShortcut).btnOK.Focus()
+                                       Application.DoEvents()
                                        ModalAnswers.Press("OK")(f)
-                                   End Sub)
+                                   End Sub, ModalAnswers.Folder(root))
                 Click(main, "EditDocumentsMenuItem_Click")
             End Using
             Dim item As ToolStripItem = main.mnumDocuments.DropDownItems.Cast(Of ToolStripItem).Single(Function(i) i.Text = "Conditions")
@@ -247,7 +270,9 @@ Public Class MainWindowTests
             Assert.Contains("xdg-open: " & sDoc, File.ReadAllText(shown))
         End Using
         Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
+        Assert.Equal(2, tender.dsTenSoR.Tables("Documents").Rows.Count)
         Assert.Equal(sDoc, tender.dsTenSoR.Tables("Documents").Rows.Find("Conditions")("DocPath"))
+        Assert.Equal(root, tender.dsTenSoR.Tables("Documents").Rows.Find("Drawings")("DocPath"))
     End Sub
 
     ''' <summary>Start-up with "Start with last opened job": the last job opens in its window, maximised when so set; the toolbar then saves and sorts it.</summary>

@@ -11,6 +11,7 @@ Friend Class ModalAnswers
     Private ReadOnly m_Pending As New Queue(Of Action(Of Form))
     Private ReadOnly m_Done As New HashSet(Of Form)
     Private m_Given As Integer
+    Private m_Failure As Exception
     Friend ReadOnly Seen As New List(Of String)
 
     Friend Sub New(ParamArray answers() As Action(Of Form))
@@ -31,7 +32,16 @@ Friend Class ModalAnswers
                 f.DialogResult = DialogResult.Cancel
             Else
                 ' Answered after this tick returns, so that a dialog the answer opens can be answered in turn.
-                f.BeginInvoke(m_Pending.Dequeue(), f)
+                ' An answer that throws closes its dialog and fails the test (Mono would show the exception and wait).
+                Dim answer As Action(Of Form) = m_Pending.Dequeue()
+                f.BeginInvoke(Sub()
+                                  Try
+                                      answer(f)
+                                  Catch ex As Exception
+                                      If m_Failure Is Nothing Then m_Failure = ex
+                                      f.DialogResult = DialogResult.Cancel
+                                  End Try
+                              End Sub)
             End If
         Next
     End Sub
@@ -100,6 +110,7 @@ Friend Class ModalAnswers
     Public Sub Dispose() Implements IDisposable.Dispose
         tmr.Stop()
         tmr.Dispose()
+        If m_Failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(m_Failure).Throw()
         Assert.True(m_Pending.Count = 0 AndAlso Seen.Count = m_Given, "Dialogs answered " & m_Given - m_Pending.Count & " of " & m_Given & "; seen: " & String.Join(" | ", Seen))
     End Sub
 End Class
