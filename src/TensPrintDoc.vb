@@ -350,6 +350,16 @@ Friend Module Host
     End Sub
 
     ''' <summary>
+    ''' Mono's DataGrid ends a cell's edit through the column of the table style it shows, so when
+    ''' that style is removed while a cell is in edit, the removed column's edit box stays on the
+    ''' grid and what was typed in it is never taken. There the edit is ended through the style's
+    ''' own column before the style goes.
+    ''' </summary>
+    Friend Sub EndStyleEdit(ByVal pGrid As DataGrid, ByVal pStyle As DataGridTableStyle)
+        If OnMono Then pGrid.EndEdit(pStyle.GridColumnStyles(pGrid.CurrentCell.ColumnNumber), pGrid.CurrentCell.RowNumber, False)
+    End Sub
+
+    ''' <summary>
     ''' Mono's DataGrid keeps its selected rows when it is bound to another list, and a click in it
     ''' then fails on a selected row that the new list doesn't have. There this drops the selection.
     ''' </summary>

@@ -384,6 +384,7 @@ Partial Public Class frmJobs
 
         If dgJobSheet.TableStyles.Contains("JobSheet") = True Then
             Dim TS1 As DataGridTableStyle = dgJobSheet.TableStyles("JobSheet")
+            EndStyleEdit(dgJobSheet, TS1)
             dgJobSheet.TableStyles.Remove(TS1)
         End If
 

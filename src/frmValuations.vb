@@ -171,6 +171,7 @@ Public Class frmValuations
     Public Shadows Sub ReLoadJobSheetStyles()
         If dgJobSheet.TableStyles.Contains("JobSheet") Then
             Dim tsLoadedBig As DataGridTableStyle = dgJobSheet.TableStyles("JobSheet")
+            EndStyleEdit(dgJobSheet, tsLoadedBig)
             dgJobSheet.TableStyles.Remove(tsLoadedBig)
         End If
         Dim TextTS As New DataGridTableStyle

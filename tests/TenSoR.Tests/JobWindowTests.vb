@@ -608,6 +608,40 @@ Public Class JobWindowTests
         Assert.Equal({7.0, 3.0}, {CDbl(sheet.Select("Code=2010100")(0)("Quantity")), CDbl(sheet.Select("Code=2010200")(0)("Quantity"))})
     End Sub
 
+    ''' <summary>Options applied while a quantity is being typed into the job sheet: the typed quantity is taken and saved.</summary>
+    <Fact>
+    Public Sub QuantityBeingTypedIsKeptWhenOptionsAreApplied()
+        OnOwnThread(AddressOf QuantityBeingTypedIsKeptWhenOptionsAreAppliedOnItsThread)
+    End Sub
+
+    Private Sub QuantityBeingTypedIsKeptWhenOptionsAreAppliedOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        CalcTests.AddItem(frmMain.t, 5, 2000000, "S", "Series 20", 0)
+        CalcTests.AddItem(frmMain.t, 5, 2010100, "", "Excavation", 2000000)
+        ' As Options saved it before: the sites are sorted already, so this Apply doesn't reload the site tree.
+        Call New AppSettings(AppSettings.Config.PrivateFile).SaveSetting(TenSoRPrefs.SortSitesOn, "True")
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            Dim ss() As String = CalcTests.OpenJobWithSite(f, main, root)
+            f.tvSites.SelectedNode = Node(f, "North")
+            CalcTests.Invoke(f, "AddCodeToJobsheet", f.FindSelNode(f.TreeView1.Nodes(0), 2010100), ss(0))
+            Dim columns As GridColumnStylesCollection = f.dgJobSheet.TableStyles("JobSheet").GridColumnStyles
+            Dim qty As Integer = columns.IndexOf(columns("Quantity"))
+            f.dgJobSheet.CurrentCell = New DataGridCell(1, qty)
+            Dim box As TextBox = CType(columns(qty), DataGridTextBoxColumn).TextBox
+            GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New KeyPressEventArgs("7"c)})
+            box.Text = "7"
+            Using options As frmOptions = OptionsTests.OpenOptions(main)
+                options.chkEnglish.Checked = True
+                options.btnApply.PerformClick()
+            End Using
+            f.dgJobSheet.CurrentCell = New DataGridCell(0, qty)
+            f.mnusSaveJob_Click(Nothing, EventArgs.Empty)
+        End Using
+        Assert.Equal(7.0, CDbl(SavedJob(root, "CALC.mdb").dsTenSoR.Tables("JobSheet").Select("Code=2010100")(0)("Quantity")))
+    End Sub
+
     ''' <summary>Options' "Do not show Back Colours in Reports." ticked: the report's Series lines are printed without the back colour chosen for them.</summary>
     <Fact>
     Public Sub ReportBackColoursAreLeftOutWhenOptionsSaySo()
