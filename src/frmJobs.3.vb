@@ -106,9 +106,6 @@ Partial Public Class frmJobs
         Me.Left = i
 
         'ORIGINAL SIZE VARIABLES
-        ' Once squeezed below its scroll bars (as at the smallest sizes below), Mono's scrolling
-        ' panel fails at every later resize, so on Mono the sum boxes don't scroll.
-        If OnMono Then pnlSumBoxes.AutoScroll = False
         Me.Height = CInt(Val(M_AppSett.GetSetting(TenSoRPrefs.FormSizeJobsHeight)))
         ' Val turns a missing or non-numeric size into 0, so these minimums keep the form usable.
         If Me.Height < 100 Then

@@ -13,6 +13,10 @@ Partial Public Class frmJobs
     ''' </summary>
     Public Sub New()
         InitializeComponent()
+        ' Once squeezed below its scroll bars (as at the smallest sizes, or by the valuations
+        ' window's own smaller client size as it is made), Mono's scrolling panel fails at every
+        ' later resize, so on Mono the sum boxes don't scroll.
+        If OnMono Then pnlSumBoxes.AutoScroll = False
     End Sub
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)

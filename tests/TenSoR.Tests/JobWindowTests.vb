@@ -16,7 +16,7 @@ Public Class JobWindowTests
         Return ss
     End Function
 
-    ''' <summary>Compare > Award Job starts the first valuation for the chosen contractor; a valuation is recorded under number 1.</summary>
+    ''' <summary>Compare > Award Job starts the first valuation for the chosen contractor; a valuation is recorded under number 1, and the job opens again in its valuations window.</summary>
     <Fact>
     Public Sub JobIsAwardedAndAValuationRecorded()
         OnOwnThread(AddressOf AwardAndValue)
@@ -25,7 +25,7 @@ Public Class JobWindowTests
     Private Sub AwardAndValue()
         Dim root As String = NewTenderFolders()
         StartUp(root)
-        Using main As frmMain = NewMain()
+        Using main As frmMain = ShownMainWithJob(root, Nothing)
             Dim f As New frmJobs
             PricedJob(root, main, f)
             Dim answers As New ModalAnswers(Sub(d)
@@ -48,6 +48,13 @@ Public Class JobWindowTests
             Assert.Equal(alpha, CInt(job.dsTenSoR.Tables("JobDetails").Rows(0)("AwardedTo")))
             Assert.Equal(1, CInt(job.dsTenSoR.Tables("ValDetail").Rows(0)("ValuationNo")))
             Assert.Equal(4.0, CDbl(Assert.Single(job.dsTenSoR.Tables("Valuations").Select("ValuationNo=1 AND Item='" & CStr(line("Item")) & "'"))("Qty")))
+            ' Opened again as the last job, the awarded job comes back in its valuations window with the valuation recorded.
+            v.Close()
+            Call New AppSettings(AppSettings.Config.PrivateFile).SaveSetting(TenSoRPrefs.LastFileName, "CALC.mdb")
+            Using New ModalAnswers()
+                main.GetType.GetMethod("OpenJob", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(main, Nothing)
+            End Using
+            Assert.Equal(4.0, CDbl(main.MdiChildren.OfType(Of frmValuations).Single().myTenSorJobs.dsTenSoR.Tables("JobSheet").Select("Code=2010100")(0)("Valuation")))
         End Using
     End Sub
 
