@@ -632,11 +632,12 @@ Public Class frmValuations
 
         Console.WriteLine("Report Table has " & dtRpt.Rows.Count & " rows")
         rptRS.DataTable = dtRpt
-        ' The third argument is the horizontal offset of each report column.
-        rptRS.Columns.Add("Contractor", "ContName", 0)
-        rptRS.Columns.Add("Price", "Price", 250)
-        rptRS.Columns.Add("No Rate", "cntDoesntDo", 335)
-        rptRS.Columns.Add("Nulls", "cntDisQual", 425)
+        ' The third argument is the horizontal offset of each report column; each is as wide as the
+        ' gap to the next, and the last takes the reports' usual width of 75.
+        rptRS.Columns.Add(New ReportColumn("Contractor", "ContName", 0, 250))
+        rptRS.Columns.Add(New ReportColumn("Price", "Price", 250, 85))
+        rptRS.Columns.Add(New ReportColumn("No Rate", "cntDoesntDo", 335, 90))
+        rptRS.Columns.Add(New ReportColumn("Nulls", "cntDisQual", 425, 75))
 
         Console.WriteLine("Completed setup for RankedSummary report")
 

@@ -16,7 +16,7 @@ Public Class JobWindowTests
         Return ss
     End Function
 
-    ''' <summary>Compare > Award Job starts the first valuation for the chosen contractor; a valuation is recorded under number 1, and the job opens again in its valuations window.</summary>
+    ''' <summary>Compare > Award Job starts the first valuation for the chosen contractor; a valuation is recorded under number 1, and the job opens again in its valuations window, whose Ranked Summary prints.</summary>
     <Fact>
     Public Sub JobIsAwardedAndAValuationRecorded()
         OnOwnThread(AddressOf AwardAndValue)
@@ -54,7 +54,15 @@ Public Class JobWindowTests
             Using New ModalAnswers()
                 main.GetType.GetMethod("OpenJob", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(main, Nothing)
             End Using
-            Assert.Equal(4.0, CDbl(main.MdiChildren.OfType(Of frmValuations).Single().myTenSorJobs.dsTenSoR.Tables("JobSheet").Select("Code=2010100")(0)("Valuation")))
+            Dim reopened As frmValuations = main.MdiChildren.OfType(Of frmValuations).Single()
+            Assert.Equal(4.0, CDbl(reopened.myTenSorJobs.dsTenSoR.Tables("JobSheet").Select("Code=2010100")(0)("Valuation")))
+            ' Its Reports > Ranked Summary is previewed and printed.
+            Dim before As Date = Now
+            Using New ModalAnswers(PrintAndClose(Sub(doc)
+                                                 End Sub), ModalAnswers.Press("OK"))
+                reopened.mnusRankedSummary_Click(reopened.mnusRankedSummary, EventArgs.Empty)
+            End Using
+            Assert.True(InkOnFirstPage(before, 85, 94, 10, 3))
         End Using
     End Sub
 
