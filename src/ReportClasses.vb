@@ -518,6 +518,12 @@ End Class
 Public Class AppSettings
     Private _configFileName As String
     Private _configFileType As Config
+    ''' <summary>
+    ''' Taken for each read and write of the file, so that a job window's worker thread reading the
+    ''' settings never meets the file half written by another thread (it would take it for an empty
+    ''' file, and re-create it with no settings).
+    ''' </summary>
+    Private Shared ReadOnly FileLock As New Object
 
     ''' <summary>The config file type</summary>
     Public Enum Config
@@ -592,7 +598,7 @@ Public Class AppSettings
         Do
             LoadOK = False
             Try
-                xdoc.Load(_configFileName)
+                SyncLock FileLock : xdoc.Load(_configFileName) : End SyncLock
                 LoadOK = True
             Catch xmlx As Xml.XmlException
                 ' This is matched on the exception message text. An empty file is deleted and
@@ -639,7 +645,7 @@ Public Class AppSettings
         Do
             LoadOK = False
             Try
-                xdoc.Load(_configFileName)
+                SyncLock FileLock : xdoc.Load(_configFileName) : End SyncLock
                 LoadOK = True
             Catch IEx As IO.IOException
                 LoadOK = False
@@ -685,7 +691,7 @@ Public Class AppSettings
             ' The save is retried without limit while another process holds the file.
             LoadOK = False
             Try
-                xdoc.Save(_configFileName)
+                SyncLock FileLock : xdoc.Save(_configFileName) : End SyncLock
                 LoadOK = True
             Catch IEx As IO.IOException
                 LoadOK = False
