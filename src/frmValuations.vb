@@ -60,7 +60,7 @@ Public Class frmValuations
                 Console.WriteLine("checking for NoNameSupplied in tvSites_AfterSelect")
             End If
 
-            Me.dv = New DataView(myTenSorJobs.dsTenSoR.Tables("JobSheet"), "SSiteID IN " & strSSiteIDs, "SSiteID , Code", DataViewRowState.CurrentRows)
+            Me.dv = New DataView(myTenSorJobs.dsTenSoR.Tables("JobSheet"), "SSiteID IN " & strSSiteIDs, "SSiteID, Code", DataViewRowState.CurrentRows)
             Me.dv.AllowNew = False
             Me.dv.AllowDelete = False
 
@@ -75,7 +75,7 @@ Public Class frmValuations
             End If
         Else
             'must be the 0th node (the non-site....)
-            Me.dv = New DataView(myTenSorJobs.dsTenSoR.Tables("JobSheet"), "", "SSiteID , Code", DataViewRowState.CurrentRows)
+            Me.dv = New DataView(myTenSorJobs.dsTenSoR.Tables("JobSheet"), "", "SSiteID, Code", DataViewRowState.CurrentRows)
             Me.dv.AllowNew = False
             Me.dv.AllowDelete = False
 
@@ -161,7 +161,7 @@ Public Class frmValuations
             Me.ProgressBar1.Value = (Me.ProgressBar1.Maximum)
         End If
         Me.dgJobSheet.AllowNavigation = False
-        Me.dv = New DataView(myTenSorJobs.dsTenSoR.Tables("JobSheet"), "", "SSiteID , Code", DataViewRowState.CurrentRows)
+        Me.dv = New DataView(myTenSorJobs.dsTenSoR.Tables("JobSheet"), "", "SSiteID, Code", DataViewRowState.CurrentRows)
         Me.dv.AllowNew = False
 
         dgJobSheet.SetDataBinding(Me.dv, "")

@@ -16,7 +16,7 @@ Public Class JobWindowTests
         Return ss
     End Function
 
-    ''' <summary>Compare > Award Job starts the first valuation for the chosen contractor; a valuation is recorded under number 1, and the job opens again in its valuations window, whose Ranked Summary prints.</summary>
+    ''' <summary>Compare > Award Job starts the first valuation for the chosen contractor; a valuation is recorded under number 1, and the job opens again in its valuations window, where a job specific rate is added and the Ranked Summary prints.</summary>
     <Fact>
     Public Sub JobIsAwardedAndAValuationRecorded()
         OnOwnThread(AddressOf AwardAndValue)
@@ -27,7 +27,7 @@ Public Class JobWindowTests
         StartUp(root)
         Using main As frmMain = ShownMainWithJob(root, Nothing)
             Dim f As New frmJobs
-            PricedJob(root, main, f)
+            Dim ss() As String = PricedJob(root, main, f)
             Dim answers As New ModalAnswers(Sub(d)
                                                 Dim cmp As frmCompareRates = CType(d, frmCompareRates)
                                                 Dim dv As DataView = CType(cmp.dgJobResults.DataSource, DataView)
@@ -56,6 +56,10 @@ Public Class JobWindowTests
             End Using
             Dim reopened As frmValuations = main.MdiChildren.OfType(Of frmValuations).Single()
             Assert.Equal(4.0, CDbl(reopened.myTenSorJobs.dsTenSoR.Tables("JobSheet").Select("Code=2010100")(0)("Valuation")))
+            ' A job specific rate added there joins the job sheet.
+            AddJobSpecificRate(reopened)
+            CalcTests.Invoke(reopened, "AddCodeToJobsheet", reopened.CurrNode, ss(0))
+            Assert.Single(reopened.myTenSorJobs.dsTenSoR.Tables("JobSheet").Select("Code=2000000.001 AND SSiteID='" & ss(0) & "'"))
             ' Its Reports > Ranked Summary is previewed and printed.
             Dim before As Date = Now
             Using New ModalAnswers(PrintAndClose(Sub(doc)
