@@ -86,9 +86,12 @@ Partial Public Class TenSoR
         Return If(IsDBNull(o), String.Empty, CStr(o).Trim.ToUpper)
     End Function
 
-    ''' <summary>The line's quantity; in a valuation, the quantity valued.</summary>
+    ''' <summary>True on a thread while it prices a job's lines for its sums (PriceLines).</summary>
+    <ThreadStatic> Private Shared s_Summing As Boolean
+
+    ''' <summary>The line's quantity; in a valuation's sums, the quantity valued. A line priced on its own (a report's, a MiniBill's) is its tender.</summary>
     Private Function Qty(ByVal dr As DataRow) As Decimal
-        Dim o As Object = If(dr.Table.Columns.Contains("Valuation"), dr("Valuation"), dr("Quantity"))
+        Dim o As Object = If(s_Summing AndAlso dr.Table.Columns.Contains("Valuation"), dr("Valuation"), dr("Quantity"))
         Return If(IsDBNull(o), 0D, CDec(o))
     End Function
 
@@ -265,37 +268,42 @@ Partial Public Class TenSoR
     Private Function PriceLines(ByVal pContID As Integer, ByVal pRowFilter As String, ByVal pJobValue As Object) As JobCalc()
         Dim l As New List(Of JobCalc)
         Dim dtErr As DataTable = If(m_ds.Tables.Contains("JobErrorDetail"), m_ds.Tables("JobErrorDetail"), Nothing)
-        For Each dr As DataRow In m_ds.Tables("JobSheet").Select(pRowFilter, "Item", DataViewRowState.CurrentRows)
-            If Not IsPriced(dr) Then Continue For
-            Dim jc As New JobCalc
-            jc.Code = CDbl(dr("Code"))
-            jc.SSiteID = CStr(dr("SSiteID"))
-            jc.SiteID = SiteOf(dr)
-            Dim r As Object = RateOf(dr, pContID)
-            If Array.IndexOf(NeverDDDQCodes, jc.Code) < 0 Then
-                jc.IsDQ = IsDQ(r)
-                jc.IsDD = Not jc.IsDQ AndAlso IsDD(CDec(r))
-            End If
-            jc.Value = BaseValue(dr, pContID, iCurrJobVersion)
-            Dim dict As New Dictionary(Of Decimal, Decimal)
-            AddMarkups(dr, jc.Value, dict, pContID, pJobValue, iCurrJobVersion)
-            jc.Markup = dict.Values.Sum()
-            jc.Value2 = jc.Value
-            jc.Markup2 = jc.Markup
-            If iCurrJobVersion = 13 Then
-                ' The old figures of a version 13 job are its Series 31 markups.
-                Dim dictOld As New Dictionary(Of Decimal, Decimal)
-                jc.Value = BaseValue(dr, pContID, 12)
-                AddMarkups(dr, jc.Value, dictOld, pContID, Nothing, 12)
-                jc.Markup = dictOld.Values.Sum()
-            End If
-            jc.Value += jc.Markup
-            jc.Value2 += jc.Markup2
-            If (jc.IsDD OrElse jc.IsDQ) AndAlso dtErr IsNot Nothing AndAlso dtErr.Rows.Find(New Object() {pContID, jc.Code}) Is Nothing Then
-                dtErr.Rows.Add(pContID, jc.Code, If(jc.IsDQ, 1, 0), Now)
-            End If
-            l.Add(jc)
-        Next
+        s_Summing = True
+        Try
+            For Each dr As DataRow In m_ds.Tables("JobSheet").Select(pRowFilter, "Item", DataViewRowState.CurrentRows)
+                If Not IsPriced(dr) Then Continue For
+                Dim jc As New JobCalc
+                jc.Code = CDbl(dr("Code"))
+                jc.SSiteID = CStr(dr("SSiteID"))
+                jc.SiteID = SiteOf(dr)
+                Dim r As Object = RateOf(dr, pContID)
+                If Array.IndexOf(NeverDDDQCodes, jc.Code) < 0 Then
+                    jc.IsDQ = IsDQ(r)
+                    jc.IsDD = Not jc.IsDQ AndAlso IsDD(CDec(r))
+                End If
+                jc.Value = BaseValue(dr, pContID, iCurrJobVersion)
+                Dim dict As New Dictionary(Of Decimal, Decimal)
+                AddMarkups(dr, jc.Value, dict, pContID, pJobValue, iCurrJobVersion)
+                jc.Markup = dict.Values.Sum()
+                jc.Value2 = jc.Value
+                jc.Markup2 = jc.Markup
+                If iCurrJobVersion = 13 Then
+                    ' The old figures of a version 13 job are its Series 31 markups.
+                    Dim dictOld As New Dictionary(Of Decimal, Decimal)
+                    jc.Value = BaseValue(dr, pContID, 12)
+                    AddMarkups(dr, jc.Value, dictOld, pContID, Nothing, 12)
+                    jc.Markup = dictOld.Values.Sum()
+                End If
+                jc.Value += jc.Markup
+                jc.Value2 += jc.Markup2
+                If (jc.IsDD OrElse jc.IsDQ) AndAlso dtErr IsNot Nothing AndAlso dtErr.Rows.Find(New Object() {pContID, jc.Code}) Is Nothing Then
+                    dtErr.Rows.Add(pContID, jc.Code, If(jc.IsDQ, 1, 0), Now)
+                End If
+                l.Add(jc)
+            Next
+        Finally
+            s_Summing = False
+        End Try
         Return l.ToArray
     End Function
 

@@ -554,6 +554,12 @@ Public Class frmValuations
 
                 Dim drCs() As DataRow = myTenSorJobs.dsTenSoR.Tables("Contractors").Select("ContID=" & iRateCont)
                 tbr.ContName = New TensPrintDoc.TBRrptObj(CStr(drCs(0)("ContName")))
+                ' The job's value before range markups, as the job window's pricing of every contractor keeps it.
+                For Each c As ContractorJobCalc2017 In myTenSorJobs.CalculateJobValue()
+                    If c.ContID = iRateCont Then tbr.JobValue = c.JobValueExcRanges
+                Next
+                tbr.JobVersion = myTenSorJobs.iCurrJobVersion
+                tbr.IsNoValues = (CType(sender, MenuItem).Text = mnusRptTenderByRateNoValues.Text)
                 With Me.ProgressBar1
                     .Value += 1
                 End With

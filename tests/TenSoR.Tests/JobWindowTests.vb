@@ -42,6 +42,8 @@ Public Class JobWindowTests
             Assert.Equal(alpha, CInt(frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='CALC.mdb'")(0)("ContID")))
             Dim line As DataRow = v.myTenSorJobs.dsTenSoR.Tables("JobSheet").Select("Code=2010100")(0)
             line("Valuation") = 4
+            ' The valuation's sums price the quantity valued: 4 at Alpha's 10.
+            Assert.Equal(40D, v.myTenSorJobs.AddUpJobCalc(v.myTenSorJobs.CalcJob(alpha, String.Empty)))
             v.mnusSaveJob_Click(Nothing, EventArgs.Empty)
             Dim job As Global.TenSoR.TenSoR = SavedJob(root, "CALC.mdb")
             Assert.True(CBool(job.dsTenSoR.Tables("JobDetails").Rows(0)("Awarded")))
@@ -68,6 +70,45 @@ Public Class JobWindowTests
             End Using
             Assert.True(InkOnFirstPage(before, 85, 94, 10, 3))
         End Using
+    End Sub
+
+    ''' <summary>Reports > Tender By Rate in the valuations window of a version 15 job awarded to Alpha: Alpha's tender, the site mark-up priced on it; BoQ Only without values.</summary>
+    <Fact>
+    Public Sub AwardedTenderIsReportedFromTheValuationsWindow()
+        OnOwnThread(AddressOf AwardedTenderIsReportedFromTheValuationsWindowOnItsThread)
+    End Sub
+
+    Private Sub AwardedTenderIsReportedFromTheValuationsWindowOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim reports As New List(Of TenSoRTenderByRateReport)
+        Using main As frmMain = ShownMainWithJob(root, Nothing)
+            Dim f As New frmJobs
+            MarkedUpJob(root, main, f)
+            Dim answers As New ModalAnswers(Sub(d)
+                                                Dim cmp As frmCompareRates = CType(d, frmCompareRates)
+                                                Dim dv As DataView = CType(cmp.dgJobResults.DataSource, DataView)
+                                                cmp.dgJobResults.CurrentRowIndex = Enumerable.Range(0, dv.Count).First(Function(i) CStr(dv(i)("ContName")) = "Alpha")
+                                                ModalAnswers.Press("Award Job")(d)
+                                            End Sub, ModalAnswers.Press("Yes"), ModalAnswers.Type("Kerbs laid"))
+            Using answers
+                f.mnusCompareRates_Click(Nothing, EventArgs.Empty)
+            End Using
+            Dim v As frmValuations = main.MdiChildren.OfType(Of frmValuations).Single()
+            Dim seen As Action(Of Form) = Sub(d)
+                                              reports.Add(CType(CType(d, PrintPreviewDialog).Document, TenSoRTenderByRateReport))
+                                              d.Close()
+                                          End Sub
+            Using New ModalAnswers(seen, seen)
+                v.mnusRptTenderByRate_Click(v.mnusRptTenderByRate, EventArgs.Empty)
+                v.mnusRptTenderByRate_Click(v.mnusRptTenderByRateNoValues.CloneMenu, EventArgs.Empty)
+            End Using
+        End Using
+        Assert.Equal("Alpha", reports(0).ContName.Text)
+        Assert.False(reports(0).IsNoValues)
+        ' The site mark-up, 500/10000 of the kerb's 100.
+        Assert.Equal(5.0, CDbl(reports(0).DataTable.Select("Code=1000500")(0)("Calc")))
+        Assert.True(reports(1).IsNoValues)
     End Sub
 
     ''' <summary>An empty job in its window, inside a main window.</summary>
@@ -834,6 +875,18 @@ Public Class JobWindowTests
         Assert.Equal({"Bravo", "-", "DD - 1 of 2010200 (Backfill)", "-", "Done"}, drill.ToArray)
     End Sub
 
+    ''' <summary>A priced version 15 job in its window: a kerb line of 10 in North, and a site mark-up line (500/10000 of the site) that Alpha (rates 10, 500) and Bravo (12, 1000) price.</summary>
+    Private Shared Sub MarkedUpJob(ByVal root As String, ByVal main As frmMain, ByVal f As frmJobs)
+        Dim t As Global.TenSoR.TenSoR = frmMain.t
+        t.dsTenSoR.Tables("VersDates").Rows.Add(15, "2026/2027", New Date(2026, 9, 1))
+        CalcTests.AddItem(t, 15, 1000000, "S", "Series 1", 0)
+        CalcTests.AddItem(t, 15, 1000100, "", "Kerb", 1000000, "A", Nothing, "1>")
+        CalcTests.AddItem(t, 15, 1000500, "", "Site markup", 1000000, "D", 1, "", "S")
+        CalcTests.AddContractors(t, 15, {1000100, 1000500}, New Dictionary(Of String, Double()) From {{"Alpha", {10, 500}}, {"Bravo", {12, 1000}}})
+        Dim ss() As String = CalcTests.OpenJobWithSite(f, main, root)
+        CalcTests.PriceJob(f, New Dictionary(Of Double, Object()) From {{1000100, {ss(0), 10}}, {1000500, {ss(1), 1}}})
+    End Sub
+
     ''' <summary>Compare > Produce Spreadsheet for a version 15 job: the priced MiniBill carries the site mark-up line and the job, site and subsite totals.</summary>
     <Fact>
     Public Sub Version15MiniBillCarriesMarkUpsAndTotals()
@@ -844,16 +897,9 @@ Public Class JobWindowTests
         Dim root As String = NewTenderFolders()
         CopyTemplates(root)
         StartUp(root)
-        Dim t As Global.TenSoR.TenSoR = frmMain.t
-        t.dsTenSoR.Tables("VersDates").Rows.Add(15, "2026/2027", New Date(2026, 9, 1))
-        CalcTests.AddItem(t, 15, 1000000, "S", "Series 1", 0)
-        CalcTests.AddItem(t, 15, 1000100, "", "Kerb", 1000000, "A", Nothing, "1>")
-        CalcTests.AddItem(t, 15, 1000500, "", "Site markup", 1000000, "D", 1, "", "S")
-        CalcTests.AddContractors(t, 15, {1000100, 1000500}, New Dictionary(Of String, Double()) From {{"Alpha", {10, 500}}, {"Bravo", {12, 1000}}})
         Using main As frmMain = NewMain()
             Dim f As New frmJobs
-            Dim ss() As String = CalcTests.OpenJobWithSite(f, main, root)
-            CalcTests.PriceJob(f, New Dictionary(Of Double, Object()) From {{1000100, {ss(0), 10}}, {1000500, {ss(1), 1}}})
+            MarkedUpJob(root, main, f)
             Dim answers As New ModalAnswers(Sub(d)
                                                 Dim cmp As frmCompareRates = CType(d, frmCompareRates)
                                                 Dim dv As DataView = CType(cmp.dgJobResults.DataSource, DataView)
