@@ -16,6 +16,20 @@ Public Class JobWindowTests
         Return ss
     End Function
 
+    ''' <summary>Tools > Compare.. > Award Job for Alpha, with a comment: the job's valuations window.</summary>
+    Private Shared Function AwardedToAlpha(ByVal main As frmMain, ByVal f As frmJobs) As frmValuations
+        Dim answers As New ModalAnswers(Sub(d)
+                                            Dim cmp As frmCompareRates = CType(d, frmCompareRates)
+                                            Dim dv As DataView = CType(cmp.dgJobResults.DataSource, DataView)
+                                            cmp.dgJobResults.CurrentRowIndex = Enumerable.Range(0, dv.Count).First(Function(i) CStr(dv(i)("ContName")) = "Alpha")
+                                            ModalAnswers.Press("Award Job")(d)
+                                        End Sub, ModalAnswers.Press("Yes"), ModalAnswers.Type("Kerbs laid"))
+        Using answers
+            f.mnusCompareRates_Click(Nothing, EventArgs.Empty)
+        End Using
+        Return main.MdiChildren.OfType(Of frmValuations).Single()
+    End Function
+
     ''' <summary>Compare > Award Job starts the first valuation for the chosen contractor; a valuation is recorded under number 1, and the job opens again in its valuations window, where a job specific rate is added and the Ranked Summary prints.</summary>
     <Fact>
     Public Sub JobIsAwardedAndAValuationRecorded()
@@ -28,16 +42,7 @@ Public Class JobWindowTests
         Using main As frmMain = ShownMainWithJob(root, Nothing)
             Dim f As New frmJobs
             Dim ss() As String = PricedJob(root, main, f)
-            Dim answers As New ModalAnswers(Sub(d)
-                                                Dim cmp As frmCompareRates = CType(d, frmCompareRates)
-                                                Dim dv As DataView = CType(cmp.dgJobResults.DataSource, DataView)
-                                                cmp.dgJobResults.CurrentRowIndex = Enumerable.Range(0, dv.Count).First(Function(i) CStr(dv(i)("ContName")) = "Alpha")
-                                                ModalAnswers.Press("Award Job")(d)
-                                            End Sub, ModalAnswers.Press("Yes"), ModalAnswers.Type("Kerbs laid"))
-            Using answers
-                f.mnusCompareRates_Click(Nothing, EventArgs.Empty)
-            End Using
-            Dim v As frmValuations = main.MdiChildren.OfType(Of frmValuations).Single()
+            Dim v As frmValuations = AwardedToAlpha(main, f)
             Dim alpha As Integer = CInt(frmMain.t.dsTenSoR.Tables("Contractors").Select("ContName='Alpha'")(0)("ContID"))
             Assert.Equal(alpha, CInt(frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='CALC.mdb'")(0)("ContID")))
             Dim line As DataRow = v.myTenSorJobs.dsTenSoR.Tables("JobSheet").Select("Code=2010100")(0)
@@ -85,16 +90,7 @@ Public Class JobWindowTests
         Using main As frmMain = ShownMainWithJob(root, Nothing)
             Dim f As New frmJobs
             MarkedUpJob(root, main, f)
-            Dim answers As New ModalAnswers(Sub(d)
-                                                Dim cmp As frmCompareRates = CType(d, frmCompareRates)
-                                                Dim dv As DataView = CType(cmp.dgJobResults.DataSource, DataView)
-                                                cmp.dgJobResults.CurrentRowIndex = Enumerable.Range(0, dv.Count).First(Function(i) CStr(dv(i)("ContName")) = "Alpha")
-                                                ModalAnswers.Press("Award Job")(d)
-                                            End Sub, ModalAnswers.Press("Yes"), ModalAnswers.Type("Kerbs laid"))
-            Using answers
-                f.mnusCompareRates_Click(Nothing, EventArgs.Empty)
-            End Using
-            Dim v As frmValuations = main.MdiChildren.OfType(Of frmValuations).Single()
+            Dim v As frmValuations = AwardedToAlpha(main, f)
             Dim seen As Action(Of Form) = Sub(d)
                                               reports.Add(CType(CType(d, PrintPreviewDialog).Document, TenSoRTenderByRateReport))
                                               d.Close()
