@@ -177,31 +177,31 @@ Public Class TensPrintDoc
                 MarginConvert = 100
             End If
             With Me.DefaultPageSettings.Margins
-                ' set default paper margins if none are saved, otherwise use the saved AppSettings values
+                ' set default paper margins if none are saved (and save them in the unit a saved margin is read in), otherwise use the saved AppSettings values
                 If M_AppSett.GetSetting(TenSoRPrefs.RptMarginsLeft) Is Nothing Then
                     .Left = CInt(MarginInit)
-                    M_AppSett.SaveSetting(TenSoRPrefs.RptMarginsLeft, MarginInit.ToString)
+                    M_AppSett.SaveSetting(TenSoRPrefs.RptMarginsLeft, (MarginInit / MarginConvert).ToString)
                 Else
                     .Left = CInt(M_AppSett.GetSetting(TenSoRPrefs.RptMarginsLeft) * MarginConvert)
                 End If
 
                 If M_AppSett.GetSetting(TenSoRPrefs.RptMarginsRight) Is Nothing Then
                     .Right = CInt(MarginInit)
-                    M_AppSett.SaveSetting(TenSoRPrefs.RptMarginsRight, MarginInit.ToString)
+                    M_AppSett.SaveSetting(TenSoRPrefs.RptMarginsRight, (MarginInit / MarginConvert).ToString)
                 Else
                     .Right = CInt(M_AppSett.GetSetting(TenSoRPrefs.RptMarginsRight) * MarginConvert)
                 End If
 
                 If M_AppSett.GetSetting(TenSoRPrefs.RptMarginsTop) Is Nothing Then
                     .Top = CInt(MarginInit)
-                    M_AppSett.SaveSetting(TenSoRPrefs.RptMarginsTop, MarginInit.ToString)
+                    M_AppSett.SaveSetting(TenSoRPrefs.RptMarginsTop, (MarginInit / MarginConvert).ToString)
                 Else
                     .Top = CInt(M_AppSett.GetSetting(TenSoRPrefs.RptMarginsTop) * MarginConvert)
                 End If
 
                 If M_AppSett.GetSetting(TenSoRPrefs.RptMarginsBottom) Is Nothing Then
                     .Bottom = CInt(MarginInit)
-                    M_AppSett.SaveSetting(TenSoRPrefs.RptMarginsBottom, MarginInit.ToString)
+                    M_AppSett.SaveSetting(TenSoRPrefs.RptMarginsBottom, (MarginInit / MarginConvert).ToString)
                 Else
                     .Bottom = CInt(M_AppSett.GetSetting(TenSoRPrefs.RptMarginsBottom) * MarginConvert)
                 End If

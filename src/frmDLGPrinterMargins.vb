@@ -47,6 +47,13 @@ Public Class frmDLGPrinterMargins
         ' DecimalPlaces is set before the values are loaded: whole millimetres, or inches to two
         ' places.
         Dim bMetric As Boolean = IsMetric()
+        ' Mono docks each box's text over its spinner, and right-aligned figures fall under it;
+        ' brought to the front, the text is docked after the spinner, in the room it leaves.
+        If OnMono Then
+            For Each ud As NumericUpDown In New NumericUpDown() {udLeft, udTop, udRight, udBottom}
+                ud.Controls(1).BringToFront()
+            Next
+        End If
         If bMetric Then
             lblInfo.Text = "Enter Margins in Millimeters(mm)"
             udLeft.DecimalPlaces = 0

@@ -194,4 +194,12 @@ Public Class OptionsTests
         Assert.Equal(CInt(12 * perUnit), doc.DefaultPageSettings.Margins.Top)
     End Sub
 
+    ''' <summary>With no margins saved, the first report saves its margins in the unit they are read in, so the reports after it keep them.</summary>
+    <Fact>
+    Public Sub ReportsAfterTheFirstKeepItsMargins()
+        NewTenderFolders()
+        Dim first As New TensPrintDoc
+        Assert.Equal(first.DefaultPageSettings.Margins, New TensPrintDoc().DefaultPageSettings.Margins)
+    End Sub
+
 End Class
