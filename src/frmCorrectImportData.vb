@@ -7,6 +7,7 @@ Public Class frmCorrectImportData
     ''' </summary>
     Private Sub frmCorrectImportData_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         pnlPassword.BringToFront()
+        If OnMono Then udValue.Controls(1).BringToFront() ' Mono docks the text under the spinner, as frmDLGPrinterMargins tells
         For Each oC As Control In pnlMain.Controls
             oC.Enabled = False
         Next

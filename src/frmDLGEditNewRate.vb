@@ -12,6 +12,7 @@ Public Class frmDLGEditNewRate
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call
+        If OnMono Then udRate.Controls(1).BringToFront() ' Mono docks the text under the spinner, as frmDLGPrinterMargins tells
         If sInfoForUser <> String.Empty Then
             lblInfo.Text = sInfoForUser
         End If

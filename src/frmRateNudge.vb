@@ -24,6 +24,7 @@ Public Class frmRateNudge
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call
+        If OnMono Then NumericUpDown1.Controls(1).BringToFront() ' Mono docks the text under the spinner, as frmDLGPrinterMargins tells
     End Sub
 
     'Overloaded sub-new
