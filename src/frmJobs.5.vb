@@ -357,6 +357,12 @@ Partial Public Class frmJobs
                 End If
 
             End While
+            ' The re-coded lines take their new codes' rates, shown codes and mark-ups, as the
+            ' lines did above.
+            SetRateColtoDec()
+            SetRateCodeVis()
+            SetThisRateCol()
+            SetThisMarkUp_CalcMethods()
             ' Saves the deleted and re-coded lines before the site names are rebuilt for the
             ' changed rows.
             myTenSorJobs.Update()

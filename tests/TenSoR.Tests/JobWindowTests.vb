@@ -803,7 +803,7 @@ Public Class JobWindowTests
         End Using
     End Sub
 
-    ''' <summary>Opening a job with a line whose code is not in its schedule version asks for another code; the accepted one replaces it and is saved.</summary>
+    ''' <summary>Opening a job with a line whose code is not in its schedule version asks for another code; the accepted one replaces it, is priced at once and is saved.</summary>
     <Fact>
     Public Sub UnknownRateIsNudgedWhenTheJobOpens()
         OnOwnThread(AddressOf UnknownRateIsNudgedWhenTheJobOpensOnItsThread)
@@ -816,7 +816,7 @@ Public Class JobWindowTests
         CalcTests.AddItem(t, 5, 2000000, "S", "Series 20", 0)
         CalcTests.AddItem(t, 5, 2010100, "", "Excavation", 2000000)
         CalcTests.AddItem(t, 5, 2010200, "", "Backfill", 2000000)
-        t.Update()
+        Dim ids = CalcTests.AddContractors(t, 5, {2010100, 2010200}, New Dictionary(Of String, Double()) From {{"Alpha", {10, 4}}})
         Using main As frmMain = NewMain()
             Dim f As frmJobs = EmptyJob(root, main)
             CalcTests.Invoke(f, "CreateSite", "Mill Lane")
@@ -831,10 +831,14 @@ Public Class JobWindowTests
                                                 nudge.cboAlternatives.SelectedIndex = nudge.cboAlternatives.FindString("2010200")
                                                 nudge.btnAccept.PerformClick()
                                             End Sub)
+            Dim f As New frmJobs With {.MdiParent = main}
             Using answers
-                Dim f As New frmJobs With {.MdiParent = main}
                 f.MenuItem1_Click(Nothing, EventArgs.Empty)
             End Using
+            ' The open job prices the line at its new code's rate: Alpha 4 x 3.
+            f.dv.RowFilter = String.Empty
+            f.RateSumRoutine(-999)
+            Assert.Equal(12D, CDec(f.myTenSorJobs.dsTenSoR.Tables("JobResults").Select("ContID=" & ids("Alpha"))(0)("Price")))
         End Using
         Dim job As Global.TenSoR.TenSoR = SavedJob(root, "SITES.mdb")
         Assert.Equal(2010200.0, CDbl(job.dsTenSoR.Tables("JobSheet").Rows.Find("RATE-1")("Code")))
