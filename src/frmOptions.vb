@@ -490,6 +490,7 @@ Public Class frmOptions
 
     Private Sub frmOptions_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Load Form with required Settings
+        If OnMono Then btnJobsheetFont.Height = 23 : btnRptMargins.Height = 23 ' Mono leaves out a button's text when it doesn't fit, as at 20 pixels
         txtTenders.Text = M_AppSett.GetSetting(TenSoRPrefs.TenderPath)
         txtJobs.Text = M_AppSett.GetSetting(TenSoRPrefs.JobPath)
         txtAudit.Text = M_AppSett.GetSetting(TenSoRPrefs.AuditPath)

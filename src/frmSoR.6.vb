@@ -90,6 +90,7 @@ Partial Public Class frmSoR
     Private Sub mnusCreateNewVersion_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnusCreateNewVersion.Click
 
         Dim dlgCreatenew As New frmDLGChooseNewSoR
+        If OnMono Then dlgCreatenew.btnCreateNew.Height = 23 ' Mono leaves out a button's text when it doesn't fit, as at 20 pixels
         dlgCreatenew.ShowDialog()
         ' Choice is read whatever the dialog returned. Any choice other than these two does
         ' nothing.
