@@ -352,7 +352,6 @@ Public Class frmMivolinUplift
           drBigT = t.dsTenSoR.Tables("TheBigTable").Select("Notes='þ" & CStr(iVersNEW) & "'")
 
           For Each drBig In drBigT
-            If IsDBNull(drBig("Heads")) Then
               If drBig("Heads").ToString.Trim = String.Empty Then
                 '  if the NEW coding in the BigTable is not in the Rates then ADD it for that contractor
                 'may have been added after a new code was added to the BigTable in the previous version
@@ -374,7 +373,6 @@ Public Class frmMivolinUplift
                   sw.WriteLine("  " & drBig("Coding") & " : New Rate supplied : " & t.Decrypt(drNEW("Rate")))
                 End If
               End If
-            End If
           Next
         End If
 

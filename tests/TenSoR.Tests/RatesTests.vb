@@ -344,7 +344,7 @@ Public Class RatesTests
         Assert.Equal({5.0, 0.0}, tender.dsTenSoR.Tables("Mivolin").Select("Vers=7", "Banding").Select(Function(r) CDbl(r("PC"))).ToArray)
     End Sub
 
-    ''' <summary>Rates Changes > Mivolin > Do Mivolin Uplift from 2008/2009 for Acme: each rate goes up by its work type's percentage for the next version.</summary>
+    ''' <summary>Rates Changes > Mivolin > Do Mivolin Uplift from 2008/2009 for Acme: each rate goes up by its work type's percentage for the next version, and a rate for an item new to that version is asked for.</summary>
     <Fact>
     Public Sub RatesAreUpliftedIntoTheNextVersion()
         OnOwnThread(AddressOf RatesAreUpliftedIntoTheNextVersionOnItsThread)
@@ -355,6 +355,7 @@ Public Class RatesTests
         StartUp(root)
         Dim t As Global.TenSoR.TenSoR = frmMain.t
         MivolinVersions(t)
+        t.dsTenSoR.Tables("TheBigTable").Rows.Add(2010300.0, "Disposal", "m3", Nothing, "Tip", "", Nothing, False, "þ8", Now, 0, "A")
         t.dsTenSoR.Tables("Mivolin").Rows.Add(8, "A", 10)
         t.dsTenSoR.Tables("Mivolin").Rows.Add(8, "B", 0)
         t.Update()
@@ -363,16 +364,19 @@ Public Class RatesTests
                                             u.cboVersOLD.SelectedItem = "2008/2009"
                                             u.tvWhichContr.Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Acme").Checked = True
                                             u.btnUplift.PerformClick()
-                                        End Sub, ModalAnswers.Press("OK"), ModalAnswers.Press("OK"))
+                                        End Sub, ModalAnswers.Press("OK"), Sub(d)
+                                                                               CType(d, frmDLGEditNewRate).udRate.Value = 7.5D
+                                                                               ModalAnswers.Press("OK")(d)
+                                                                           End Sub, ModalAnswers.Press("OK"))
         Using f As frmRatesChange = OpenRatesChange()
             Using answers
                 Click(f, "mnusDoMivolinUplift_Click")
             End Using
         End Using
-        Assert.StartsWith("Uplift done.", answers.Seen(2))
+        Assert.StartsWith("Uplift done.", answers.Seen(3))
         Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
         tender.LoadRatesVersionIfWeNeedTo(8)
-        Assert.Equal({11.0, 20.0}, tender.dsTenSoR.Tables("Rates").Select("Version=8", "Coding").Select(Function(r) CDbl(tender.Decrypt(r("Rate")))).ToArray)
+        Assert.Equal({11.0, 20.0, 7.5}, tender.dsTenSoR.Tables("Rates").Select("Version=8", "Coding").Select(Function(r) CDbl(tender.Decrypt(r("Rate")))).ToArray)
     End Sub
 
     ''' <summary>Tools > SoR: an item edited in the child rows is saved, and saved again after a second edit; the version's description is edited and saved.</summary>
