@@ -65,6 +65,8 @@ Partial Public Class frmJobs
                 myrowCurrJS(0).Item("MarkedUpBy") = .MarkedUpBy
             End With
             LoadUpSoRTree()
+            ' The rate's lines on the job sheet take its new calculation and mark-ups.
+            SetThisMarkUp_CalcMethods()
         End If
     End Sub
 

@@ -349,7 +349,7 @@ Public Class JobWindowTests
         Assert.Equal(2, job.dsTenSoR.Tables("Rates").Select("Coding=2000000.001").Length)
     End Sub
 
-    ''' <summary>A job specific rate is edited, then deleted with its prices, and stays deleted once the job is saved and reopened.</summary>
+    ''' <summary>A job specific rate on the job sheet is edited, its line taking the new calculation; then, with the line gone, it is deleted with its prices and stays deleted once the job is saved and reopened.</summary>
     <Fact>
     Public Sub JobSpecificRateIsEditedAndDeleted()
         OnOwnThread(AddressOf JobSpecificRateIsEditedAndDeletedOnItsThread)
@@ -360,18 +360,24 @@ Public Class JobWindowTests
         StartUp(root)
         Using main As frmMain = NewMain()
             Dim f As New frmJobs
-            PricedJob(root, main, f)
+            Dim ss() As String = PricedJob(root, main, f)
             AddJobSpecificRate(f)
             Dim t As Global.TenSoR.TenSoR = f.myTenSorJobs
             t.dsTenSoR.Tables("Rates").Rows.Add(2000000.001, t.dsTenSoR.Tables("Contractors").Rows(0)("ContID"), 5, t.Encrypt(99), Now)
+            CalcTests.Invoke(f, "AddCodeToJobsheet", f.CurrNode, ss(0))
             f.mnusSaveJob_Click(Nothing, EventArgs.Empty)
             Using New ModalAnswers(Sub(d)
                                        CType(d, frmSetJSRItem).txtDescription.Text = "Traffic lights"
+                                       CType(d, frmSetJSRItem).cboCalcMethods.SelectedIndex = 1
                                        ModalAnswers.Press("OK")(d)
                                    End Sub)
                 f.mnusEditJSRItem_Click(Nothing, EventArgs.Empty)
             End Using
             Assert.Equal("Traffic lights", t.dsTenSoR.Tables("TheBigTable").Select("Coding=2000000.001")(0)("Description"))
+            ' Its line on the job sheet is priced by the new calculation (B, a lump sum) at once; the line then goes.
+            Dim line As DataRow = t.dsTenSoR.Tables("JobSheet").Select("Code=2000000.001")(0)
+            Assert.Equal("B", line("CalcMethod"))
+            line.Delete()
             Dim answers As New ModalAnswers(ModalAnswers.Press("Yes"), ModalAnswers.Press("OK"))
             Using answers
                 f.mnusDelJSRItem_Click(Nothing, EventArgs.Empty)
