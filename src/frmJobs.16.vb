@@ -61,7 +61,8 @@ Partial Public Class frmJobs
                             ' Finds the row by its ID and its current name.
                             r = myTenSorJobs.dsTenSoR.Tables(SiteTypeLbl).Select(SiteTSort + "SiteID='" & .Tag & "' AND " & SiteTSort & "SiteName = '" & .Text.Replace("'", "''") & "'")
                             r(0)(SiteTSort + "SiteName") = sSTmp
-
+                            ' The job sheet's Site/SubSite names are rebuilt when the renamed node is selected again.
+                            NeedsToReDoSiteShow = True
                             LoadUpSitesTree(sSTmp, .Tag)
                             Me.mnusSaveJob.Enabled = True
                         Catch ex As Exception

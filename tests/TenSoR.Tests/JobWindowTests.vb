@@ -148,7 +148,7 @@ Public Class JobWindowTests
         End Using
     End Sub
 
-    ''' <summary>Sites > Rename: the new name is kept; a name another site has is refused.</summary>
+    ''' <summary>Sites > Rename: the new name is kept and names the site's lines on the job sheet; a name another site has is refused.</summary>
     <Fact>
     Public Sub SiteIsRenamed()
         OnOwnThread(AddressOf SiteIsRenamedOnItsThread)
@@ -158,18 +158,20 @@ Public Class JobWindowTests
         Dim root As String = NewTenderFolders()
         StartUp(root)
         Using main As frmMain = NewMain()
-            Dim f As frmJobs = EmptyJob(root, main)
-            CalcTests.Invoke(f, "CreateSite", "Station Road")
+            Dim f As New frmJobs
+            PricedJob(root, main, f)
             CalcTests.Invoke(f, "CreateSite", "Mill Lane")
-            f.tvSites.SelectedNode = Node(f, "Station Road")
-            Using New ModalAnswers(ModalAnswers.Type("Station Approach"))
+            f.tvSites.SelectedNode = Node(f, "High Street")
+            Using New ModalAnswers(ModalAnswers.Type("Quay"))
                 f.mnusRenameSite_Click(Nothing, EventArgs.Empty)
             End Using
-            f.tvSites.SelectedNode = Node(f, "Station Approach")
+            ' The job sheet names the site's lines by its new name.
+            Assert.Contains("Quay/North", f.myTenSorJobs.dsTenSoR.Tables("JobSheet").Select().Select(Function(r) r("SiteName").ToString))
+            f.tvSites.SelectedNode = Node(f, "Quay")
             Using New ModalAnswers(ModalAnswers.Type("Mill Lane"), ModalAnswers.Press("OK"))
                 f.mnusRenameSite_Click(Nothing, EventArgs.Empty)
             End Using
-            Assert.Equal({"Mill Lane", "Station Approach"}, f.myTenSorJobs.dsTenSoR.Tables("Sites").Select("", "SiteName").Select(Function(r) CStr(r("SiteName"))).ToArray)
+            Assert.Equal({"Mill Lane", "Quay"}, f.myTenSorJobs.dsTenSoR.Tables("Sites").Select("", "SiteName").Select(Function(r) CStr(r("SiteName"))).ToArray)
         End Using
     End Sub
 
