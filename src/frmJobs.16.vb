@@ -406,6 +406,10 @@ Partial Public Class frmJobs
                     SetSiteNameCol()
                 End If
                 SetRateColtoDec()
+                ' The pasted and re-coded lines take this job's rates, shown codes and mark-ups.
+                SetRateCodeVis()
+                SetThisRateCol()
+                SetThisMarkUp_CalcMethods()
             End If
         End If
 

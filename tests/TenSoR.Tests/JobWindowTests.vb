@@ -563,6 +563,40 @@ Public Class JobWindowTests
         End Using
     End Sub
 
+    ''' <summary>A subsite copied from a version 5 job and pasted into a version 6 job is priced at once at version 6's rates.</summary>
+    <Fact>
+    Public Sub PastedSubSiteIsPricedAtTheJobsVersion()
+        OnOwnThread(AddressOf PastedSubSiteIsPricedAtTheJobsVersionOnItsThread)
+    End Sub
+
+    Private Sub PastedSubSiteIsPricedAtTheJobsVersionOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Using main As frmMain = NewMain()
+            Dim f As New frmJobs
+            PricedJob(root, main, f)
+            f.tvSites.SelectedNode = Node(f, "North")
+            f.mnusCopySite_Click(Nothing, EventArgs.Empty)
+            Dim t As Global.TenSoR.TenSoR = frmMain.t
+            t.dsTenSoR.Tables("VersDates").Rows.Add(6, "2007/2008", Today)
+            CalcTests.AddItem(t, 6, 2000000, "S", "Series 20", 0)
+            CalcTests.AddItem(t, 6, 2010100, "", "Excavation", 2000000)
+            CalcTests.AddItem(t, 6, 2010200, "", "Backfill", 2000000)
+            Dim alpha As Object = t.dsTenSoR.Tables("Contractors").Select("ContName='Alpha'")(0)("ContID")
+            t.dsTenSoR.Tables("Rates").Rows.Add(2010100.0, alpha, 6, t.Encrypt(20), Now)
+            t.dsTenSoR.Tables("Rates").Rows.Add(2010200.0, alpha, 6, t.Encrypt(8), Now)
+            t.Update()
+            Dim g As frmJobs = EmptyJob(root, main)
+            CalcTests.Invoke(g, "CreateSite", "Mill Lane")
+            g.tvSites.SelectedNode = Node(g, "Mill Lane")
+            g.mnusPasteSite_Click(Nothing, EventArgs.Empty)
+            ' Alpha at version 6: 20 x 10 + 8 x 5.
+            g.dv.RowFilter = String.Empty
+            g.RateSumRoutine(-999)
+            Assert.Equal(240D, CDec(g.myTenSorJobs.dsTenSoR.Tables("JobResults").Select("ContID=" & alpha)(0)("Price")))
+        End Using
+    End Sub
+
     ''' <summary>Sites > Tidy SubSite: after asking, the line with no quantity goes and the priced one stays with its heading.</summary>
     <Fact>
     Public Sub SubSiteIsTidied()
