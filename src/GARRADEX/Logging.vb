@@ -26,8 +26,8 @@ Public Class Logging
         Dim sLogFullName As String
         Dim sErrMsgContainsPermission As String = String.Empty
 
-        ' Every exit from this method must call Monitor.Exit, as the early returns below do; there
-        ' is no Finally.
+        ' Every exit from this method must call Monitor.Exit, as the early returns below do and
+        ' the Finally at the end does.
         Monitor.Enter(MonitorLock)
         Static bPreviousLogProblem As Boolean = False
 
@@ -87,7 +87,7 @@ Public Class Logging
                         ' and the frame after it is taken as its caller.
                         If mb.Name = mbCallingSub.Name Then
                             sErrMsgContainsPermission = mb.Name
-                            If iCntr > 0 Then
+                            If iCntr > 0 AndAlso iCntr + 1 < st.FrameCount Then
                                 sMessagesStillToWrite.Append(",[called from] " & st.GetFrame(iCntr + 1).GetMethod.Name)
                                 If Debugger.IsAttached Then
                                     sMessagesStillToWrite.Append(",[line " & st.GetFrame(iCntr + 1).GetFileLineNumber() & " col: " & st.GetFrame(iCntr + 1).GetFileColumnNumber & "]")
@@ -141,12 +141,15 @@ Public Class Logging
                    & S, vbOKOnly, "TenSoR - Error in Log Write")
             AlreadyAdvisedOfError = True
         End Try
-        If Logging.Log IsNot Nothing Then
-            Logging.Log.Flush()
-            Logging.Log.Close()
-            Logging.Log = Nothing
-        End If
-        Monitor.Exit(MonitorLock)
+        Try
+            If Logging.Log IsNot Nothing Then
+                Logging.Log.Flush()
+                Logging.Log.Close()
+                Logging.Log = Nothing
+            End If
+        Finally
+            Monitor.Exit(MonitorLock)
+        End Try
     End Sub
 
     Public Shared Sub ResetLog(e As Enums.Logs.ResetReasons)
@@ -214,12 +217,14 @@ Public Class Logging
         ' every call shows the message box again.
         If CurrentLogLocation Is Nothing Then
             For Each di In GetLogPaths()
-                If HelperTryPath(di.FullName) = String.Empty Then
+                Dim sReason As String = HelperTryPath(di.FullName)
+                If sReason = String.Empty Then
                     'use this one
                     CurrentLogLocation = New DirectoryInfo(di.FullName)
                     Console.WriteLine("Logging.GetLogPath found:" & di.FullName)
                     Return CurrentLogLocation
                 End If
+                sErrMsg &= sReason
             Next
 
         Else
