@@ -38,7 +38,8 @@ Class ListViewItemComparer
                     CType(x, ListViewItem).SubItems(col).Text)
             End If
         Catch e As Exception
-            'Do nothing for now.
+            'Pass any other error on to the caller.
+            Throw
         End Try
     End Function
 End Class
