@@ -21,7 +21,7 @@ Public Class ReportColumn
         Me.Field = pField
         Me.Left = pLeft
         Me.Width = pWidth
-        pWidthPercentage = Me.WidthPercentage
+        Me.WidthPercentage = pWidthPercentage
     End Sub
 End Class
 
@@ -258,7 +258,7 @@ Public Class BaseReportPageEventArgs
         ' thickness of 4, this gives 108.
         PenY = mY + CType(mLineHeight / 2, Int32) - pThickness \ 2
 
-        Graphics.FillRectangle(New SolidBrush(Color.Black), MarginBounds.Left, PenY, MarginBounds.Width, pThickness)
+        Graphics.FillRectangle(Brushes.Black, MarginBounds.Left, PenY, MarginBounds.Width, pThickness)
         WriteLine()
 
     End Sub
@@ -501,6 +501,8 @@ Public Class ReportPageRSEventArgs
                     ' Right-aligns within the column, for example a column at 300 that is 100 wide
                     ' with text 40 wide draws at 360.
                     Graphics.DrawString(Text, theFont, thecolF, theNewX + (column.Width - Graphics.MeasureString(Text, theFont).Width), mY)
+                Case ReportLineJustification.Centered
+                    Graphics.DrawString(Text, theFont, thecolF, theNewX + (column.Width - Graphics.MeasureString(Text, theFont).Width) / 2, mY)
                 Case ReportLineJustification.Left
                     Graphics.DrawString(Text, theFont, thecolF, theNewX, mY)
             End Select
