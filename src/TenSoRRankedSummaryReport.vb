@@ -41,8 +41,10 @@ Public Class TenSoRRankedSummaryReport
     Private Sub ReportDocument_PrintPage(ByVal sender As Object, ByVal e As PrintPageEventArgs) Handles Me.PrintPage
         ' Counted before anything is drawn, so the first page is 1.
         mPageNumber += 1
-        Dim rpe As New ReportPageRSEventArgs(e, mPageNumber, New Font("Arial", 10, FontStyle.Regular, GraphicsUnit.Pixel),
-                                             New SolidBrush(Color.Black), 2)
+        Dim pageFont As New Font("Arial", 10, FontStyle.Regular, GraphicsUnit.Pixel)
+        Dim pageBrush As New SolidBrush(Color.Black)
+        Dim rpe As New ReportPageRSEventArgs(e, mPageNumber, pageFont,
+                                             pageBrush, 2)
         'If the first page then raise the ReportBegin event
         If mPageNumber = 1 Then
             OnReportBegin(Me, rpe)
@@ -74,6 +76,8 @@ Public Class TenSoRRankedSummaryReport
         ' the framework's arguments.
         e.Cancel = rpe.Cancel
         e.HasMorePages = rpe.HasMorePages
+        pageFont.Dispose()
+        pageBrush.Dispose()
     End Sub
 
     ''' <summary>
