@@ -97,7 +97,7 @@ Partial Public Class frmCompareRates
       If CheckIfFileInUse(pNonRatesName, pSSPath) = DialogResult.Abort Then
         Return DialogResult.Abort
       End If
-      If CheckIfFileInUse(pRatesName, pSSPath) = DialogResult.Abort Then
+      If System.IO.File.Exists(pRatesName) AndAlso CheckIfFileInUse(pRatesName, pSSPath) = DialogResult.Abort Then
         Return DialogResult.Abort
       End If
       Try
@@ -140,8 +140,10 @@ Partial Public Class frmCompareRates
               strFilename = Dir()
             End While
             'Processing of file here
-            System.IO.File.Copy(pRatesName, pRatesName.Replace(".xls", (intCount + 1).ToString("000") & ".xls"))
-            System.IO.File.Delete(pRatesName)
+            If System.IO.File.Exists(pRatesName) Then
+              System.IO.File.Copy(pRatesName, pRatesName.Replace(".xls", (intCount + 1).ToString("000") & ".xls"))
+              System.IO.File.Delete(pRatesName)
+            End If
         End Select
       Catch ex As System.IO.IOException
         Return DialogResult.Abort
@@ -227,9 +229,10 @@ Partial Public Class frmCompareRates
         End If
       End If
     Catch ex As Exception
-      ' An exception ends the run here without a message. Finally still restores the cursor and
-      ' the Exit button.
+      ' An exception ends the run here and is reported to the user. Finally still restores the
+      ' cursor and the Exit button.
       If Debugger.IsAttached Then Stop
+      MessageBox.Show("The spreadsheets could not be produced." & ControlChars.CrLf & ex.Message, "TenSoR - Halt Error", MessageBoxButtons.OK)
     Finally
       DS = Nothing
       MyCommand = Nothing
@@ -284,7 +287,7 @@ Partial Public Class frmCompareRates
     Dim dictSiteIdToPriceInfo As New Dictionary(Of String, Dictionary(Of String, Dictionary(Of Decimal, DataRow)))
     Dim DialResMiniBill As DialogResult, DialResBoQ As DialogResult
     Try 'check that we still have the template files, and that the right path and directories exist.
-      If Not System.IO.File.Exists(sTemplateMiniBill) Or Not System.IO.File.Exists(sTemplateBoQ) Then
+      If Not System.IO.File.Exists(sTemplateMiniBill) Or Not System.IO.File.Exists(sTemplateBoQ) Or Not System.IO.File.Exists(sTemplateMiniBillWithRates) Or Not System.IO.File.Exists(sTemplateBoQWithRates) Then
         MessageBox.Show("The Template files are missing. Please contact your System Administrator to have them re-instated.", "TenSoR - Halt Error", MessageBoxButtons.OK)
         Me.Cursor = Cursors.Default
         Return False
@@ -333,6 +336,7 @@ Partial Public Class frmCompareRates
       System.IO.File.SetAttributes(sCreatedBoQWithRates, System.IO.FileAttributes.Normal)
     Catch ex As Exception
       If Debugger.IsAttached Then Stop
+      Return False
     End Try
     myfile = Nothing
     Return True
@@ -950,8 +954,8 @@ Partial Public Class frmCompareRates
                 ' one on its own.
                 Select Case CDbl(RowRateCalc(sOrigCodeName))
                   Case 3110123, 3110126, 3110129, 3110233, 3130123, 3130126, 3130129
-                    dSumVal = CDec(dtJobsheet.Compute("Sum(ThisSum)", "SiteID='" & RowRateCalc(sOrigSiteName) & "' AND NOT SSiteID='" & MaxSSite & "' AND NOT (Code IN (2710123,2710126,2710129,3110123,3110126,3110200,3110233,3130123,3130126))"))
-                    If IsDBNull(dSumVal) Then dSumVal = 0
+                    oSum = dtJobsheet.Compute("Sum(ThisSum)", "SiteID='" & RowRateCalc(sOrigSiteName) & "' AND NOT SSiteID='" & MaxSSite & "' AND NOT (Code IN (2710123,2710126,2710129,3110123,3110126,3110200,3110233,3130123,3130126))")
+                    If IsDBNull(oSum) Then dSumVal = 0 Else dSumVal = CDec(oSum)
                     oSum = RowRateCalc.Item("Thissum")
                     If IsDBNull(oSum) Then oSum = 0
                     ' This is a share of the site's summed ThisSum. For example, Thissum 250 and a
@@ -1196,10 +1200,11 @@ Partial Public Class frmCompareRates
                 dictRateandMarkup = RowWithMarkup.dictRateAndMarkup
               End If
 
+              Dim rowdataOwn As DataRow = rowdataTest
               For Each KeyValuesPair As KeyValuePair(Of Decimal, Decimal) In dictRateandMarkup
                 If KeyValuesPair.Key = RowRateCalc.Item("Code") Then
                   'this says apply the markup to itself
-                  rowdataTest.Item("Value") += KeyValuesPair.Value
+                  rowdataOwn.Item("Value") += KeyValuesPair.Value
                   dRollingTotal += KeyValuesPair.Value
                 Else
                   'this row shouldn't be left to run riot as it won't have the geo bt. on it, so we need the pattern
@@ -1325,8 +1330,8 @@ Partial Public Class frmCompareRates
                 If iSheet = 1 Then
                   rowdataTest.Item("Rate") = If(IsDBNull(RowRateCalc.Item("Quantity")), DBNull.Value, RowRateCalc.Item("ThismRate"))
                   If Not IsDBNull(rowdataTest.Item("Rate")) And Not IsDBNull(rowdataTest.Item("Qty")) Then
-                    dSumVal = CDec(dtJobsheet.Compute("Sum(ThisSum)", "SiteID='" & RowRateCalc.Item("SiteID") & "' AND NOT (Code IN (2710123,2710126,2710129,3110123,3110126,3110129,3110200,3110233,3120000,3120123,3120126,3120129,3130123,3130126))"))
-                    If IsDBNull(dSumVal) Then dSumVal = 0
+                    oSum = dtJobsheet.Compute("Sum(ThisSum)", "SiteID='" & RowRateCalc.Item("SiteID") & "' AND NOT (Code IN (2710123,2710126,2710129,3110123,3110126,3110129,3110200,3110233,3120000,3120123,3120126,3120129,3130123,3130126))")
+                    If IsDBNull(oSum) Then dSumVal = 0 Else dSumVal = CDec(oSum)
                     If IsDBNull(RowRateCalc.Item("ThismRate")) Then
                       oSum = 0
                     Else
@@ -1351,12 +1356,13 @@ Partial Public Class frmCompareRates
                   oSum = t.dsTenSoR.Tables("JobSheet").Compute("Sum (Quantity)", "Code = " & RowRateCalc.Item("Code"))
                   rowdataTest.Item("Qty") = If(IsDBNull(RowRateCalc.Item("Quantity")), DBNull.Value, oSum)
                   'Then add the lines off per-line
-                  RowSubTot = t.dsTenSoR.Tables("JobSheet").Select("Code=" & Math.Round(dPartRateID, 3))
+                  RowSubTot = t.dsTenSoR.Tables("JobSheet").Select("Code=" & Math.Round(CDbl(RowRateCalc.Item("Code")), 3))
                   ' Comments are joined as "(n):text" lines and split into chunks under 255
                   ' characters. For example, three 100-character comments make 104-character
                   ' parts: the first chunk takes two (208) and the third starts a second chunk.
                   Dim DescQueueTEMP As Queue = New Queue
                   iQueueIndex = 1
+                  descQueueStr = String.Empty
                   For iRowID = 0 To RowSubTot.Length - 1
                     If IsDBNull(RowSubTot(iRowID).Item("Comments")) = False Then
                       'split up the comments box into queue entities when it's more than 255 ch.
@@ -1816,8 +1822,8 @@ Partial Public Class frmCompareRates
 
     ''' <summary>
     ''' Writes to the "MiniBill" sheet of pPathAndFilename. It adds one job row, then a row for each
-    ''' site, a row for each subsite, and that subsite's rate rows. Errors are caught here and not
-    ''' passed back, so the caller carries on.
+    ''' site, a row for each subsite, and that subsite's rate rows. Errors are passed back to the
+    ''' caller.
     ''' </summary>
     Friend Sub Export(pPathAndFilename As String, IncludeRates As Boolean)
       'takes all the names and rows from JobName down to Rates 
@@ -1931,6 +1937,7 @@ Partial Public Class frmCompareRates
         MyCommand2.Update(ds2TenSoR)
       Catch ex As Exception
         If Debugger.IsAttached Then Stop
+        Throw
       End Try
       If Debugger.IsAttached Then
         If ds2TenSoR IsNot Nothing Then

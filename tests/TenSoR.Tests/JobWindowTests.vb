@@ -811,7 +811,7 @@ Public Class JobWindowTests
         End Using
     End Sub
 
-    ''' <summary>Compare > Produce Spreadsheet for Alpha: the MiniBill and BoQ workbooks, with and without rates, list the job's lines; the priced BoQ carries Alpha's rates and values.</summary>
+    ''' <summary>Compare > Produce Spreadsheet for Alpha: the MiniBill and BoQ workbooks, with and without rates, list the job's lines; the priced BoQ carries Alpha's rates and values, and each code its own comments.</summary>
     <Fact>
     Public Sub MiniBillAndBoQSpreadsheetsAreProduced()
         OnOwnThread(AddressOf MiniBillAndBoQSpreadsheetsAreProducedOnItsThread)
@@ -824,6 +824,8 @@ Public Class JobWindowTests
         Using main As frmMain = NewMain()
             Dim f As New frmJobs
             PricedJob(root, main, f)
+            f.myTenSorJobs.dsTenSoR.Tables("JobSheet").Select("Code=2010100")(0)("Comments") = "Trench"
+            f.myTenSorJobs.dsTenSoR.Tables("JobSheet").Select("Code=2010200")(0)("Comments") = "Fill"
             Dim answers As New ModalAnswers(Sub(d)
                                                 Dim cmp As frmCompareRates = CType(d, frmCompareRates)
                                                 Dim dv As DataView = CType(cmp.dgJobResults.DataSource, DataView)
@@ -842,6 +844,9 @@ Public Class JobWindowTests
             Dim head = rows(0).Cells.Select(Function(c) c.ToString).ToList
             Dim line = rows.First(Function(r) r.GetCell(head.IndexOf("Rate Code")) IsNot Nothing AndAlso r.GetCell(head.IndexOf("Rate Code")).ToString = "2010100")
             Assert.Equal({"10", "10", "100"}, {line.GetCell(head.IndexOf("Qty")).ToString, line.GetCell(head.IndexOf("Rate")).ToString, line.GetCell(head.IndexOf("Value")).ToString})
+            ' Each code's row carries its own lines' comments.
+            Dim comments As Func(Of String, String) = Function(code) rows.First(Function(r) r.GetCell(head.IndexOf("Rate Code")) IsNot Nothing AndAlso r.GetCell(head.IndexOf("Rate Code")).ToString = code).GetCell(head.IndexOf("Comments")).ToString
+            Assert.Equal({"(1):Trench", "(1):Fill"}, {comments("2010100"), comments("2010200")})
         End Using
     End Sub
 
