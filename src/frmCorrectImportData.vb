@@ -90,6 +90,8 @@ Public Class frmCorrectImportData
         Dim oC As myComboObject
         Me.Cursor = Cursors.WaitCursor
         cboContractor.Items.Clear()
+        ' The version's rates have to be in the Rates table before it is queried.
+        frmMain.t.LoadRatesVersionIfWeNeedTo(vWork)
         ' Lists, by name, only contractors who already hold at least one rate in the chosen
         ' version.
         For Each thisDR In myT.dsTenSoR.Tables("Contractors").Select(String.Empty, "ContName ASC")
@@ -221,11 +223,12 @@ Public Class frmCorrectImportData
             rbValue.Enabled = True
             rbDD.Enabled = True
             rbDQ.Enabled = True
-            udValue.Enabled = True
+            udValue.Enabled = rbValue.Checked
         End If
     End Sub
 
     Private Sub btnApply_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnApply.Click
+        If cboContractor.SelectedItem Is Nothing OrElse cboRate.SelectedItem Is Nothing Then Exit Sub
         Dim vWork As Integer = myT.GetVersionNumber(cboVersion.SelectedItem)
         Dim oC As myComboObject = CType(cboContractor.SelectedItem, myComboObject)
         Dim D As Double
