@@ -94,6 +94,7 @@ Public Class frmCustomOpenDialog
                             Try
                                 cnnDB.Open()
                                 blnConnAttempt = True
+                                strError = String.Empty
                             Catch exc As Exception
                                 strError = exc.Message
                                 'If the thread has to abort, just dont connect as usual
@@ -237,7 +238,8 @@ Public Class frmCustomOpenDialog
         If Me.Tag Is Nothing OrElse Me.Tag = "" Then
             ' Without a folder in Tag there is nothing to list, so the dialog cancels itself.
             ' btnCancel_Click still runs and saves the settings.
-            btnCancel.PerformClick()
+            btnCancel_Click(btnCancel, EventArgs.Empty)
+            Me.DialogResult = Windows.Forms.DialogResult.Cancel
             Exit Sub
         End If
 
@@ -249,6 +251,7 @@ Public Class frmCustomOpenDialog
         Else
             ' Key 44 holds vFontSize.Value, and the first run seeds it from the designer value.
             vFontSize.Value = CInt(M_AppSett.GetSetting(CStr(44))) '44
+            lvFiles.Font = New System.Drawing.Font(lvFiles.Font.FontFamily, 25 - vFontSize.Value, lvFiles.Font.Style)
         End If
 
         '#############################################################################################################################################
@@ -371,7 +374,7 @@ Public Class frmCustomOpenDialog
     Private Sub vFontSize_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles vFontSize.Scroll
         ' Font size runs opposite to the bar: size = 25 - Value. Value 0 gives 25pt, and Value 16
         ' gives 9pt, the highest a user can scroll to with Maximum 18 and LargeChange 3. The
-        ' stored Value is restored on Load, but the font only changes when Scroll fires.
+        ' stored Value and its font size are restored on Load, and later changes apply when Scroll fires.
         lvFiles.Font = New System.Drawing.Font(lvFiles.Font.FontFamily, 25 - vFontSize.Value, lvFiles.Font.Style)
 
     End Sub
