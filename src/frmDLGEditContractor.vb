@@ -202,6 +202,7 @@ Public Class frmDLGEditContractor
                 Next
 
             End If
+            frmVers.Dispose()
 
         End If
 
@@ -257,7 +258,15 @@ Public Class frmDLGEditContractor
             ' new item exists, so each item has exactly one AlteredRanking handler.
             UnhookMivolinControls()
             pnlRankings.SuspendLayout()
+            Dim oldItems(pnlRankings.Controls.Count - 1) As Control
+            pnlRankings.Controls.CopyTo(oldItems, 0)
             pnlRankings.Controls.Clear()
+            ' The old items are disposed after the current event has finished with them.
+            Me.BeginInvoke(New MethodInvoker(Sub()
+                                                 For Each oldItem As Control In oldItems
+                                                     oldItem.Dispose()
+                                                 Next
+                                             End Sub))
             For Each sOne In sRank
                 If sOne.Contains("þ") Then
                     nValue = New cMivolinItem(sOne.Substring(0, sOne.IndexOf("þ")), CType(sOne.Substring(sOne.IndexOf("þ") + 1), Double), 0)
