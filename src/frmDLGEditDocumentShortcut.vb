@@ -84,7 +84,7 @@ Public Class frmDLGEditDocumentShortcut
         End If
 
         If Path.SelectedPath = String.Empty Then
-            Path.SelectedPath = CStr(Path.RootFolder)
+            Path.SelectedPath = Environment.GetFolderPath(Path.RootFolder)
         End If
 
         If Path.ShowDialog = DialogResult.OK Then
