@@ -141,7 +141,7 @@ Public Class frmDLGPrinterMargins
         If IsMetric() Then
             iFOR_PrntMarginconv = 3.937
         Else
-            iFOR_PrntMarginconv = 0.01 * (ps.PaperSize.Height / iHeight)
+            iFOR_PrntMarginconv = 0.01 * (If(ps.Landscape, ps.PaperSize.Width, ps.PaperSize.Height) / iHeight)
         End If
 
         If ps.Landscape Then
@@ -161,7 +161,7 @@ Public Class frmDLGPrinterMargins
             Console.WriteLine(String.Format("Portrait - L{0}:T{1}:W{2}:H{3}  :LM{4}:TM{5}:RM{6}:BM{7}  : PR{8}", iLeft, iTop, iWidth, iHeight, iLeftMargin, iTopMargin, iRightMargin, iBottomMargin, iFOR_PrntMarginconv))
         End If
 
-        e.Graphics.DrawRectangle(New Pen(Color.Black), iLeft, iTop, iWidth, iHeight)
+        e.Graphics.DrawRectangle(Pens.Black, iLeft, iTop, iWidth, iHeight)
         e.Graphics.FillRectangle(Brushes.White, iLeft, iTop, iWidth, iHeight)
 
         e.Graphics.DrawRectangle(DottedPen, iLeft + iLeftMargin, iTop + iTopMargin, iWidth - iLeftMargin - iRightMargin, iHeight - iTopMargin - iBottomMargin)
