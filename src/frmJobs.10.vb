@@ -231,7 +231,7 @@ Partial Public Class frmJobs
                             intNumRates += 1
                         End If
                     Next
-                    dblAverage = (dblTotRates / intNumRates) * objTotValue
+                    If intNumRates > 0 Then dblAverage = (dblTotRates / intNumRates) * objTotValue
                     drThisOne = Nothing
                 Else
                     ' Nothing sets the Decimal to 0, shown as "0.000".
@@ -349,12 +349,13 @@ Partial Public Class frmJobs
     Friend Sub mnusAddRate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnusAddRate.Click
         'Add a Rate
         '-----------
-        Console.WriteLine("Rate=" & CurrNode.Tag.ToString & "; Subsite=" & tvSites.SelectedNode.Text & _
+        If tvSites.SelectedNode Is Nothing AndAlso String.IsNullOrEmpty(sender.tag) Then Exit Sub
+        If tvSites.SelectedNode IsNot Nothing Then Console.WriteLine("Rate=" & CurrNode.Tag.ToString & "; Subsite=" & tvSites.SelectedNode.Text & _
             " (SSiteID=" & tvSites.SelectedNode.Tag & ")")
         Dim strSSiteID As String
         If Not String.IsNullOrEmpty(sender.tag) Then
             strSSiteID = sender.tag
-            If sender.tag <> tvSites.SelectedNode.Tag Then
+            If tvSites.SelectedNode Is Nothing OrElse sender.tag <> tvSites.SelectedNode.Tag Then
                 ' Adds the new subsite to the filter's IN list so the added row stays visible. For
                 ' example, "SSiteID IN ('A')" becomes "SSiteID IN ('A','B')". Every "')" in the
                 ' filter is replaced, so the filter must end with exactly one such list.
@@ -467,9 +468,10 @@ Partial Public Class frmJobs
                 End If
 
             Catch ex As Exception
-                ' Any exception ends this call and its climb. The debugger breaks only when one is
-                ' attached.
+                ' Any exception ends this call and its climb and is passed on to the caller. The
+                ' debugger breaks only when one is attached.
                 If Debugger.IsAttached Then Debugger.Break()
+                Throw
             End Try
         End If
     End Sub
