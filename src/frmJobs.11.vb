@@ -196,10 +196,11 @@ Partial Public Class frmJobs
     End Sub
     Friend Sub tmrAutoSave_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) _
     Handles tmrAutoSave.Tick
-        If mnusSaveJob.Enabled Then
-            ' Cleared before saving. In the read-only case the save handler only shows a message,
-            ' so the flag stays off. Later ticks and closing then no longer treat the job as
-            ' changed.
+        If mnusSaveJob.Enabled AndAlso _
+            (File.GetAttributes(myTenSorJobs.DataPath & "\" & myTenSorJobs.JobFile) And _
+            IO.FileAttributes.ReadOnly) <> IO.FileAttributes.ReadOnly Then
+            ' Cleared before saving. A read-only job is not autosaved, so the flag stays on and
+            ' closing still treats the job as changed.
             mnusSaveJob.Enabled = False
             mnusSaveJob.PerformClick()
         End If
@@ -475,10 +476,9 @@ Partial Public Class frmJobs
                             For j = 0 To myMnu.MenuItems.Count - 1
                                 If myMnu.MenuItems(j).Text = "&File" Then
                                     For k = myMnu.MenuItems(j).MenuItems.Count - 1 To 0 Step -1
-                                        ' The length check keeps Substring(0, 2) from throwing on
-                                        ' one-character captions.
+                                        ' The length check skips one-character captions.
                                         If myMnu.MenuItems(j).MenuItems(k).Text.Length > 1 Then
-                                            If myMnu.MenuItems(j).MenuItems(k).Text.Substring(0, 2) = "&" + CStr(i) Then
+                                            If myMnu.MenuItems(j).MenuItems(k).Text.StartsWith("&" + CStr(i) + " ") Then
                                                 ' Captions take the form "&3 Main Rd(Resurfacing)",
                                                 ' the same prefix the test above compares.
                                                 myMnu.MenuItems(j).MenuItems(k).Text = "&" + i.ToString + _
