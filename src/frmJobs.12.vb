@@ -388,8 +388,12 @@ Partial Public Class frmJobs
 
             End With
         Catch ex As Exception
-            ' Every exception is swallowed here. The debugger breaks only when one is attached,
-            ' and the user sees nothing.
+            ' The user is told of the failure and the earlier selection is restored. The debugger
+            ' also breaks when one is attached.
+            MessageBox.Show("TenSoR was unable to produce the Tender by Rate report. " & ex.Message, "TenSoR Error", MessageBoxButtons.OK)
+            If ThisTN IsNot Nothing Then
+                tvSites.SelectedNode = ThisTN
+            End If
             If Debugger.IsAttached Then
                 Debugger.Break()
             End If
@@ -462,9 +466,9 @@ Partial Public Class frmJobs
             Else
                 'There are no rates present for the contractor for this JSR.
                 AlreadyHaveOne = False
-                ' IndexOf is a plain substring test. Code 1.1 is found inside an earlier "11.1;"
-                ' entry and so is not appended. Only this branch checks for duplicates.
-                If result.IndexOf(pdrJSR(i).Item("Code")) = -1 Then
+                ' IndexOf matches the whole code between ";" separators, so code 1.1 is not found
+                ' inside an earlier "11.1;" entry. Only this branch checks for duplicates.
+                If (";" & result).IndexOf(";" & pdrJSR(i).Item("Code") & ";") = -1 Then
                     result = result & pdrJSR(i).Item("Code") & ";"
                 End If
             End If
