@@ -167,6 +167,10 @@ Partial Public Class frmJobs
                 MessageBox.Show("Non-printer related error caused TenSoR to fail in printing this report.", "TenSoR - Print problem", MessageBoxButtons.OK)
             Finally
                 If PrintPreview IsNot Nothing Then PrintPreview.Close()
+                PrintPreview.Dispose()
+                DisposeRptObj(MyTBRpt.colTitle)
+                DisposeRptObj(MyTBRpt.colFooter)
+                DisposeRptObj(MyTBRpt.colContLine)
             End Try
 
         End With
@@ -249,6 +253,12 @@ Partial Public Class frmJobs
         Console.WriteLine("=")
     End Sub
 
+    Private Sub DisposeRptObj(ByVal pRptObj As TensPrintDoc.TBRrptObj)
+        pRptObj.Font.Dispose()
+        pRptObj.BBrush.Dispose()
+        pRptObj.FBrush.Dispose()
+    End Sub
+
     Friend Sub mnusCompareRates_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnusCompareRates.Click
         '1 jul 2008 TenSoR_BugFix
         Dim MyStartingNode As TreeNode
@@ -315,7 +325,7 @@ Partial Public Class frmJobs
     ''' MyDRs(0) throws. This string overload stores only the listed fields and ignores all others.
     ''' </summary>
     Public Sub UpdateAudit(ByVal pFieldName As String, ByVal pValue As String)
-        Dim MyDRs As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & Me.myTenSorJobs.JobFile & "'")
+        Dim MyDRs As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & Replace(Me.myTenSorJobs.JobFile, "'", "''") & "'")
 
         Select Case pFieldName
             Case "EngName", "UniqueJobNo", "OrderNo", "JobDescr", "CostCode", "ContName"
@@ -329,7 +339,7 @@ Partial Public Class frmJobs
     End Sub
 
     Public Sub UpdateAudit(ByVal pFieldName As String, ByVal pValue As Long)
-        Dim MyDRs As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & Me.myTenSorJobs.JobFile & "'")
+        Dim MyDRs As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & Replace(Me.myTenSorJobs.JobFile, "'", "''") & "'")
 
         ' Val turns the number into a Double before it is stored.
         MyDRs(0).Item(pFieldName) = Val(pValue)
@@ -338,7 +348,7 @@ Partial Public Class frmJobs
     End Sub
 
     Public Sub UpdateAudit(ByVal pFieldName As String, ByVal pValue As Date)
-        Dim MyDRs As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & Me.myTenSorJobs.JobFile & "'")
+        Dim MyDRs As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & Replace(Me.myTenSorJobs.JobFile, "'", "''") & "'")
 
         ' Only the two listed date fields are stored, and rcdCreationDate is explicitly left
         ' alone.
@@ -355,21 +365,21 @@ Partial Public Class frmJobs
     End Sub
 
     Public Sub UpdateAudit(ByVal pFieldName As String, ByVal pValue As Integer)
-        Dim MyDRs As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & Me.myTenSorJobs.JobFile & "'")
+        Dim MyDRs As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & Replace(Me.myTenSorJobs.JobFile, "'", "''") & "'")
 
         MyDRs(0).Item(pFieldName) = Val(pValue)
         UpdateCheckSum(MyDRs(0))
     End Sub
 
     Public Sub UpdateAudit(ByVal pFieldName As String, ByVal pValue As Double)
-        Dim MyDRs As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & Me.myTenSorJobs.JobFile & "'")
+        Dim MyDRs As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & Replace(Me.myTenSorJobs.JobFile, "'", "''") & "'")
 
         MyDRs(0).Item(pFieldName) = Val(pValue)
         UpdateCheckSum(MyDRs(0))
     End Sub
 
     Public Sub UpdateAudit(ByVal pFieldName As String, ByVal pValue As Boolean)
-        Dim MyDRs As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & Me.myTenSorJobs.JobFile & "'")
+        Dim MyDRs As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & Replace(Me.myTenSorJobs.JobFile, "'", "''") & "'")
 
         MyDRs(0).Item(pFieldName) = pValue
         UpdateCheckSum(MyDRs(0))
