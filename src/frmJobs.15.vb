@@ -65,26 +65,27 @@ Partial Public Class frmJobs
         Dim vRow As Integer = dv.Find(vParams)
         dgJobSheet.CurrentCell = New DataGridCell(vRow, 4)
         If Not vSort = "SSiteID, Code" Then
-            ' The user's sort must be a single column name, optionally bracketed. The new row's
-            ' value in that column is what gets found again after the sort is restored.
-            Dim vDVCompare As Object = dv.Item(vRow).Item(vSort.Replace("[", String.Empty).Replace("]", String.Empty))
+            ' The new row itself is found again after the user's sort is restored.
+            Dim vNewRow As DataRow = dv.Item(vRow).Row
             dv.Sort = vSort
-            vRow = dv.Find(vDVCompare)
+            For vRow = 0 To dv.Count - 1
+                If dv.Item(vRow).Row Is vNewRow Then Exit For
+            Next
             dgJobSheet.CurrentCell = New DataGridCell(vRow, 4)
         End If
     End Sub
 
     Private Sub txtDirectCodeEntry_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtDirectCodeEntry.KeyUp
         If e.KeyCode = Keys.Enter Then
-            ' Input takes the form "number : text". Text without a colon is ignored. CDbl throws
-            ' if the part before the first colon is not numeric.
-            If txtDirectCodeEntry.Text.Contains(":") Then
+            ' Input takes the form "number : text". Text without a colon, or whose part before
+            ' the first colon is not numeric, is ignored.
+            If txtDirectCodeEntry.Text.Contains(":") AndAlso IsNumeric(txtDirectCodeEntry.Text.Substring(0, txtDirectCodeEntry.Text.IndexOf(":")).Trim) Then
                 Dim vCodeNumber As Double = CDbl(txtDirectCodeEntry.Text.Substring(0, txtDirectCodeEntry.Text.IndexOf(":")).Trim)
                 FindAndExpand(Me.TreeView1.Nodes(0), txtDirectCodeEntry.Text.Substring(txtDirectCodeEntry.Text.IndexOf(":") + 1).Trim, vCodeNumber)
                 If Not Me.TreeView1.SelectedNode Is Nothing Then
                     ' The code is added only if the search really selected the typed code. A
                     ' failed search therefore never adds whatever node was selected before.
-                    If Me.TreeView1.SelectedNode.Tag = vCodeNumber Then
+                    If Me.TreeView1.SelectedNode.Tag = vCodeNumber AndAlso Not Me.tvSites.SelectedNode Is Nothing Then
                         AddCodeToJobsheet(Me.TreeView1.SelectedNode, Me.tvSites.SelectedNode.Tag.ToString)
                     End If
                 End If
@@ -224,9 +225,13 @@ Partial Public Class frmJobs
             Loop While iPass <= 1
 
         Catch ex As Exception
-            ' Errors are swallowed. Finally still restores the cursor and the user's sort. A
+            ' Errors are shown to the user. Finally still restores the cursor and the user's sort. A
             ' failure in pass 1 can leave some rows already deleted.
             If Debugger.IsAttached Then Debugger.Break()
+            If iPass = 0 Then
+                iRowsDelCount = 0 : iHeadingsDelCount = 0
+            End If
+            MsgBox("The tidy could not be completed: " & ex.Message)
         Finally
             Me.Cursor = Cursors.Default
             ' This restores the user's sort, which the heading pass replaced with "Code ASC".
@@ -332,7 +337,14 @@ Partial Public Class frmJobs
                     MessageBox.Show(vErrString, "TenSoR", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End Select
             If vSubSiteName <> "Don't Add" Then
-                CreateSubSite(vSubSiteName, vSiteId)
+                drTestSubSites = myTenSorJobs.dsTenSoR.Tables("SubSites").Select("SSiteName = '" & vSubSiteName.Replace("'", "''") & "' AND SiteID = '" & vSiteId & "'")
+                If drTestSubSites.Length = 0 Then
+                    CreateSubSite(vSubSiteName, vSiteId)
+                Else
+                    With drTestSubSites(0)
+                        LoadUpSitesTree(.Item("SSiteName"), .Item("SSiteID"))
+                    End With
+                End If
             End If
         Else
             With drTestSubSites(0)
