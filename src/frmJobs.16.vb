@@ -248,7 +248,7 @@ Partial Public Class frmJobs
                         If tTBTrow("Notes") <> drL("Notes").ToString Then drL("Notes") = tTBTrow("Notes")
                         ' Skips an item whose Coding and Notes already exist. HaveCopiedTBT is
                         ' still set, so the trees refresh.
-                        If TBT.Select("Coding=" & drL("Coding") & " AND Notes='" & drL("Notes") & "'").Length = 0 Then
+                        If TBT.Select("Coding=" & drL("Coding") & " AND Notes='" & drL("Notes").ToString.Replace("'", "''") & "'").Length = 0 Then
                             TBT.Rows.Add(drL)
                         End If
                         HaveCopiedTBT = True
@@ -298,10 +298,10 @@ Partial Public Class frmJobs
                 drL("SiteID") = NewParentSiteId
                 'we need to know how many SubSites with the same name are going to be pasted in this site
                 'so we can account for them...
-                Dim rSh() As DataRow = myTenSorJobs.dsTenSoR.Tables("SubSites").Select("SiteID='" & NewParentSiteId & "' AND SSiteName LIKE '*" & drL("SSiteName").ToString.Replace("'", "''") & "*'")
                 Dim SSiteName As String = drL("SSiteName")
                 ' Strips an existing "Copy(n) of " prefix so that prefixes do not nest.
                 If SSiteName.StartsWith("Copy(") Then SSiteName = SSiteName.Substring(SSiteName.IndexOf(") of ") + 5)
+                Dim rSh() As DataRow = myTenSorJobs.dsTenSoR.Tables("SubSites").Select("SiteID='" & NewParentSiteId & "' AND SSiteName LIKE '*" & SSiteName.Replace("'", "''") & "*'")
                 If rSh.GetLength(0) = 0 Then
                     drL("SSiteName") = SSiteName
                 Else
@@ -344,17 +344,19 @@ Partial Public Class frmJobs
                         sLostRateCodes &= drL("Code") & ","
                     End If
 
-                    ' Any failure to add, such as a clash on Item, retries with a fresh Item ID
-                    ' until the add succeeds.
+                    ' A clash on Item retries with a fresh Item ID until the add succeeds. Any
+                    ' other failure to add skips the row.
                     Dim HaveWeSuceeded As Boolean = False
                     Do
                         Try
 
                             JobSheet.Rows.Add(drL)
                             HaveWeSuceeded = True
-                        Catch ex As Exception
+                        Catch ex As ConstraintException
                             drL("Item") = myTenSorJobs.GenerateID(trL("Item").ToString.Substring(0, trL("Item").ToString.IndexOf("-")), sLic)
                             HaveWeSuceeded = False
+                        Catch ex As Exception
+                            Exit Do
                         End Try
                     Loop Until HaveWeSuceeded
 
