@@ -198,7 +198,7 @@ Partial Public Class frmJobs
             ' A year-first literal inside # is read the same whatever the regional date settings
             ' are.
             sSQLstring = "UPDATE JobDetails SET rcdCreationDate=#" & _
-                         Format(dtCreationOnDiskForJobFile, "yyyy/MM/dd HH:mm:ss") & _
+                         dtCreationOnDiskForJobFile.ToString("yyyy/MM/dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & _
                          "#"
             cmdAltTable = New OleDbCommand(sSQLstring, myTenSorJobs.dbcJob)
             cmdAltTable.ExecuteNonQuery()
