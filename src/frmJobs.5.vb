@@ -255,7 +255,7 @@ Partial Public Class frmJobs
                 ' From version 6, only the two sentinel values (or null) count as zero. Any other
                 ' negative rate is kept: ThisRate -5 with Quantity 2 gives ThisSum -10, where the
                 ' version <6 expression gives 0.
-                myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Add("ThismRate", Type.GetType("System.Decimal"), "iif((ISNULL(ThisRate," & -214747.77 & ")=" & -214747.77 & " OR ISNULL(ThisRate," & -214747.99 & ")=" & -214747.99 & "),0,ThisRate)")
+                myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Add("ThismRate", Type.GetType("System.Decimal"), "iif((ISNULL(ThisRate,-214747.77)=-214747.77 OR ISNULL(ThisRate,-214747.99)=-214747.99),0,ThisRate)")
                 myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Add("ThisSum", Type.GetType("System.Decimal"), "ThismRate * Quantity")
             End If
 
@@ -313,7 +313,7 @@ Partial Public Class frmJobs
         Next
         If ProblemWithRelationships = True Then
             'fish out rows that are problems
-            Dim rateCodeTrails As New Dictionary(Of Single, Single)
+            Dim rateCodeTrails As New Dictionary(Of Double, Double)
             While True
                 ' The view is rebuilt each pass and only its first row is handled. The loop ends
                 ' once no current row has a code in the list, so each pass must delete the row or
@@ -324,9 +324,9 @@ Partial Public Class frmJobs
                     Dim rvDescLine As DataRowView = dvDescs(0)
 
                     Dim myDescProbForm As New frmRateNudge(dvDescs, myTenSorJobs.iCurrJobVersion)
-                    Dim thisCode As Single = CSng(rvDescLine.Item("Code"))
+                    Dim thisCode As Double = CDbl(rvDescLine.Item("Code"))
                     Dim theResult As frmRateNudge.NudgeResult
-                    Dim NewValue As Single
+                    Dim NewValue As Double
                     If rateCodeTrails.ContainsKey(thisCode) Then
                         If rateCodeTrails(thisCode) = -9876 Then
                             theResult = frmRateNudge.NudgeResult.DeleteRow
@@ -532,9 +532,9 @@ Partial Public Class frmJobs
         Console.WriteLine("SetThisMarkUp_CalcMethods took : " & CStr(DateTime.Now.Ticks - Start) & " and finished at " & CStr(DateTime.Now))
     End Sub
     ''' <summary>
-    ''' Fills Col&lt;ContID&gt; for lines whose Item starts with "RATE-" or "RATERG". Rates rows are
-    ''' not filtered by Version here, so when a contractor has several rows for one code, the last
-    ''' in table order is kept. A null decrypted rate becomes -999.0 before version 6, or -214747.99
+    ''' Fills Col&lt;ContID&gt; for lines whose Item starts with "RATE-" or "RATERG". Only Rates rows
+    ''' at the current job version are read, so rates from other versions are not used. A null
+    ''' decrypted rate becomes -999.0 before version 6, or -214747.99
     ''' from version 6.
     ''' </summary>
     Friend Overridable Sub SetThisRateCol()
@@ -548,7 +548,7 @@ Partial Public Class frmJobs
         For iJS = 0 To drJobSheetSummary.Length - 1
             drJS = drJobSheetSummary(iJS)
             ' Code is placed unquoted in the filter, so Coding must be numeric.
-            drRate = myTenSorJobs.dsTenSoR.Tables("Rates").Select("Coding = " & drJS.Item("Code"))
+            drRate = myTenSorJobs.dsTenSoR.Tables("Rates").Select("Coding = " & drJS.Item("Code") & " AND Version=" & myTenSorJobs.iCurrJobVersion)
             For iRate = 0 To drRate.Length - 1
                 sThisRateColName = "Col" & drRate(iRate).Item("ContID").ToString
                 If myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Contains(sThisRateColName) = True Then
