@@ -50,6 +50,9 @@ Partial Public Class frmJobs
                                 .Item("Markup") = myTenSorJobs.AddUpJobMarkup(aryContrs(iCON).JobCalc)
                                 .Item("Price2") = myTenSorJobs.AddUpJobCalc2(aryContrs(iCON).JobCalc)
                                 .Item("Markup2") = myTenSorJobs.AddUpJobMarkup2(aryContrs(iCON).JobCalc)
+                            Case 14
+                                .Item("Price") = myTenSorJobs.AddUpJobCalc2(aryContrs(iCON).JobCalc)
+                                .Item("Markup") = myTenSorJobs.AddUpJobMarkup2(aryContrs(iCON).JobCalc)
                             Case Else
                                 .Item("Price") = myTenSorJobs.AddUpJobCalc(aryContrs(iCON).JobCalc)
                                 .Item("Markup") = myTenSorJobs.AddUpJobMarkup(aryContrs(iCON).JobCalc)
@@ -87,6 +90,7 @@ Partial Public Class frmJobs
         Catch eTAex As Threading.ThreadAbortException  'don't bother with these
         Catch genex As Exception
             If Debugger.IsAttached Then Debugger.Break()
+            Throw
         End Try
         ' Ranking puts fewest disqualifications first, then fewest doesn't-do items, then lowest
         ' price. Version 15+ sorts by Rank ahead of these, and version 13 sorts on Price2.
@@ -101,24 +105,28 @@ Partial Public Class frmJobs
         End If
 
         System.Console.WriteLine("BestContrs set:")
-        ' j stays 3 unless the ranked rows run out first; then it becomes the first slot that got
-        ' no contractor.
+        ' j stays 3 unless the ranked rows run out before slot 3; then it becomes the first slot
+        ' that got no contractor.
         Dim j As Integer = 3
         For iCON = 0 To iLast
-            ' Slots past the number of ranked rows are not written here and keep their earlier
-            ' values unless cleared below.
+            ' Slots past the number of ranked rows are set to 0 here.
             If dr.GetLength(0) > iCON Then
                 iBestContrs(iCON) = dr(iCON).Item("ContID")
                 System.Console.WriteLine(iCON & ":" & dr(iCON).Item("ContName"))
             Else
                 System.Console.WriteLine("exited from loop in CalcBestContrs")
-                j = iCON
+                For k As Integer = iCON To iLast
+                    iBestContrs(k) = 0
+                Next
+                If iCON < j Then j = iCON
                 Exit For
             End If
         Next
         ' When the top-ranked price is under dNeedFiveAt, slots from j to iLast become 0. With
         ' iLast 4 and five or more rows, slots 3 and 4 are cleared, leaving three contractors.
-        If myTenSorJobs.iCurrJobVersion = 13 Then
+        If dr.Length = 0 Then
+            System.Console.WriteLine("No ranked rows in CalcBestContrs")
+        ElseIf myTenSorJobs.iCurrJobVersion = 13 Then
             If dr(0).Item("Price2") < dNeedFiveAt Then
                 For iCON = j To iLast
                     iBestContrs(iCON) = 0
