@@ -340,8 +340,9 @@ Partial Public Class frmJobs
 
             Next
         Catch ex As Exception
-            ' Errors are swallowed, so nodes added before the failure stay in the tree.
+            ' Errors are passed on to the caller; nodes added before the failure stay in the tree.
             If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
+            Throw
         End Try
         ' If no node's Tag equals pSelTag, the first root node of TreeView1 is returned.
         If FndNode Is Nothing Then FndNode = Me.TreeView1.Nodes.Item(0)
