@@ -199,7 +199,7 @@ Partial Public Class frmJobs
             If Splitter3.SplitPosition - TreeView1.Width < Splitter3.MinSize Then
                 Me.Width = tvSites.Width + lblSum1.Width + TreeView1.Width + Splitter1.Width + Splitter3.Width + 10
             Else
-                Splitter3.SplitPosition = Splitter3.SplitPosition - (Splitter3.MinExtra - Splitter3.Left)
+                Splitter3.SplitPosition = Splitter3.SplitPosition - (Splitter3.Left - (Me.Width - Splitter3.MinExtra))
             End If
         End If
     End Sub
