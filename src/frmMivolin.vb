@@ -106,6 +106,12 @@ Public Class frmMivolin
                 ctl.ResumeUpdate()
             End If
         Next
+        ' Remove row controls left over from a version with more bands.
+        While pnlItems.Controls.Count > sels.GetLength(0)
+            ctl = pnlItems.Controls(pnlItems.Controls.Count - 1)
+            pnlItems.Controls.Remove(ctl)
+            ctl.Dispose()
+        End While
 
 
     End Sub

@@ -318,7 +318,7 @@ Public Class RatesTests
         CalcTests.AddContractors(t, 7, {2010100, 2010200}, New Dictionary(Of String, Double()) From {{"Acme", {10, 20}}})
     End Sub
 
-    ''' <summary>Rates Changes > Mivolin > Check Current Percentages: version 7 lists its work types A and B; the percentage set for A is saved.</summary>
+    ''' <summary>Rates Changes > Mivolin > Check Current Percentages: version 6, with no items, lists none; version 7 lists its work types A and B; the percentage set for A is saved.</summary>
     <Fact>
     Public Sub MivolinPercentagesAreSet()
         OnOwnThread(AddressOf MivolinPercentagesAreSetOnItsThread)
@@ -331,6 +331,9 @@ Public Class RatesTests
         Using f As frmRatesChange = OpenRatesChange()
             Using New ModalAnswers(Sub(d)
                                        Dim m As frmMivolin = CType(d, frmMivolin)
+                                       ' Version 6 has no items, so none of the rows shown before stay.
+                                       m.cboVersions.SelectedItem = "2007/2008"
+                                       Assert.Empty(m.pnlItems.Controls)
                                        m.cboVersions.SelectedItem = "2008/2009"
                                        Dim items As List(Of cMivolinItem) = m.pnlItems.Controls.OfType(Of cMivolinItem).ToList
                                        Assert.Equal({"A", "B"}, items.Select(Function(i) i.Band).OrderBy(Function(b) b).ToArray)
