@@ -202,6 +202,7 @@ Public Class frmMivolinUplift
       'log file - contractor, ticked - FROM, NEW rate
       Dim PathExport As String = t.TenderPath & "\Uplift" & Now.ToString("yyyyMMMddHHmmss") & ".log"
       Dim sw As System.IO.StreamWriter = New System.IO.StreamWriter(PathExport)
+      Try
 
       'The conditions we use to uplift
       ' 1. The Contractors we select
@@ -394,6 +395,9 @@ Public Class frmMivolinUplift
       sw.Close()
       sw = Nothing
       Cursor = Cursors.Default
+      Finally
+        If Not sw Is Nothing Then sw.Close()
+      End Try
 
       MessageBox.Show("Uplift done. A log has been created of this uplift : " & PathExport, "TenSoR - Done Uplift", MessageBoxButtons.OK)
     End If
