@@ -58,6 +58,7 @@ Public Class frmSetJSRs
             tb.Anchor = AnchorStyles.Top Or AnchorStyles.Right
             tb.AutoSize = False
             pnlContIDs.Controls.Add(tb)
+            AddHandler tb.TextChanged, AddressOf TextBoxes_TextChanged
             Dim lb As New Label
             lb.Name = "lblContID" & i.ToString
             lb.Left = lblContID0.Left
@@ -69,7 +70,8 @@ Public Class frmSetJSRs
             lb.Text = pJSR.Item(i, False).ContName
             pnlContIDs.Controls.Add(lb)
         Next
-        btnOK.Enabled = True
+        AddHandler txtContRate0.TextChanged, AddressOf TextBoxes_TextChanged
+        TextBoxes_TextChanged(Me, EventArgs.Empty)
     End Sub
     Private Sub TextBoxes_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim i As Integer = 0
@@ -85,7 +87,7 @@ Public Class frmSetJSRs
             End If
         Next
         ' OK needs at least 3 set rates below job value 75000, else 5.
-        btnOK.Enabled = If(i >= IIf(Me.JSR.JobValue < 75000, 3, 5), True, False)
+        btnOK.Enabled = If(i >= IIf(Val(txtJobValue.Text) < 75000, 3, 5), True, False)
     End Sub
 
     Private Sub frmSetJSRs_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated

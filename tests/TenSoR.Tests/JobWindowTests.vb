@@ -5,12 +5,14 @@ Imports TenSoR
 Public Class JobWindowTests
 
     ''' <summary>A priced Series 31 job (version 5) in its window: Alpha covers every line, Bravo doesn't do one; the subsite IDs.</summary>
-    Private Shared Function PricedJob(ByVal root As String, ByVal main As frmMain, ByVal f As frmJobs) As String()
+    Private Shared Function PricedJob(ByVal root As String, ByVal main As frmMain, ByVal f As frmJobs, Optional ByVal withCharlie As Boolean = False) As String()
         Dim t As Global.TenSoR.TenSoR = frmMain.t
         CalcTests.AddItem(t, 5, 2000000, "S", "Series 20", 0)
         CalcTests.AddItem(t, 5, 2010100, "", "Excavation", 2000000)
         CalcTests.AddItem(t, 5, 2010200, "", "Backfill", 2000000)
-        CalcTests.AddContractors(t, 5, {2010100, 2010200}, New Dictionary(Of String, Double()) From {{"Alpha", {10, 4}}, {"Bravo", {8, -1}}})
+        Dim rates As New Dictionary(Of String, Double()) From {{"Alpha", {10, 4}}, {"Bravo", {8, -1}}}
+        If withCharlie Then rates.Add("Charlie", {9, 3})
+        CalcTests.AddContractors(t, 5, {2010100, 2010200}, rates)
         Dim ss() As String = CalcTests.OpenJobWithSite(f, main, root)
         CalcTests.PriceJob(f, New Dictionary(Of Double, Object()) From {{2010100, {ss(0), 10}}, {2010200, {ss(0), 5}}})
         Return ss
@@ -319,7 +321,7 @@ Public Class JobWindowTests
         Assert.Equal(2000000.001, CDbl(f.CurrNode.Tag))
     End Sub
 
-    ''' <summary>A job specific rate is added, shown, and priced for each contractor (a rate of 1,234.5 keeps its thousands); its schedule rate is their mean.</summary>
+    ''' <summary>A job specific rate is added, shown, and priced for each contractor, OK waiting for three rates on a job under 75,000 (a rate of 1,234.5 keeps its thousands); its schedule rate is their mean.</summary>
     <Fact>
     Public Sub JobSpecificRateIsAddedAndPriced()
         OnOwnThread(AddressOf JobSpecificRateIsAddedAndPricedOnItsThread)
@@ -330,25 +332,30 @@ Public Class JobWindowTests
         StartUp(root)
         Using main As frmMain = NewMain()
             Dim f As New frmJobs
-            PricedJob(root, main, f)
+            PricedJob(root, main, f, True)
             AddJobSpecificRate(f)
             Dim t As Global.TenSoR.TenSoR = f.myTenSorJobs
             Assert.Equal("Traffic management", t.dsTenSoR.Tables("TheBigTable").Select("Coding=2000000.001")(0)("Description"))
+            Dim okWithTwo As Boolean = True
             Using New ModalAnswers(Sub(d)
-                                       ' Alpha (all rates, dearer) is listed first, then Bravo.
+                                       ' Charlie (all rates, cheapest) is listed first, then Alpha, then Bravo.
                                        d.Controls.Find("txtContRate0", True)(0).Text = "1,234.5"
                                        d.Controls.Find("txtContRate1", True)(0).Text = "1500"
+                                       ' A job under 75,000 needs three rates set.
+                                       okWithTwo = d.Controls.Find("btnOK", True)(0).Enabled
+                                       d.Controls.Find("txtContRate2", True)(0).Text = "1200"
                                        ModalAnswers.Press("OK")(d)
                                    End Sub)
                 f.mnusPriceJobRate_Click(Nothing, EventArgs.Empty)
             End Using
+            Assert.False(okWithTwo)
             Dim rate As Func(Of String, Double) = Function(c) CDbl(t.Decrypt(t.dsTenSoR.Tables("Rates").Select("Coding=2000000.001 AND ContID=" & t.dsTenSoR.Tables("Contractors").Select("ContName='" & c & "'")(0)("ContID"))(0)("Rate")))
-            Assert.Equal({1234.5, 1500.0}, {rate("Alpha"), rate("Bravo")})
-            Assert.Equal(1367.25, CDbl(t.Decrypt(t.dsTenSoR.Tables("TheBigTable").Select("Coding=2000000.001")(0)("Rate"))))
+            Assert.Equal({1234.5, 1500.0, 1200.0}, {rate("Charlie"), rate("Alpha"), rate("Bravo")})
+            Assert.Equal(1311.5, CDbl(t.Decrypt(t.dsTenSoR.Tables("TheBigTable").Select("Coding=2000000.001")(0)("Rate"))))
             f.mnusSaveJob_Click(Nothing, EventArgs.Empty)
         End Using
         Dim job As Global.TenSoR.TenSoR = SavedJob(root, "CALC.mdb")
-        Assert.Equal(2, job.dsTenSoR.Tables("Rates").Select("Coding=2000000.001").Length)
+        Assert.Equal(3, job.dsTenSoR.Tables("Rates").Select("Coding=2000000.001").Length)
     End Sub
 
     ''' <summary>A job specific rate on the job sheet is edited, its line taking the new calculation; then, with the line gone, it is deleted with its prices and stays deleted once the job is saved and reopened.</summary>
