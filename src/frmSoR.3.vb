@@ -8,6 +8,7 @@ Partial Public Class frmSoR
     Private WithEvents myChildBMB As BindingManagerBase
     Private WithEvents myChildDV As DataView
     Private WithEvents myDV As DataView
+    Private mSaveFailed As Boolean
 
 #End Region
 
@@ -57,9 +58,10 @@ Partial Public Class frmSoR
                 SetCombos()
                 ' Moving away and back raises myBMB.CurrentChanged, which filters the child grid
                 ' and sets the new-row defaults for the first row. With a single row the move
-                ' clamps and no event fires.
+                ' clamps and no event fires, so the handler is called directly.
                 myBMB.Position += 1
                 myBMB.Position -= 1
+                If myBMB.Count = 1 Then myBMB_CurrentChanged(myBMB, EventArgs.Empty)
 
             Catch ex As Exception
                 If Debugger.IsAttached Then Debugger.Break()
@@ -184,8 +186,9 @@ Partial Public Class frmSoR
     End Function
 
     Private Sub mnusSaveSoRChanges_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnusSaveSoRChanges.Click
+        TrickleChanges()
         Save()
-        mnusSaveSoRChanges.Enabled = False
+        mnusSaveSoRChanges.Enabled = mSaveFailed
     End Sub
 
     Private Sub frmSoR_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
@@ -215,12 +218,13 @@ Partial Public Class frmSoR
                                 'Do Nothing
                             Case System.Windows.Forms.DialogResult.Yes
                                 ' Runs before Save so the change-log rows are already in
-                                ' TBTChanges when it is merged. The menu save path does not call
-                                ' it.
+                                ' TBTChanges when it is merged. The menu save path calls it the
+                                ' same way.
                                 TrickleChanges()
                                 Me.Cursor = Cursors.WaitCursor
                                 Save()
                                 Me.Cursor = Cursors.Default
+                                If mSaveFailed Then e.Cancel = True
                             Case System.Windows.Forms.DialogResult.Cancel
                                 ' Keeps the form open with the edits intact.
                                 e.Cancel = True
@@ -246,9 +250,10 @@ Partial Public Class frmSoR
 #Region " Saving code "
 
     ''' <summary>
-    ''' Errors are logged and not rethrown, so callers cannot tell whether the save succeeded.
+    ''' Errors are logged and not rethrown; mSaveFailed tells callers that the save failed.
     ''' </summary>
     Public Sub Save()
+        mSaveFailed = False
         Try
             frmMain.t.dsTenSoR.Merge(myT.dsTenSoR.Tables("TheBigTable"))
             frmMain.t.dsTenSoR.Merge(myT.dsTenSoR.Tables("Rates"))
@@ -262,6 +267,7 @@ Partial Public Class frmSoR
 
             frmMain.t.ResetVersionNumber(Now)
         Catch ex As Exception
+            mSaveFailed = True
             If Debugger.IsAttached Then Debugger.Break()
             GARRADEX.Logging.WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod, ex.Message, False)
         End Try
@@ -338,7 +344,7 @@ Partial Public Class frmSoR
 
             If DataGrid1.CurrentRowIndex > -1 Then
                 ' Coding is inserted unquoted and Notes quoted, so Coding must be numeric.
-                dv.RowFilter = "CodeParent = " & myDV(DataGrid1.CurrentRowIndex).Item("Coding") & " AND Notes = '" & myDV(DataGrid1.CurrentRowIndex).Item("Notes") & "'"
+                dv.RowFilter = "CodeParent = " & myDV(DataGrid1.CurrentRowIndex).Item("Coding") & " AND Notes = '" & myDV(DataGrid1.CurrentRowIndex).Item("Notes").ToString.Replace("'", "''") & "'"
                 DataGrid2.CaptionText = "ChildRows of " & myDV(DataGrid1.CurrentRowIndex).Item("Coding") & " - " & myDV(DataGrid1.CurrentRowIndex).Item("Description")
 
                 ' These defaults sit on the table shared by both views, so any new row in either
@@ -352,7 +358,7 @@ Partial Public Class frmSoR
                 dv.Table.Columns("rcdCreationDate").DefaultValue = System.DateTime.Now
 
                 ' The child gets the next heading level (S to H, H to SH, SH to RH, RH to none).
-                ' Any other value leaves the previous default in place.
+                ' Any other value gives no heading level.
                 Select Case myDV(DataGrid1.CurrentRowIndex).Item("Heads").ToString
                     Case "S"
                         dv.Table.Columns("Heads").DefaultValue = "H"
@@ -361,6 +367,8 @@ Partial Public Class frmSoR
                     Case "SH"
                         dv.Table.Columns("Heads").DefaultValue = "RH"
                     Case "RH"
+                        dv.Table.Columns("Heads").DefaultValue = ""
+                    Case Else
                         dv.Table.Columns("Heads").DefaultValue = ""
                 End Select
 
@@ -473,9 +481,9 @@ Partial Public Class frmSoR
                             sDefault = CStr(dr("MarkUp") & " - ")
                             ' Codes are gathered from every version, not only the selected one.
                             For Each drSrc In myT.dsTenSoR.Tables("TheBigTable").Select("MarkUp=" & dr("MarkUp"))
-                                ' The test is on text, so a code contained in text already in the
-                                ' entry is not added again.
-                                If Not sDefault.Contains(drSrc.Item("Coding")) Then
+                                ' The test matches whole codes in the list, so a code already in
+                                ' the entry is not added again.
+                                If Not (sDefault.Contains(" - " & drSrc.Item("Coding") & ",") OrElse sDefault.Contains("," & drSrc.Item("Coding") & ",")) Then
                                     sDefault = sDefault & drSrc.Item("Coding") & ","
                                 End If
                             Next

@@ -382,7 +382,7 @@ Public Class RatesTests
         Assert.Equal({11.0, 20.0, 7.5}, tender.dsTenSoR.Tables("Rates").Select("Version=8", "Coding").Select(Function(r) CDbl(tender.Decrypt(r("Rate")))).ToArray)
     End Sub
 
-    ''' <summary>Tools > SoR: an item edited in the child rows is saved, and saved again after a second edit; the version's description is edited and saved.</summary>
+    ''' <summary>Tools > SoR: an item edited in the child rows is saved, and saved again after a second edit, its re-coding logged; the version's description is edited and saved.</summary>
     <Fact>
     Public Sub ScheduleItemsAndVersionAreEditedAndSaved()
         OnOwnThread(AddressOf ScheduleItemsAndVersionAreEditedAndSavedOnItsThread)
@@ -415,6 +415,8 @@ Public Class RatesTests
                 Click(f, "mnusSaveSoRChanges_Click")
                 Assert.Equal("Excavate by hand", stored("TheBigTable:Coding=" & code & ":Description"))
             Next
+            ' Each re-coding is logged in the schedule's changes.
+            Assert.Equal(2010160.0, CDbl(stored("TBTChanges:CodeFrom=2010150:CodeTo")))
             Using New ModalAnswers(Sub(d)
                                        CType(d, frmDLGEditSoRVersion).txtVersionDescr.Text = "2006/07"
                                        ModalAnswers.Press("OK")(d)
