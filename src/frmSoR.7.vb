@@ -118,7 +118,7 @@ Partial Public Class frmSoR
     Private Sub CreateXLS()
         Dim sDir As String = M_AppSett.GetSetting(TenSoR.AppDirs.JobSS) & "\JobSS\"
         ' The name carries a minute-level timestamp. A second export within the same minute
-        ' targets an existing file, so CREATE TABLE fails and only the log records it.
+        ' targets an existing file, so CREATE TABLE fails and the export is reported as failed.
         Dim sCopySS As String = "SoRon" & Now.ToString("yyyyMMddHHmm") & ".xls"
         Dim daSoR As OleDb.OleDbDataAdapter = Nothing
         Dim oleDBConn As OleDb.OleDbConnection = Nothing
@@ -174,6 +174,8 @@ Partial Public Class frmSoR
         Catch ex As Exception
             If Debugger.IsAttached Then Debugger.Break()
             Logging.WriteLog(EventLogEntryType.Error, System.Reflection.MethodInfo.GetCurrentMethod(), ex.Message, False)
+            MessageBox.Show("The spreadsheet could not be produced." & ControlChars.CrLf & ex.Message, "TenSoR - Spreadsheet Production", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
         Finally
             dsSpreadsheet = Nothing
             daSoR = Nothing
@@ -181,8 +183,8 @@ Partial Public Class frmSoR
             If Not oleDBConn Is Nothing Then oleDBConn.Close()
             oleDBConn = Nothing
         End Try
-        ' This prompt shows whether or not the export succeeded, because errors above are only
-        ' logged.
+        ' This prompt shows only when the export succeeded, because errors above end the routine
+        ' after reporting them.
         If MessageBox.Show("Would you like to open the folder where the spreadsheets have been created?", "TenSoR - Quick Open", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
             ' The trailing backslash is trimmed and doubled backslashes are collapsed, because a
             ' setting that ends in \ gives ...\\JobSS\. The path is quoted for Explorer in case it
