@@ -383,7 +383,7 @@ Public Class frmValuations
         ' valuation number: an existing row is updated, otherwise one is added. A blank Valuation
         ' is stored as a null Qty.
         For Each drJS As DataRow In myTenSorJobs.dsTenSoR.Tables("JobSheet").Rows
-            If Not IsDBNull(drJS("Quantity")) Then
+            If drJS.RowState <> DataRowState.Deleted AndAlso Not IsDBNull(drJS("Quantity")) Then
                 Dim drVAL() As DataRow = myTenSorJobs.dsTenSoR.Tables("Valuations").Select("ValuationNo=" & CStr(iCurrValNo) & " AND " & "Item='" & drJS("Item") & "'")
                 If drVAL.GetLength(0) = 0 Then
                     Dim drThis As DataRow = myTenSorJobs.dsTenSoR.Tables("Valuations").NewRow
@@ -422,14 +422,13 @@ Public Class frmValuations
 
         If Not e.Cancel Then
             If tvSites.SelectedNode IsNot tvSites.Nodes(0) Then
-                tvSites.SelectedNode = tvSites.Nodes(0)
                 mnusRptTenderByRate.Enabled = False
-                ' This waits until RateSumRoutine re-enables the report menu. That happens at the
-                ' end of the UpdateSumBoxes thread started by selecting the root node, so the
-                ' totals cover the whole job before CurrJobValue is read below.
+                tvSites.SelectedNode = tvSites.Nodes(0)
+                ' This waits until the UpdateSumBoxes thread started by selecting the root node
+                ' has ended, so the totals cover the whole job before CurrJobValue is read below.
                 Do
                     Application.DoEvents()
-                Loop Until mnusRptTenderByRate.Enabled
+                Loop While thr IsNot Nothing AndAlso thr.IsAlive
             End If
             ' 31/07/07 for bug 1860 now update currjobvalue from JobResults.
             Dim drJ() As DataRow = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & myTenSorJobs.JobFile & "'")
@@ -674,7 +673,7 @@ Public Class frmValuations
     End Sub
 
     Friend Overrides Sub UpdateSumBoxes()
-        Me.lblSum2.Tag = "Original Total:" & frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & myTenSorJobs.JobFile & "'")(0)("JobValueAtOrderDate")
+        Me.lblSum2.Tag = "Original Total:" & frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & myTenSorJobs.JobFile.Replace("'", "''") & "'")(0)("JobValueAtOrderDate")
         Me.lblSum3.Tag = "Valuation Tot:"
 
         Me.RateSumRoutine(iContID)
