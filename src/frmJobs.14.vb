@@ -565,7 +565,7 @@ Partial Public Class frmJobs
             '=================================
             'WRITE AUDIT TRAIL HERE!!!!!
             '=================================
-            Dim JobDR As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & myTenSorJobs.JobFile & "'")
+            Dim JobDR As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & myTenSorJobs.JobFile.Replace("'", "''") & "'")
             '16 apr 06 Need 2 audit jOB attributes...(for initial contractor O/P) --> or output chosen contr here
             '30 jul 06  RATE must be Changed for EACH variant of a job here. This is important
             'Add init props for audit trail
@@ -612,7 +612,7 @@ Partial Public Class frmJobs
             End If
 
             '12 nov 2015 Summary Run BUGFIX
-            Dim CurrAudRow As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & M_AppSett.GetSetting(TenSoRPrefs.LastFileName) & "'")
+            Dim CurrAudRow As DataRow() = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & Replace(M_AppSett.GetSetting(TenSoRPrefs.LastFileName), "'", "''") & "'")
 
             Dim MyFrmValuations As New frmValuations
             MyFrmValuations.iContID = CurrAudRow(0).Item("ContID")

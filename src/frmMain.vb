@@ -172,7 +172,7 @@ Public Class frmMain
         ' Job tracking is by file name, so JobFileName must be unique in the audit Jobs table.
         ' Only names starting with "test" may be reused; the old file is then deleted and its
         ' audit row reset.
-        Dim leDr() As DataRow = tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & sFN & "'")
+        Dim leDr() As DataRow = tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & sFN.Replace("'", "''") & "'")
         If leDr.GetLength(0) = 0 Then
             If t.CreateAccessDatabase(sPath, sFN) Then
                 Dim newRow As System.Data.DataRow = tAud.dsTenSoR.Tables("Jobs").NewRow()
@@ -295,7 +295,7 @@ Public Class frmMain
                 ' Get Datarow
                 Dim currentRow As DataRow
                 Dim tRowset() As DataRow = tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & _
-                                                             M_AppSett.GetSetting(TenSoRPrefs.LastFileName) & "'")
+                                                             Replace(M_AppSett.GetSetting(TenSoRPrefs.LastFileName), "'", "''") & "'")
                 ' An existing audit row for the current job file name is reused and reset rather
                 ' than duplicated.
                 If tRowset.Length > 0 Then
@@ -644,7 +644,7 @@ Public Class frmMain
         If M_AppSett.GetSetting(TenSoRPrefs.LoadJobsMaxd) IsNot Nothing Then
             If M_AppSett.GetSetting(TenSoRPrefs.LoadJobsMaxd) = True.ToString Then bExLcl = True
         End If
-        Dim rfi() As DataRow = tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & M_AppSett.GetSetting(TenSoRPrefs.LastFileName) & "'")
+        Dim rfi() As DataRow = tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & Replace(M_AppSett.GetSetting(TenSoRPrefs.LastFileName), "'", "''") & "'")
         If rfi.GetLength(0) = 0 OrElse IsDBNull(rfi(0)!ContID) Then
             Dim myfrmJobs As New frmJobs
             myfrmJobs.MdiParent = Me

@@ -431,7 +431,7 @@ Public Class frmValuations
                 Loop While thr IsNot Nothing AndAlso thr.IsAlive
             End If
             ' 31/07/07 for bug 1860 now update currjobvalue from JobResults.
-            Dim drJ() As DataRow = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & myTenSorJobs.JobFile & "'")
+            Dim drJ() As DataRow = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & myTenSorJobs.JobFile.Replace("'", "''") & "'")
             Dim drV() As DataRow
             If myTenSorJobs.iCurrJobVersion = 13 Then
                 ' For version 13, ranking uses Price2. The ascending sort puts first the
