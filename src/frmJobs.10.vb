@@ -431,7 +431,7 @@ Partial Public Class frmJobs
                                 If myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Contains(strColName) Then
                                     drAverage = myTenSorJobs.dsTenSoR.Tables("Rates").Select _
                                         ("Coding = " & mydrJobSheet.Item("Code") & _
-                                        " AND ContID = " & dblColName)
+                                        " AND ContID = " & dblColName & " AND Version = " & myTenSorJobs.iCurrJobVersion)
                                     If drAverage.GetLength(0) > 0 Then
                                         mydrJobSheet.Item(strColName) = myTenSorJobs.Decrypt(drAverage(0).Item("Rate"))
                                     Else
@@ -533,7 +533,7 @@ Partial Public Class frmJobs
                                     If myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Contains(strColName) Then
                                         drAverage = myTenSorJobs.dsTenSoR.Tables("Rates").Select _
                                             ("Coding = " & .Item("Code") & _
-                                            " AND ContID = " & dblColName)
+                                            " AND ContID = " & dblColName & " AND Version = " & myTenSorJobs.iCurrJobVersion)
                                         If drAverage.GetLength(0) > 0 Then
                                             .Item(strColName) = myTenSorJobs.Decrypt(drAverage(0).Item("Rate"))
                                         Else

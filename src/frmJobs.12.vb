@@ -164,9 +164,9 @@ Partial Public Class frmJobs
                 drRates = myTenSorJobs.dsTenSoR.Tables("Rates").Select("ContID=" & drThisResult.Item("ContID"))
                 'if it has some rates...then find the Rate row for that contractor.
                 If drRates.Length > 0 Then
-                    ' Unlike the write-back lookup, this lookup does not filter by Version and
-                    ' takes the first matching row for the contractor.
-                    drCurrRate = myTenSorJobs.dsTenSoR.Tables("Rates").Select("Coding = " & Decimal.Round(dThisCoding, 3) & " AND ContID = " & drThisResult.Item("ContID"))
+                    ' Like the write-back lookup, this lookup takes the contractor's row at the
+                    ' job's version.
+                    drCurrRate = myTenSorJobs.dsTenSoR.Tables("Rates").Select("Coding = " & Decimal.Round(dThisCoding, 3) & " AND ContID = " & drThisResult.Item("ContID") & " AND Version = " & myTenSorJobs.iCurrJobVersion)
                     If drCurrRate.Length = 0 Then
                         myJSRs.Add(drThisResult.Item("ContID"), drThisResult.Item("ContName"), Double.MinValue)
                     Else
