@@ -37,9 +37,6 @@ Class ListViewItemComparer
                     CType(y, ListViewItem).SubItems(col).Text, _
                     CType(x, ListViewItem).SubItems(col).Text)
             End If
-        Catch e As Exception
-            'Pass any other error on to the caller.
-            Throw
         End Try
     End Function
 End Class
