@@ -430,7 +430,7 @@ Public Class frmValuations
                     Application.DoEvents()
                 Loop While thr IsNot Nothing AndAlso thr.IsAlive
             End If
-            ' 31/07/07 for bug 1860 now update currjobvalue from JobResults.
+            ' CurrJobValue is updated from JobResults.
             Dim drJ() As DataRow = frmMain.tAud.dsTenSoR.Tables("Jobs").Select("JobFileName='" & myTenSorJobs.JobFile.Replace("'", "''") & "'")
             Dim drV() As DataRow
             If myTenSorJobs.iCurrJobVersion = 13 Then
@@ -469,8 +469,8 @@ Public Class frmValuations
             M_AppSett.SaveSetting(21, CStr(Me.Width))
             M_AppSett.SaveSetting(25, dgJobSheet.Height)
 
-            M_AppSett.SaveSetting(24, CStr(Me.tvSites.Width)) 'for bug 1446 27-Feb-07
-            M_AppSett.SaveSetting(23, CStr(Me.TreeView1.Width)) 'for bug 1446 27-Feb-07
+            M_AppSett.SaveSetting(24, CStr(Me.tvSites.Width))
+            M_AppSett.SaveSetting(23, CStr(Me.TreeView1.Width))
 
             M_AppSett.SaveSetting(9008, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("Comments").Width))
             M_AppSett.SaveSetting(9005, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("Quantity").Width))
