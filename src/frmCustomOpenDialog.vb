@@ -246,22 +246,22 @@ Public Class frmCustomOpenDialog
         '#############################################################################################################################################
         'To read the vfontsize...
         '#############################################################################################################################################
-        If M_AppSett.GetSetting(CStr(44)) Is Nothing Then
-            M_AppSett.SaveSetting(CStr(44), CStr(vFontSize.Value)) '44
+        If M_AppSett.GetSetting(TenSoRPrefs.OpenImportFontSize) Is Nothing Then
+            M_AppSett.SaveSetting(TenSoRPrefs.OpenImportFontSize, CStr(vFontSize.Value)) '44
         Else
             ' Key 44 holds vFontSize.Value, and the first run seeds it from the designer value.
-            vFontSize.Value = CInt(M_AppSett.GetSetting(CStr(44))) '44
+            vFontSize.Value = CInt(M_AppSett.GetSetting(TenSoRPrefs.OpenImportFontSize)) '44
             lvFiles.Font = New System.Drawing.Font(lvFiles.Font.FontFamily, 25 - vFontSize.Value, lvFiles.Font.Style)
         End If
 
         '#############################################################################################################################################
         'To read the Column widths...
         '#############################################################################################################################################
-        If M_AppSett.GetSetting(CStr(206)) Is Nothing Then
-            M_AppSett.SaveSetting(CStr(206), GetColumnWidthStringForSettings()) '206
+        If M_AppSett.GetSetting(TenSoRPrefs.OpenFileColumnSizes) Is Nothing Then
+            M_AppSett.SaveSetting(TenSoRPrefs.OpenFileColumnSizes, GetColumnWidthStringForSettings()) '206
         Else
             ' Key 206 holds the comma-separated column widths.
-            SetColumnWidthsFromSetting(M_AppSett.GetSetting(CStr(206))) '206
+            SetColumnWidthsFromSetting(M_AppSett.GetSetting(TenSoRPrefs.OpenFileColumnSizes)) '206
         End If
         'Bring to front
         Me.Show()
@@ -341,8 +341,8 @@ Public Class frmCustomOpenDialog
         End If
         ' Settings are saved on both OK and Cancel. Closing with the window's close box bypasses
         ' both handlers and saves nothing.
-        M_AppSett.SaveSetting(CStr(44), CStr(vFontSize.Value)) '44
-        M_AppSett.SaveSetting(CStr(206), GetColumnWidthStringForSettings()) '206
+        M_AppSett.SaveSetting(TenSoRPrefs.OpenImportFontSize, CStr(vFontSize.Value)) '44
+        M_AppSett.SaveSetting(TenSoRPrefs.OpenFileColumnSizes, GetColumnWidthStringForSettings()) '206
 
     End Sub
 
@@ -351,8 +351,8 @@ Public Class frmCustomOpenDialog
         'Purpose: Save settings and set flag
         '##################################################################
         thrAbort = True
-        M_AppSett.SaveSetting(CStr(44), CStr(vFontSize.Value)) '44
-        M_AppSett.SaveSetting(CStr(206), GetColumnWidthStringForSettings()) '206
+        M_AppSett.SaveSetting(TenSoRPrefs.OpenImportFontSize, CStr(vFontSize.Value)) '44
+        M_AppSett.SaveSetting(TenSoRPrefs.OpenFileColumnSizes, GetColumnWidthStringForSettings()) '206
     End Sub
 
     Private Sub lvFiles_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles lvFiles.ColumnClick

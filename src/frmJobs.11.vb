@@ -326,33 +326,33 @@ Partial Public Class frmJobs
             End If
 
             ' save size of frm and panels in Settings......
-            M_AppSett.SaveSetting(CStr(22), CStr(Me.Height))
-            M_AppSett.SaveSetting(CStr(21), CStr(Me.Width))
+            M_AppSett.SaveSetting(TenSoRPrefs.FormSizeJobsHeight, CStr(Me.Height))
+            M_AppSett.SaveSetting(TenSoRPrefs.FormSizeJobsWidth, CStr(Me.Width))
 
-            M_AppSett.SaveSetting(CStr(25), CStr(dgJobSheet.Height))
-            M_AppSett.SaveSetting(CStr(24), CStr(tvSites.Width))
-            M_AppSett.SaveSetting(CStr(23), CStr(TreeView1.Width))
+            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetHeight, CStr(dgJobSheet.Height))
+            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeSiteTreeWidth, CStr(tvSites.Width))
+            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeSoRTreeWidth, CStr(TreeView1.Width))
 
-            M_AppSett.SaveSetting(CStr(9008), CStr(dgJobSheet.TableStyles(0). _
+            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetColComments, CStr(dgJobSheet.TableStyles(0). _
                                               GridColumnStyles("Comments").Width))
 
-            M_AppSett.SaveSetting(CStr(9005), CStr(dgJobSheet.TableStyles(0). _
+            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetColQuantity, CStr(dgJobSheet.TableStyles(0). _
                                               GridColumnStyles("Quantity").Width))
-            M_AppSett.SaveSetting(CStr(9002), CStr(dgJobSheet.TableStyles(0). _
+            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetColRateCode, CStr(dgJobSheet.TableStyles(0). _
                                               GridColumnStyles("mCode").Width))
             ' Description and English may be absent from the table style, so only those two are
             ' checked with Contains.
             If dgJobSheet.TableStyles(0).GridColumnStyles.Contains("Description") Then
-                M_AppSett.SaveSetting(CStr(9003), CStr(dgJobSheet.TableStyles(0). _
+                M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetColRateDescsC, CStr(dgJobSheet.TableStyles(0). _
                                                   GridColumnStyles("Description").Width))
             End If
             If dgJobSheet.TableStyles(0).GridColumnStyles.Contains("English") Then
-                M_AppSett.SaveSetting(CStr(9009), CStr(dgJobSheet.TableStyles(0). _
+                M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetColRateDescsE, CStr(dgJobSheet.TableStyles(0). _
                                                   GridColumnStyles("English").Width))
             End If
-            M_AppSett.SaveSetting(CStr(9001), CStr(dgJobSheet.TableStyles(0). _
+            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetColSiteName, CStr(dgJobSheet.TableStyles(0). _
                                               GridColumnStyles("SiteName").Width))
-            M_AppSett.SaveSetting(CStr(9004), CStr(dgJobSheet.TableStyles(0). _
+            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetColUnit, CStr(dgJobSheet.TableStyles(0). _
                                               GridColumnStyles("Unit").Width))
         End If
     End Sub
@@ -450,7 +450,7 @@ Partial Public Class frmJobs
             myTenSorJobs.dsTenSoR.Tables("JobDetails").Rows(0)("RoadNames") = myJD.RoadNames
             myTenSorJobs.dsTenSoR.Tables("JobDetails").Rows(0)("Engineer") = myJD.Engineer
 
-            M_AppSett.SaveSetting(CStr(33), myJD.RoadNames) 'store road names from Job Details in Settings
+            M_AppSett.SaveSetting(TenSoRPrefs.LastFileDescr, myJD.RoadNames) 'store road names from Job Details in Settings
             UpdateAudit("JobDescr", myJD.RoadNames & "-" & myJD.Description)
             LoadUpSitesTree(String.Empty, String.Empty)
 
@@ -462,7 +462,7 @@ Partial Public Class frmJobs
             ' Recent-file keys are built by string concatenation. For entry 3 they are "9993"
             ' (file), "9983" (road names) and "9973" (description). A non-numeric count makes Val
             ' return 0, and the loop does not run.
-            Dim iMaxCnt As Integer = CInt(Val(M_AppSett.GetSetting(CStr(2))))
+            Dim iMaxCnt As Integer = CInt(Val(M_AppSett.GetSetting(TenSoRPrefs.MaxFilesToRemember)))
             For i = 1 To iMaxCnt
                 If M_AppSett.GetSetting(CStr(999) + i.ToString) = myTenSorJobs.JobFile Then
                     'set names in setting

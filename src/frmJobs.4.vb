@@ -278,8 +278,8 @@ Partial Public Class frmJobs
         If bNeedToUpdateJetFiles Then
             myTenSorJobs.Disconnect()
             myTenSorJobs = New TenSoR
-            myTenSorJobs.DataPath = M_AppSett.GetSetting(42)
-            myTenSorJobs.JobFile = M_AppSett.GetSetting(1)
+            myTenSorJobs.DataPath = M_AppSett.GetSetting(TenSoRPrefs.LastFilePath)
+            myTenSorJobs.JobFile = M_AppSett.GetSetting(TenSoRPrefs.LastFileName)
             AltPathsCheck()
             myTenSorJobs.Connect(WhichTensor.JobFile)
         End If
@@ -439,12 +439,12 @@ Partial Public Class frmJobs
             tDescr = sNOTSETYET
         End If
 
-        M_AppSett.SaveSetting(33, tRoadnames)
+        M_AppSett.SaveSetting(TenSoRPrefs.LastFileDescr, tRoadnames)
 
         'update the roads and desc of this job where it is already in the list of saved jobs
-        Dim iLocCheck As Integer = CInt(Val(M_AppSett.GetSetting(2)))
+        Dim iLocCheck As Integer = CInt(Val(M_AppSett.GetSetting(TenSoRPrefs.MaxFilesToRemember)))
         Dim sFileNameToSave As String = String.Empty
-        sFileNameToSave = M_AppSett.GetSetting(1)
+        sFileNameToSave = M_AppSett.GetSetting(TenSoRPrefs.LastFileName)
         For iLoop As Integer = 1 To iLocCheck
             If M_AppSett.GetSetting(999 & iLoop.ToString).Equals(sFileNameToSave) Then
                 'this exists already - so update it

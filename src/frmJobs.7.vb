@@ -37,11 +37,11 @@ Partial Public Class frmJobs
             If iCalcType = -999 Then
                 Try
                     'Display the 3 Best rates against that supplier (if no Id was specified)
-                    sGetsetting = M_AppSett.GetSetting(49)
+                    sGetsetting = M_AppSett.GetSetting(TenSoRPrefs.RunningTotNumber)
                     ' An empty setting 49 is saved as 3 so later reads agree. A non-numeric value
                     ' gives Val = 0, and the visibility pass below then hides every box.
                     If sGetsetting Is Nothing OrElse sGetsetting.Trim.Length = 0 Then
-                        M_AppSett.SaveSetting(49, 3.ToString)
+                        M_AppSett.SaveSetting(TenSoRPrefs.RunningTotNumber, 3.ToString)
                         iNumBoxes = 3
                     Else
                         iNumBoxes = Val(sGetsetting)
@@ -375,9 +375,9 @@ Partial Public Class frmJobs
         Dim ctl As Control
         Dim lbl As Label = Nothing
 
-        sGetsetting = M_AppSett.GetSetting(49)
+        sGetsetting = M_AppSett.GetSetting(TenSoRPrefs.RunningTotNumber)
         If sGetsetting Is Nothing OrElse sGetsetting.Trim.Length = 0 Then
-            M_AppSett.SaveSetting(49, 3.ToString)
+            M_AppSett.SaveSetting(TenSoRPrefs.RunningTotNumber, 3.ToString)
             iNumBoxes = 3
         Else
             iNumBoxes = Val(sGetsetting)

@@ -113,7 +113,7 @@ Public Class frmValuations
             ' relation.
             myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Add("SiteID", GetType(String), "Parent.SiteID")
             myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Add("mCode", GetType(Double))
-            Dim mLang As String = IIf(M_AppSett.GetSetting(7) = "True", "English", "Description")
+            Dim mLang As String = IIf(M_AppSett.GetSetting(TenSoRPrefs.EnglishDescriptions) = "True", "English", "Description")
 
             myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Add(mLang, GetType(String))
             myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Add("Unit", GetType(String))
@@ -190,7 +190,7 @@ Public Class frmValuations
         ' A saved width under 15, including a missing or non-numeric setting that Val reads as 0,
         ' falls back to the default. For example, "10" gives 95 and "120" gives 120. Each setting
         ' number pairs with the column whose width is saved under it on closing.
-        tc.Width = IIf(Val(M_AppSett.GetSetting(9001)) < 15, 95, Val(M_AppSett.GetSetting(9001)))
+        tc.Width = IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColSiteName)) < 15, 95, Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColSiteName)))
 
         AddHandler tc.WidthChanged, AddressOf Me.SiteNameWidthChange
         TextTS.GridColumnStyles.Add(tc)
@@ -206,10 +206,10 @@ Public Class frmValuations
         '~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~~
         tc.ReadOnly = True
         tc.TextBox.WordWrap = True
-        tc.Width = IIf(Val(M_AppSett.GetSetting(9002)) < 15, 65, Val(M_AppSett.GetSetting(9002)))
+        tc.Width = IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColRateCode)) < 15, 65, Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColRateCode)))
         TextTS.GridColumnStyles.Add(tc)
 
-        Dim mLang As String = IIf(M_AppSett.GetSetting(7) = "True", "English", "Description")
+        Dim mLang As String = IIf(M_AppSett.GetSetting(TenSoRPrefs.EnglishDescriptions) = "True", "English", "Description")
         'Warning the next may be adding an extra column
 
         If Not (myTenSorJobs.dsTenSoR.Tables("JobSheet").Columns.Contains(mLang)) Then
@@ -221,9 +221,9 @@ Public Class frmValuations
         tc.MappingName = mLang
         tc.TextBox.WordWrap = True
         If mLang = "English" Then
-            tc.Width = IIf(Val(M_AppSett.GetSetting(9009)) < 15, 250, Val(M_AppSett.GetSetting(9009)))
+            tc.Width = IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColRateDescsE)) < 15, 250, Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColRateDescsE)))
         Else
-            tc.Width = IIf(Val(M_AppSett.GetSetting(9003)) < 15, 250, Val(M_AppSett.GetSetting(9003)))
+            tc.Width = IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColRateDescsC)) < 15, 250, Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColRateDescsC)))
         End If
 
         TextTS.GridColumnStyles.Add(tc)
@@ -232,7 +232,7 @@ Public Class frmValuations
         tc.Alignment = HorizontalAlignment.Right
         tc.HeaderText = "Unit"
         tc.MappingName = "Unit" 'This could work if the JobSheet has a Rate column.....
-        tc.Width = IIf(Val(M_AppSett.GetSetting(9004)) < 15, 65, Val(M_AppSett.GetSetting(9004)))
+        tc.Width = IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColUnit)) < 15, 65, Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColUnit)))
         TextTS.GridColumnStyles.Add(tc)
 
         tc = New RateColourTextBoxColumn("RateDescs")
@@ -243,7 +243,7 @@ Public Class frmValuations
         tc.NullText = String.Empty
         tc.ReadOnly = True
         tc.TextBox.WordWrap = True
-        tc.Width = IIf(Val(M_AppSett.GetSetting(9005)) < 15, 60, Val(M_AppSett.GetSetting(9005)))
+        tc.Width = IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColQuantity)) < 15, 60, Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColQuantity)))
 
         TextTS.GridColumnStyles.Add(tc)
         AddHandler tc.TextBox.Enter, AddressOf Me.dgJobSheetTB_Enter
@@ -261,7 +261,7 @@ Public Class frmValuations
         tc.NullText = String.Empty
         tc.ReadOnly = False
         tc.TextBox.WordWrap = True
-        tc.Width = IIf(Val(M_AppSett.GetSetting(9010)) < 15, 60, Val(M_AppSett.GetSetting(9010)))
+        tc.Width = IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColValuation)) < 15, 60, Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColValuation)))
         TextTS.GridColumnStyles.Add(tc)
         AddHandler tc.TextBox.Enter, AddressOf Me.dgJobSheetTB_Enter
         AddHandler tc.TextBox.TextChanged, AddressOf Me.dgJobSheetVTB_TextChanged
@@ -275,7 +275,7 @@ Public Class frmValuations
         tc.ReadOnly = False
         tc.TextBox.WordWrap = True
         tc.TextBox.ScrollBars = ScrollBars.Vertical
-        tc.Width = IIf(Val(M_AppSett.GetSetting(9008)) < 15, 250, Val(M_AppSett.GetSetting(9008)))
+        tc.Width = IIf(Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColComments)) < 15, 250, Val(M_AppSett.GetSetting(TenSoRPrefs.ControlSizeJobSheetColComments)))
         TextTS.GridColumnStyles.Add(tc)
         AddHandler tc.TextBox.Enter, AddressOf Me.dgJobSheetTB_Enter
         AddHandler tc.TextBox.TextChanged, AddressOf Me.dgJobSheetTB_TextChanged
@@ -465,33 +465,33 @@ Public Class frmValuations
                 End If
             End If
 
-            M_AppSett.SaveSetting(22, CStr(Me.Height))
-            M_AppSett.SaveSetting(21, CStr(Me.Width))
-            M_AppSett.SaveSetting(25, dgJobSheet.Height)
+            M_AppSett.SaveSetting(TenSoRPrefs.FormSizeJobsHeight, CStr(Me.Height))
+            M_AppSett.SaveSetting(TenSoRPrefs.FormSizeJobsWidth, CStr(Me.Width))
+            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetHeight, dgJobSheet.Height)
 
-            M_AppSett.SaveSetting(24, CStr(Me.tvSites.Width))
-            M_AppSett.SaveSetting(23, CStr(Me.TreeView1.Width))
+            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeSiteTreeWidth, CStr(Me.tvSites.Width))
+            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeSoRTreeWidth, CStr(Me.TreeView1.Width))
 
-            M_AppSett.SaveSetting(9008, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("Comments").Width))
-            M_AppSett.SaveSetting(9005, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("Quantity").Width))
-            M_AppSett.SaveSetting(9002, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("mCode").Width))
+            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetColComments, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("Comments").Width))
+            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetColQuantity, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("Quantity").Width))
+            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetColRateCode, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("mCode").Width))
             ' Only one of the Description and English columns exists, depending on setting 7.
             ' Looking up the other returns no style, and its Width access fails here and is
             ' skipped.
             Try
-                M_AppSett.SaveSetting(9003, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("Description").Width))
+                M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetColRateDescsC, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("Description").Width))
             Catch
             End Try
             Try
-                M_AppSett.SaveSetting(9009, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("English").Width))
+                M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetColRateDescsE, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("English").Width))
             Catch
             End Try
             Try
-                M_AppSett.SaveSetting(9010, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("Valuation").Width))
+                M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetColValuation, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("Valuation").Width))
             Catch
             End Try
-            M_AppSett.SaveSetting(9001, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("SiteName").Width))
-            M_AppSett.SaveSetting(9004, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("Unit").Width))
+            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetColSiteName, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("SiteName").Width))
+            M_AppSett.SaveSetting(TenSoRPrefs.ControlSizeJobSheetColUnit, CStr(dgJobSheet.TableStyles(0).GridColumnStyles.Item("Unit").Width))
         End If
     End Sub
     Public Overrides Sub dgJobSheet_CurrentCellChanged(ByVal sender As Object, ByVal e As System.EventArgs)
