@@ -251,7 +251,7 @@ Public Class frmCustomOpenDialog
         Else
             ' Key 44 holds vFontSize.Value, and the first run seeds it from the designer value.
             vFontSize.Value = CInt(M_AppSett.GetSetting(TenSoRPrefs.OpenImportFontSize)) '44
-            lvFiles.Font = New System.Drawing.Font(lvFiles.Font.FontFamily, 25 - vFontSize.Value, lvFiles.Font.Style)
+            vFontSize_Scroll(vFontSize, Nothing)
         End If
 
         '#############################################################################################################################################
