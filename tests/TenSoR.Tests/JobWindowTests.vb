@@ -849,11 +849,11 @@ Public Class JobWindowTests
             Dim sh = New NPOI.HSSF.UserModel.HSSFWorkbook(fs).GetSheet("BoQ")
             Dim rows = Enumerable.Range(0, sh.LastRowNum + 1).Select(Function(i) sh.GetRow(i)).Where(Function(r) r IsNot Nothing).ToList
             Dim head = rows(0).Cells.Select(Function(c) c.ToString).ToList
-            Dim line = rows.First(Function(r) r.GetCell(head.IndexOf("Rate Code")) IsNot Nothing AndAlso r.GetCell(head.IndexOf("Rate Code")).ToString = "2010100")
+            Dim codeRow = Function(code As String) rows.First(Function(r) r.GetCell(head.IndexOf("Rate Code")) IsNot Nothing AndAlso r.GetCell(head.IndexOf("Rate Code")).ToString = code)
+            Dim line = codeRow("2010100")
             Assert.Equal({"10", "10", "100"}, {line.GetCell(head.IndexOf("Qty")).ToString, line.GetCell(head.IndexOf("Rate")).ToString, line.GetCell(head.IndexOf("Value")).ToString})
             ' Each code's row carries its own lines' comments.
-            Dim comments As Func(Of String, String) = Function(code) rows.First(Function(r) r.GetCell(head.IndexOf("Rate Code")) IsNot Nothing AndAlso r.GetCell(head.IndexOf("Rate Code")).ToString = code).GetCell(head.IndexOf("Comments")).ToString
-            Assert.Equal({"(1):Trench", "(1):Fill"}, {comments("2010100"), comments("2010200")})
+            Assert.Equal({"(1):Trench", "(1):Fill"}, {line.GetCell(head.IndexOf("Comments")).ToString, codeRow("2010200").GetCell(head.IndexOf("Comments")).ToString})
         End Using
     End Sub
 
