@@ -313,7 +313,7 @@ Public Class TenSoRTenderByRateReport
                 Dim code2710129 As Boolean = currRow("Code") = 2710129
                 Dim applyto As Boolean
                 If JobVersion >= 13 Then
-                    applyto = IIf(Not IsDBNull(currRow("ApplyTo")) AndAlso currRow("ApplyTo") = "U", True, False)
+                    applyto = IIf(Not IsDBNull(currRow("ApplyTo")) AndAlso (currRow("ApplyTo") = "U" OrElse currRow("ApplyTo") = "S"), True, False)
                 Else
                     applyto = False
                 End If
@@ -344,11 +344,14 @@ Public Class TenSoRTenderByRateReport
             rpea.CurrentY = PrintSeriesSum(rpea, JobName, mJobSum, "Job TOTAL = ")
         End If
 
-        If mRow = DataTable.Rows.Count Then
-            Dim todo() As DataRow = DataTable.Select("Heads='S' AND Code<" & DataTable.Rows(mRow - 1)("Code"), "Code DESC")
+        ' When the last sum would not fit, it waits for the next page, as a series break does.
+        If mRow = DataTable.Rows.Count AndAlso Not rpea.SeriesSumWillNotFit Then
             ' Fills slot mArrayPointer without advancing it; the inclusive summary loop reads it
-            ' from there.
-            mArrayOfSeriesSums(mArrayPointer, 0) = CStr(todo(0)("Description"))
+            ' from there. A table with no rows has no series to name.
+            If mRow > 0 Then
+                Dim todo() As DataRow = DataTable.Select("Heads='S' AND Code<" & DataTable.Rows(mRow - 1)("Code"), "Code DESC")
+                mArrayOfSeriesSums(mArrayPointer, 0) = CStr(todo(0)("Description"))
+            End If
             mArrayOfSeriesSums(mArrayPointer, 1) = mSeriesSum.ToString
             rpea.CurrentY = PrintSeriesSum(rpea, JobName, mSeriesSum, "Series Sum = ")
             mRow += 1
@@ -571,7 +574,7 @@ Public Class TenSoRTenderByRateReport
                                 ElseIf code2710129 Then
                                     If Me.IsNoValues = False Then
                                         Dim xm As Integer = 5
-                                        m1 = CheckNullToValue(r.Table.Compute("Sum(Quantity)", "Code = 2710126 AND Subsite = '" & r("Subsite") & "' AND Site = '" & r("Site") & "'"), 0)
+                                        m1 = CheckNullToValue(r.Table.Compute("Sum(Quantity)", "Code = 2710126 AND Subsite = '" & r("Subsite").ToString.Replace("'", "''") & "' AND Site = '" & r("Site").ToString.Replace("'", "''") & "'"), 0)
                                         ' Needs at least six entries in Columns; the label spans
                                         ' column 5 together with this column.
                                         peat = New ReportColumn(c.Name, c.Field, Columns(xm).Left, c.Width + Columns(xm).Width)
@@ -629,9 +632,9 @@ Public Class TenSoRTenderByRateReport
                                                 ' U sums Calc over the same Code, Site and Subsite;
                                                 ' S sums it over the same Code and Site; anything
                                                 ' else takes this row's own Calc.
-                                                m2 = CheckNullToValue(r.Table.Compute("Sum(Calc)", "Code = " & r("Code") & " AND Subsite = '" & r("Subsite") & "' AND Site = '" & r("Site") & "'"), 0)
+                                                m2 = CheckNullToValue(r.Table.Compute("Sum(Calc)", "Code = " & r("Code") & " AND Subsite = '" & r("Subsite").ToString.Replace("'", "''") & "' AND Site = '" & r("Site").ToString.Replace("'", "''") & "'"), 0)
                                             Case "S"
-                                                m2 = CheckNullToValue(r.Table.Compute("Sum(Calc)", "Code = " & r("Code") & " AND Site = '" & r("Site") & "'"), 0)
+                                                m2 = CheckNullToValue(r.Table.Compute("Sum(Calc)", "Code = " & r("Code") & " AND Site = '" & r("Site").ToString.Replace("'", "''") & "'"), 0)
                                             Case Else
                                                 m2 = CType(r("Calc"), Double?)
                                         End Select
@@ -643,40 +646,40 @@ Public Class TenSoRTenderByRateReport
                                     ' Site total of Value outside the listed codes, scaled by this
                                     ' subsite's Value over 10000. Example: 50,000 × 250 / 10000 =
                                     ' 1,250.
-                                    m1 = CheckNullToValue(r.Table.Compute("Sum(Value)", "NOT (Code IN (2710123,2710126,2710129,3110123,3110126,3110200,3110233,3120123,3120126,3120129,3130123,3130126)) AND Site = '" & r("Site") & "'"), 0)
+                                    m1 = CheckNullToValue(r.Table.Compute("Sum(Value)", "NOT (Code IN (2710123,2710126,2710129,3110123,3110126,3110200,3110233,3120123,3120126,3120129,3130123,3130126)) AND Site = '" & r("Site").ToString.Replace("'", "''") & "'"), 0)
                                     m2 = m1
-                                    m1 = CheckNullToValue(r.Table.Compute("Sum(Value)", "Code = " & r("Code") & " AND Subsite = '" & r("Subsite") & "' AND Site = '" & r("Site") & "'"), 0)
+                                    m1 = CheckNullToValue(r.Table.Compute("Sum(Value)", "Code = " & r("Code") & " AND Subsite = '" & r("Subsite").ToString.Replace("'", "''") & "' AND Site = '" & r("Site").ToString.Replace("'", "''") & "'"), 0)
                                     m2 = m2 * (m1 / 10000)
                                     n = Math.Max(n, .WriteColumn(Format(m2, Me.PriceFormat), c, CurrRowHead))
                                 ElseIf code2710126 Then
                                     If Me.JobVersion > 5 Then
-                                        m1 = CheckNullToValue(r.Table.Compute("Sum(Value)", "NOT (Code IN (2710123,2710126,2710129,3110123,3110126,3110200,3110233,3120123,3120126,3120129,3130123,3130126)) AND Site = '" & r("Site") & "'"), 0)
+                                        m1 = CheckNullToValue(r.Table.Compute("Sum(Value)", "NOT (Code IN (2710123,2710126,2710129,3110123,3110126,3110200,3110233,3120123,3120126,3120129,3130123,3130126)) AND Site = '" & r("Site").ToString.Replace("'", "''") & "'"), 0)
                                     Else
                                         ' Jobs up to version 5 keep 3120123, 3120126 and 3120129
                                         ' in the site total.
-                                        m1 = CheckNullToValue(r.Table.Compute("Sum(Value)", "NOT (Code IN (2710123,2710126,2710129,3110123,3110126,3110200,3110233,3130123,3130126)) AND Site = '" & r("Site") & "'"), 0)
+                                        m1 = CheckNullToValue(r.Table.Compute("Sum(Value)", "NOT (Code IN (2710123,2710126,2710129,3110123,3110126,3110200,3110233,3130123,3130126)) AND Site = '" & r("Site").ToString.Replace("'", "''") & "'"), 0)
                                     End If
                                     m2 = m1
                                     If Me.JobVersion > 5 Then
-                                        m1 = CheckNullToValue(r.Table.Compute("Sum(ThismRate)", "Code = " & r("Code") & " AND Subsite = '" & r("Subsite") & "' AND Site = '" & r("Site") & "'"), 0)
-                                        m3 = CheckNullToValue(r.Table.Compute("Sum(Quantity)", "Code = " & r("Code") & " AND Subsite = '" & r("Subsite") & "' AND Site = '" & r("Site") & "'"), 0)
+                                        m1 = CheckNullToValue(r.Table.Compute("Sum(ThismRate)", "Code = " & r("Code") & " AND Subsite = '" & r("Subsite").ToString.Replace("'", "''") & "' AND Site = '" & r("Site").ToString.Replace("'", "''") & "'"), 0)
+                                        m3 = CheckNullToValue(r.Table.Compute("Sum(Quantity)", "Code = " & r("Code") & " AND Subsite = '" & r("Subsite").ToString.Replace("'", "''") & "' AND Site = '" & r("Site").ToString.Replace("'", "''") & "'"), 0)
                                         ' Example: base 40,000, ThismRate 2.5, Quantity 100 gives
                                         ' 40,000 × 250 / 10000 = 1,000.
                                         m2 = m2 * (m1 * m3 / 10000)
                                     Else
-                                        m1 = CheckNullToValue(r.Table.Compute("Sum(ThismRate)", "Code = " & r("Code") & " AND Subsite = '" & r("Subsite") & "' AND Site = '" & r("Site") & "'"), 0)
+                                        m1 = CheckNullToValue(r.Table.Compute("Sum(ThismRate)", "Code = " & r("Code") & " AND Subsite = '" & r("Subsite").ToString.Replace("'", "''") & "' AND Site = '" & r("Site").ToString.Replace("'", "''") & "'"), 0)
                                         ' Example: 40,000 × 2.5 / 100 = 1,000.
                                         m2 = m2 * (m1 / 100)
                                     End If
                                     n = Math.Max(n, .WriteColumn(Format(m2, Me.PriceFormat), c, CurrRowHead))
                                 ElseIf code2710123SITE Or code2710126SITE Then
-                                    m1 = CheckNullToValue(r.Table.Compute("Sum(Quantity)", "Code = " & r("Code") & " AND Subsite = '" & r("Subsite") & "' AND Site = '" & r("Site") & "'"), 0)
+                                    m1 = CheckNullToValue(r.Table.Compute("Sum(Quantity)", "Code = " & r("Code") & " AND Subsite = '" & r("Subsite").ToString.Replace("'", "''") & "' AND Site = '" & r("Site").ToString.Replace("'", "''") & "'"), 0)
                                     m2 = m1
                                     n = Math.Max(n, .WriteColumn(Format(m1, Me.PriceFormat), c, CurrRowHead))
                                 ElseIf code2710129 Then
-                                    m1 = CheckNullToValue(r.Table.Compute("Sum(Quantity)", "Code = 2710126 AND Subsite = '" & r("Subsite") & "' AND Site = '" & r("Site") & "'"), 0)
+                                    m1 = CheckNullToValue(r.Table.Compute("Sum(Quantity)", "Code = 2710126 AND Subsite = '" & r("Subsite").ToString.Replace("'", "''") & "' AND Site = '" & r("Site").ToString.Replace("'", "''") & "'"), 0)
                                     m2 = m1
-                                    m1 = CheckNullToValue(r.Table.Compute("Sum(ThismRate)", "Code = " & r("Code") & " AND Subsite = '" & r("Subsite") & "' AND Site = '" & r("Site") & "'"), 0)
+                                    m1 = CheckNullToValue(r.Table.Compute("Sum(ThismRate)", "Code = " & r("Code") & " AND Subsite = '" & r("Subsite").ToString.Replace("'", "''") & "' AND Site = '" & r("Site").ToString.Replace("'", "''") & "'"), 0)
                                     ' Same base as the "% of ... (above)" label in the Rate
                                     ' column. Example: 1,000 × 5 / 100 = 50.
                                     m2 = m2 * (m1 / 100)
@@ -720,11 +723,11 @@ Public Class TenSoRTenderByRateReport
         If IsDBNull(pDec) Then Return defaultValue
         Return pDec.Value
     End Function
-    Public Function CheckNullToValue(ByVal pDec As Nullable(Of Double), _
+    Public Function CheckNullToValue(ByVal pDec As Object, _
                               ByVal defaultValue As Double) As Double
-        If Not pDec.HasValue Then Return defaultValue
+        If pDec Is Nothing Then Return defaultValue
         If IsDBNull(pDec) Then Return defaultValue
-        Return pDec.Value
+        Return pDec
     End Function
     Public Function CheckNullToValue(ByVal pDec As Nullable(Of Integer), _
                               ByVal defaultValue As Integer) As Integer
@@ -752,8 +755,9 @@ Public Class TenSoRTenderByRateReport
         Dim pea As New ReportPageEventArgs(e, mPageNumber, Item.Font, Item.FBrush, 2)
         With pea
             pea.CurrentY = e.CurrentY
-            ' Draws nothing when the caption line would run past PageBottom.
-            If pea.CurrentY + e.Graphics.MeasureString(SeriesText, Item.Font).Height > e.PageBottom Then Exit Function
+            ' Draws nothing, and leaves the cursor where it was, when the caption line would run
+            ' past PageBottom.
+            If pea.CurrentY + e.Graphics.MeasureString(SeriesText, Item.Font).Height > e.PageBottom Then Return e.CurrentY
             .HorizontalRule(1)
             .Write(SeriesText, ReportLineJustification.Centered)
             If Me.IsNoValues = False Then

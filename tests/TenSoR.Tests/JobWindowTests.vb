@@ -4,17 +4,23 @@ Imports TenSoR
 ''' <summary>The jobs of the job window and the valuations window, driven through their own handlers.</summary>
 Public Class JobWindowTests
 
-    ''' <summary>A priced Series 31 job (version 5) in its window: Alpha covers every line, Bravo doesn't do one; the subsite IDs.</summary>
-    Private Shared Function PricedJob(ByVal root As String, ByVal main As frmMain, ByVal f As frmJobs, Optional ByVal withCharlie As Boolean = False) As String()
+    ''' <summary>A priced Series 31 job (version 5) in its window: Alpha covers every line, Bravo doesn't do one; the subsite IDs. A percentage line (2710129) can come too, with no base line (2710126) in its subsite.</summary>
+    Private Shared Function PricedJob(ByVal root As String, ByVal main As frmMain, ByVal f As frmJobs, Optional ByVal withCharlie As Boolean = False, Optional ByVal withPercentage As Boolean = False) As String()
         Dim t As Global.TenSoR.TenSoR = frmMain.t
         CalcTests.AddItem(t, 5, 2000000, "S", "Series 20", 0)
         CalcTests.AddItem(t, 5, 2010100, "", "Excavation", 2000000)
         CalcTests.AddItem(t, 5, 2010200, "", "Backfill", 2000000)
-        Dim rates As New Dictionary(Of String, Double()) From {{"Alpha", {10, 4}}, {"Bravo", {8, -1}}}
+        If withPercentage Then
+            CalcTests.AddItem(t, 5, 2700000, "S", "Series 27", 0)
+            CalcTests.AddItem(t, 5, 2710129, "", "Percentage", 2700000)
+        End If
+        Dim rates As New Dictionary(Of String, Double()) From {{"Alpha", {10, 4, 5}}, {"Bravo", {8, -1, 5}}}
         If withCharlie Then rates.Add("Charlie", {9, 3})
-        CalcTests.AddContractors(t, 5, {2010100, 2010200}, rates)
+        CalcTests.AddContractors(t, 5, If(withPercentage, {2010100.0, 2010200, 2710129}, {2010100.0, 2010200}), rates)
         Dim ss() As String = CalcTests.OpenJobWithSite(f, main, root)
-        CalcTests.PriceJob(f, New Dictionary(Of Double, Object()) From {{2010100, {ss(0), 10}}, {2010200, {ss(0), 5}}})
+        Dim lines As New Dictionary(Of Double, Object()) From {{2010100, {ss(0), 10}}, {2010200, {ss(0), 5}}}
+        If withPercentage Then lines.Add(2710129, {ss(0), 1})
+        CalcTests.PriceJob(f, lines)
         Return ss
     End Function
 
@@ -250,7 +256,7 @@ Public Class JobWindowTests
                End Sub
     End Function
 
-    ''' <summary>Reports > Tender By Rate, answering No and choosing Bravo: the report is priced at Bravo's rates, previewed, and printed to the PDF printer.</summary>
+    ''' <summary>Reports > Tender By Rate, answering No and choosing Bravo: the report, with a percentage line whose base is missing, is priced at Bravo's rates, previewed, and printed to the PDF printer.</summary>
     <Fact>
     Public Sub TenderByRateReportIsPrintedForTheChosenContractor()
         OnOwnThread(AddressOf TenderByRateReportIsPrintedForTheChosenContractorOnItsThread)
@@ -263,7 +269,7 @@ Public Class JobWindowTests
         Dim report As TenSoRTenderByRateReport = Nothing
         Using main As frmMain = ShownMainWithJob(root, Nothing)
             Dim f As New frmJobs
-            PricedJob(root, main, f)
+            PricedJob(root, main, f, withPercentage:=True)
             Dim answers As New ModalAnswers(ModalAnswers.Press("No"), Sub(d)
                                                                          CType(d, frmChooseContr).cboContr.SelectedIndex = CType(d, frmChooseContr).cboContr.FindStringExact("Bravo")
                                                                          Click(d, "cboContr_SelectionChangeCommitted")
@@ -279,6 +285,41 @@ Public Class JobWindowTests
         Assert.Equal({10.0, 8.0, 80.0}, {CDbl(line("Quantity")), CDbl(line("Rate")), CDbl(line("Value"))})
         ' The page number prints at the right of the footer.
         Assert.True(InkOnFirstPage(before, 85, 94, 10, 3))
+    End Sub
+
+    ''' <summary>Reports > Tender By Rate on a version 15 job with a site mark-up in each of two sites, one named with an apostrophe: the report prints, and each site's mark-up reaches the job total.</summary>
+    <Fact>
+    Public Sub Version15TenderByRateReportTotalsEachSitesMarkUp()
+        OnOwnThread(AddressOf Version15TenderByRateReportTotalsEachSitesMarkUpOnItsThread)
+    End Sub
+
+    Private Sub Version15TenderByRateReportTotalsEachSitesMarkUpOnItsThread()
+        Dim root As String = NewTenderFolders()
+        StartUp(root)
+        Dim report As TenSoRTenderByRateReport = Nothing
+        Using main As frmMain = ShownMainWithJob(root, Nothing)
+            Dim f As New frmJobs
+            Dim t As Global.TenSoR.TenSoR = frmMain.t
+            t.dsTenSoR.Tables("VersDates").Rows.Add(15, "2026/2027", New Date(2026, 9, 1))
+            CalcTests.AddItem(t, 15, 1000000, "S", "Series 1", 0)
+            CalcTests.AddItem(t, 15, 1000100, "", "Kerb", 1000000, "A", Nothing, "1>")
+            CalcTests.AddItem(t, 15, 1000500, "", "Site markup", 1000000, "D", 1, "", "S")
+            CalcTests.AddContractors(t, 15, {1000100, 1000500}, New Dictionary(Of String, Double()) From {{"Alpha", {10, 500}}})
+            Dim ss() As String = CalcTests.OpenJobWithSite(f, main, root)
+            CalcTests.PriceJob(f, New Dictionary(Of Double, Object()) From {{1000100, {ss(0), 10}}, {1000500, {ss(1), 1}}})
+            Dim job As Global.TenSoR.TenSoR = f.myTenSorJobs
+            CalcTests.Invoke(f, "CreateSite", "St John's Road")
+            Dim siteID As String = CStr(job.dsTenSoR.Tables("Sites").Select("SiteName='St John''s Road'")(0)("SiteID"))
+            CalcTests.Invoke(f, "CreateSubSite", "South", siteID)
+            Dim south As String = CStr(job.dsTenSoR.Tables("SubSites").Select("SSiteName='South'")(0)("SSiteID"))
+            Dim markup As String = CStr(job.dsTenSoR.Tables("SubSites").Select("SSiteName='" & job.sNameOfMarkupSSite & "' AND SiteID='" & siteID & "'")(0)("SSiteID"))
+            CalcTests.PriceJob(f, New Dictionary(Of Double, Object()) From {{1000100, {south, 10}}, {1000500, {markup, 1}}})
+            Using New ModalAnswers(ModalAnswers.Press("Yes"), PrintAndClose(Sub(doc) report = CType(doc, TenSoRTenderByRateReport)), ModalAnswers.Press("OK"))
+                f.mnusRptTenderByRate_Click(f.mnusRptTenderByRate, EventArgs.Empty)
+            End Using
+        End Using
+        ' Kerb 10 x 10 in each site, 200; each site's mark-up 500/10000 of its kerb, 5 and 5.
+        Assert.Equal(210.0, CDbl(GetType(TenSoRTenderByRateReport).GetField("mJobSum", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(report)))
     End Sub
 
     ''' <summary>Reports > Ranked Summary: the contractors in rank order with their prices and missing rates, previewed and printed to the PDF printer.</summary>
