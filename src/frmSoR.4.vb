@@ -199,10 +199,10 @@ Partial Public Class frmSoR
                     Dim dr() As Data.DataRow
                     ' This takes the distinct group numbers sorted descending, so the first row
                     ' holds the highest. The new group is one above it: existing groups 3, 7 and
-                    ' 12 give 13. An empty view leaves the rate unchanged.
+                    ' 12 give 13, and no groups yet give 1. An empty view leaves the rate unchanged.
                     dr = myDV.ToTable(True, "MarkUp").Select(String.Empty, "MarkUp DESC")
                     If dr.Length < 1 Then Exit Sub
-                    iNew = dr(0)("MarkUp") + 1
+                    iNew = If(IsDBNull(dr(0)("MarkUp")), 0, dr(0)("MarkUp")) + 1
                 Case Else
                     ' The item text must begin with the group number followed by " -", so "12 -
                     ' Labour" yields 12. Text without " -" throws, and the exception is only

@@ -125,9 +125,8 @@ Partial Public Class frmSoR
                 drNewSoRVer("Descr") = dlgNewS.VersionDescription
                 drNewSoRVer("DateFrom") = dlgNewS.VersionDate
                 
-                ' The item tag built inside this call comes from the last VersDates row's Vers
-                ' plus one. It matches drNewSoRVer's number only while that last row holds the
-                ' highest Vers.
+                ' The item tag built inside this call is the highest Vers plus one, as
+                ' drNewSoRVer's number is.
                 If PerformCreateNew(dlgNewS.VersionLevel, dlgNewS.VersionToBaseOn) Then
                     ' the New Version has been successfully created
                     myT.dsTenSoR.Tables("VersDates").Rows.Add(drNewSoRVer)
@@ -218,8 +217,8 @@ Partial Public Class frmSoR
         Dim sSoRFilt As String
         Dim bIsRollOver As Boolean
         
-        ' If the last VersDates row has Vers 7, the copied items are tagged "þ8".
-        sNotes = "þ" & (Val(Me.myT.dsTenSoR.Tables("VersDates").Rows(myT.dsTenSoR.Tables("VersDates").Rows.Count - 1)("Vers")) + 1).ToString.Trim
+        ' If the highest version left in VersDates is 7, the copied items are tagged "þ8".
+        sNotes = "þ" & (Val(Me.myT.dsTenSoR.Tables("VersDates").Compute("Max(Vers)", String.Empty)) + 1).ToString.Trim
         ' Any "þ" is stripped before one is added, so the filter has a single prefix whether or
         ' not the converter returned one.
         sSoRFilt = "NOTES = 'þ" & Me.ConvertVersDescToNotes(pVersToBaseOn).Replace("þ", String.Empty).Trim & "'"
@@ -412,16 +411,16 @@ Partial Public Class frmSoR
         Dim i As Integer
         Dim sHeads As String = String.Empty
         
-        ' Both tags come from the last VersDates row. If that row's Vers is 7, new items get "þ8"
-        ' and the previous version's rows are those tagged "þ7".
-        Dim sNotes As String = "þ" & (Val(Me.myT.dsTenSoR.Tables("VersDates").Rows(myT.dsTenSoR.Tables("VersDates").Rows.Count - 1)("Vers")) + 1).ToString.Trim
-        Dim sPrevNotes As String = "þ" & (Val(Me.myT.dsTenSoR.Tables("VersDates").Rows(myT.dsTenSoR.Tables("VersDates").Rows.Count - 1)("Vers"))).ToString.Trim
-        Dim aNewDR() As DataRow = myT.dsTenSoR.Tables("TheBigTable").Select("Notes='" & sNotes & "'")
+        ' Both tags come from the highest version left in VersDates. If that is 7, new items get
+        ' "þ8" and the previous version's rows are those tagged "þ7".
+        Dim sNotes As String = "þ" & (Val(Me.myT.dsTenSoR.Tables("VersDates").Compute("Max(Vers)", String.Empty)) + 1).ToString.Trim
+        Dim sPrevNotes As String = "þ" & (Val(Me.myT.dsTenSoR.Tables("VersDates").Compute("Max(Vers)", String.Empty))).ToString.Trim
+        Dim aNewDR() As DataRow = myT.dsTenSoR.Tables("TheBigTable").Select("Notes='" & sNotes & "'", String.Empty, DataViewRowState.Unchanged Or DataViewRowState.ModifiedCurrent)
         Dim aPrevDR() As DataRow = myT.dsTenSoR.Tables("TheBigTable").Select("Notes='" & sPrevNotes & "'")
         Dim lParent As Long
         
-        ' Every call first marks for deletion any rows already carrying the new version's tag.
-        ' Each file read therefore starts this version's items afresh.
+        ' Every call first marks for deletion any saved rows already carrying the new version's
+        ' tag. Rows added by an earlier file of the same import stay, so picked files add up.
         For i = aNewDR.GetLength(0) - 1 To 0 Step -1
             aNewDR(i).Delete()
         Next

@@ -166,7 +166,7 @@ Public Class RatesTests
         Assert.Equal({"Series 20", "Excavation"}, tender.dsTenSoR.Tables("TheBigTable").Select("Notes='þ" & vers & "'", "Coding").Select(Function(r) CStr(r("Description"))).ToArray)
     End Sub
 
-    ''' <summary>SoR > Remove Version of a future version, then Save: the version and its items leave the tender database; 2006/2007 stays.</summary>
+    ''' <summary>SoR > Remove Version of a future version, Create New Version copying 2006/2007, then Save: the removed version and its items leave the tender database, the new one takes the freed number with its own items; 2006/2007 stays.</summary>
     <Fact>
     Public Sub VersionIsRemovedAndSaved()
         OnOwnThread(AddressOf VersionIsRemovedAndSavedOnItsThread)
@@ -178,7 +178,7 @@ Public Class RatesTests
         Dim t As Global.TenSoR.TenSoR = frmMain.t
         t.dsTenSoR.Tables("VersDates").Rows.Add(6, "2030/2031", Now.AddYears(3))
         t.dsTenSoR.Tables("TheBigTable").Rows.Add(2010100.0, "Excavation", "m3", Nothing, "Dig", "", Nothing, False, "þ5", Now, 0)
-        t.dsTenSoR.Tables("TheBigTable").Rows.Add(2010100.0, "Excavation", "m3", Nothing, "Dig", "", Nothing, False, "þ6", Now, 0)
+        t.dsTenSoR.Tables("TheBigTable").Rows.Add(2010100.0, "Old excavation", "m3", Nothing, "Dig", "", Nothing, False, "þ6", Now, 0)
         t.Update()
         Dim answers As New ModalAnswers(Sub(d)
                                             CType(d, frmDLGRemoveVersion).cboPrevVersions.SelectedItem = "2030/2031"
@@ -189,15 +189,23 @@ Public Class RatesTests
             Using answers
                 Click(f, "mnusRemoveVersion_Click")
             End Using
+            Using New ModalAnswers(ModalAnswers.Press("Create New Version"), Sub(d)
+                                                                                  Dim nv As frmDLGNewSoRVersion = CType(d, frmDLGNewSoRVersion)
+                                                                                  nv.txtVersionDescr.Text = "2031/2032"
+                                                                                  nv.cboPrevVersions.SelectedIndex = nv.cboPrevVersions.FindStringExact("2006/2007")
+                                                                                  ModalAnswers.Press("OK")(d)
+                                                                              End Sub)
+                Click(f, "mnusCreateNewVersion_Click")
+            End Using
             Click(f, "mnusSaveSoRChanges_Click")
         End Using
         Assert.Equal("Removal of '2030/2031' done.", answers.Seen(1))
         Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
-        Assert.Empty(tender.dsTenSoR.Tables("VersDates").Select("Vers=6"))
-        Assert.Equal({"þ5"}, tender.dsTenSoR.Tables("TheBigTable").Select("Coding=2010100").Select(Function(r) CStr(r("Notes"))).ToArray)
+        Assert.Equal("2031/2032", Assert.Single(tender.dsTenSoR.Tables("VersDates").Select("Vers=6"))("Descr"))
+        Assert.Equal({"Excavation", "Excavation"}, tender.dsTenSoR.Tables("TheBigTable").Select("Coding=2010100", "Notes").Select(Function(r) CStr(r("Description"))).ToArray)
     End Sub
 
-    ''' <summary>SoR > Create New Version > Import Spreadsheet: no version when the file choice is cancelled; the items of a schedule workbook (a header row, then codes) become a new version, saved to the tender database.</summary>
+    ''' <summary>SoR > Create New Version > Import Spreadsheet: no version when the file choice is cancelled; the items of two schedule workbooks picked together (a header row, then codes) become one new version, saved to the tender database.</summary>
     <Fact>
     Public Sub NewVersionIsImportedFromAWorkbook()
         OnOwnThread(AddressOf NewVersionIsImportedFromAWorkbookOnItsThread)
@@ -209,6 +217,8 @@ Public Class RatesTests
         Dim sFile As String = RatesWorkbook(Path.Combine(root, "SoR 2031.xls"), "Sheet1", New Object()() {
             New Object() {"Schedule of Rates 2031"}, New Object() {"Coding", "Description", "Unit", "Heading"},
             New Object() {2000000.0, "Series 20", Nothing, "S"}, New Object() {2010100.0, "Excavation", "m3"}})
+        Dim sFile2 As String = RatesWorkbook(Path.Combine(root, "SoR 2031 drains.xls"), "Sheet1", New Object()() {
+            New Object() {"Coding", "Description", "Unit", "Heading"}, New Object() {2100000.0, "Series 21", Nothing, "S"}})
         Using main As frmMain = NewMain()
             Dim f As frmSoR = OpenSoR(main)
             Using New ModalAnswers(ModalAnswers.Press("Import Spreadsheet"), ModalAnswers.Press("OK"), ModalAnswers.Press("Cancel"))
@@ -217,7 +227,7 @@ Public Class RatesTests
             Using New ModalAnswers(ModalAnswers.Press("Import Spreadsheet"), Sub(d)
                                                                                   CType(d, frmDLGEditSoRVersion).txtVersionDescr.Text = "2031/2032"
                                                                                   ModalAnswers.Press("OK")(d)
-                                                                              End Sub, ModalAnswers.Choose(sFile))
+                                                                              End Sub, ModalAnswers.Choose("""" & sFile & """ """ & sFile2 & """"))
                 Click(f, "mnusCreateNewVersion_Click")
             End Using
             Click(f, "mnusSaveSoRChanges_Click")
@@ -226,8 +236,8 @@ Public Class RatesTests
         Assert.Equal(6, tender.dsTenSoR.Tables("VersDates").Rows.Count)
         Dim vers As Integer = CInt(Assert.Single(tender.dsTenSoR.Tables("VersDates").Select("Descr='2031/2032'"))("Vers"))
         Dim items() As DataRow = tender.dsTenSoR.Tables("TheBigTable").Select("Notes='þ" & vers & "'", "Coding")
-        Assert.Equal({"Series 20", "Excavation"}, items.Select(Function(r) CStr(r("Description"))).ToArray)
-        Assert.Equal({0.0, 2000000.0}, items.Select(Function(r) CDbl(r("CodeParent"))).ToArray)
+        Assert.Equal({"Series 20", "Excavation", "Series 21"}, items.Select(Function(r) CStr(r("Description"))).ToArray)
+        Assert.Equal({0.0, 2000000.0, 0.0}, items.Select(Function(r) CDbl(r("CodeParent"))).ToArray)
     End Sub
 
     ''' <summary>Rates Changes > Correct Import Data: a contractor's rate for a code of version 7 is set to a new value, then marked Disqualified, and saved each time.</summary>
@@ -486,7 +496,7 @@ Public Class RatesTests
         End Using
     End Sub
 
-    ''' <summary>Tools > SoR, a rate's mark-up settings: made a new mark-up group, given calculation method C and "applies to" Site; the next rate copies them with Copy Calculation/Markup from previous Row.</summary>
+    ''' <summary>Tools > SoR, a rate's mark-up settings: made a new mark-up group (1 when its version has none yet), given calculation method C and "applies to" Site; the next rate copies them with Copy Calculation/Markup from previous Row.</summary>
     <Fact>
     Public Sub RateMarkUpSettingsAreSetAndCopied()
         OnOwnThread(AddressOf RateMarkUpSettingsAreSetAndCopiedOnItsThread)
@@ -500,6 +510,7 @@ Public Class RatesTests
         CalcTests.AddItem(t, 5, 2010100, "", "Traffic", 2000000, "A", 4)
         CalcTests.AddItem(t, 5, 2010200, "", "Lights", 2000000, "A")
         CalcTests.AddItem(t, 5, 2010300, "", "Signs", 2000000, "A")
+        CalcTests.AddItem(t, 4, 2010400, "", "Cones", 0, "A")
         t.Update()
         Using main As frmMain = NewMain()
             Dim f As frmSoR = OpenSoR(main)
@@ -510,6 +521,14 @@ Public Class RatesTests
                                                 SelectScheduleRow(f, c)
                                                 f.ShowMarkUp(f.DataGrid1)
                                             End Sub
+            ' The first group of a version whose rates have none yet is 1.
+            f.cboVersions.SelectedItem = "2005/2006"
+            Click(f, "cboVersions_SelectionChangeCommitted")
+            pick(2010400)
+            f.cboMarkUps_MarkUpGroup.SelectedItem = "Make into New Mark Up item"
+            Assert.Equal("1", parent.Table.Select("Coding=2010400")(0)("MarkUp").ToString)
+            f.cboVersions.SelectedItem = "2006/2007"
+            Click(f, "cboVersions_SelectionChangeCommitted")
             pick(2010200)
             f.cboMarkUps_MarkUpGroup.SelectedItem = "Make into New Mark Up item"
             f.cboMarkUps_CalcMethod.SelectedIndex = f.cboMarkUps_CalcMethod.Items.Cast(Of Object).ToList.FindIndex(Function(o) o.ToString.StartsWith("C -"))
