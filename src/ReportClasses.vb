@@ -603,16 +603,11 @@ Public Class AppSettings
                 SyncLock FileLock : xdoc.Load(_configFileName) : End SyncLock
                 LoadOK = True
             Catch xmlx As Xml.XmlException
-                ' This is matched on the exception message text. An empty file is deleted and
-                ' re-created, and the loop then loads the fresh copy.
-                If xmlx.Message.Contains("Root element is missing.") Then
-                    ' Have seen this occur when values aren't saving - just delete and re-create the config file 
-                    System.IO.File.Delete(_configFileName)
-                    InitializeConfigFile()
-                Else
-                    ' Any other XmlException leaves LoadOK False, so the load is tried again.
-                    If Diagnostics.Debugger.IsAttached Then Diagnostics.Debugger.Break()
-                End If
+                ' An empty or unreadable file is deleted and re-created, and the loop then loads
+                ' the fresh copy.
+                ' Have seen this occur when values aren't saving - just delete and re-create the config file 
+                System.IO.File.Delete(_configFileName)
+                InitializeConfigFile()
             Catch IEx As IO.IOException
                 ' A locked file is retried immediately and with no limit, so this call blocks
                 ' until the lock is released.

@@ -101,10 +101,11 @@ Partial Public Class frmCustomImportDialog
     Private Sub btnChangeFolder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnChangeFolder.Click
 
         ' The running scan is stopped before a new folder is picked, so two threads never fill the
-        ' same list at once.
+        ' same list at once. Messages are handled while waiting, so a row the scan is adding
+        ' through Invoke can finish.
         If Not thr Is Nothing Then
             thrAbort = True
-            thr.Join()
+            Do While thr.IsAlive : Application.DoEvents() : Loop
             ' The flag is cleared so the next scan is not aborted as soon as it starts.
             thrAbort = False
         End If
@@ -166,8 +167,8 @@ Partial Public Class frmCustomImportDialog
         Dim tsTimeTaken As TimeSpan
         For Each findFn In dirInfo.GetFiles("*.mdb")
 
-            ' The thread aborts itself here, which ends the scan. The UI thread waits for it in
-            ' Join.
+            ' The thread aborts itself here, which ends the scan. The UI thread waits for it to
+            ' end.
             If thrAbort Then thr.Abort()
             cn.ConnectionString = "Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:Database Locking Mode=0;" & _
                 "Jet OLEDB:Database Password=;Data Source=""" & selPath & findFn.Name & _
@@ -182,9 +183,10 @@ Partial Public Class frmCustomImportDialog
                     OK = False
                     cnt = 0
                     StartTime = DateTime.Now
-                    ' This keeps retrying the open with no limit. Only the abort flag ends the
-                    ' loop without a connection.
-                    Do Until OK
+                    ' The open is retried up to 100 times. The abort flag, or a file that still
+                    ' cannot be opened, ends the loop without a connection; a file whose read
+                    ' below then fails is left out of the list.
+                    Do Until OK Or cnt = 100
                         Cursor.Current = Cursors.WaitCursor
                         cnt += 1
                         Try
@@ -248,8 +250,8 @@ Partial Public Class frmCustomImportDialog
                 dOrC = New FileInfo(selPath & findFn.Name)
                 LI.SubItems.Add(dOrC.CreationTime.ToString("dd/MM/yyyy HH:mm"))
                 LI.SubItems.Add(dOrC.LastWriteTime.ToString("dd/MM/yyyy HH:mm"))
-                'Highlights and files which are not for the current version:
-                If ds.Tables(0).Rows(0).Item("JobVersion") <> frmMain.t.GetVersionNumber(Now) Then
+                'Lists the files which are not for the current version, those too old to hold one included:
+                If Not ds.Tables(0).Columns.Contains("JobVersion") OrElse ds.Tables(0).Rows(0).Item("JobVersion") <> frmMain.t.GetVersionNumber(Now) Then
                     OLI = New ObjectListItem
                     OLI.LI = LI
                     ReportDoneWorking_CrossThread(OLI)
@@ -326,7 +328,7 @@ Partial Public Class frmCustomImportDialog
         ' The scan is stopped before the selection is read, so the list no longer changes.
         If Not thr Is Nothing Then
             thrAbort = True
-            thr.Join()
+            Do While thr.IsAlive : Application.DoEvents() : Loop
         End If
         If Me.lvFiles.SelectedItems.Count > 0 Then
             If Me.lvFiles.SelectedItems(0).Text = "None Present" Then
@@ -336,12 +338,14 @@ Partial Public Class frmCustomImportDialog
                 'First get a file name:
                 Dim ofn As String = ""
                 ofn = InputBox("Please enter a name for the new file.", "TenSoR - New File name request.", "Copy of " & lvFiles.SelectedItems.Item(0).Text)
-                ' The extension is added before characters are removed, so the result always ends
+                ' The extension is added before characters are removed, so a name given always ends
                 ' in ".mdb".
-                If Not ofn.ToLower.EndsWith(".mdb") Then ofn &= ".mdb"
+                If ofn <> String.Empty AndAlso Not ofn.ToLower.EndsWith(".mdb") Then ofn &= ".mdb"
                 ofn = frmMain.t.RemoveCharacters(ofn)
                 'Second, check if this file is a converted file, and if so make sure that the user really wants to do what they are attempting:
-                If Me.lvFiles.SelectedItems(0).SubItems.Item(5).Text = "Yes" Then
+                If ofn = String.Empty Then
+                    ' A cancelled prompt gives no name, and nothing is imported.
+                ElseIf Me.lvFiles.SelectedItems(0).SubItems.Item(5).Text = "Yes" Then
                     If MessageBox.Show("This file has already been converted.Are you sure you want to do this, as it will overwrite the " & _
                                         "converted file, and delete any changes done within the new file (the old version of the file remains unaffected)?", _
                                         "TenSoR - File Overwrite?", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
@@ -361,7 +365,7 @@ Partial Public Class frmCustomImportDialog
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         If Not thr Is Nothing Then
             thrAbort = True
-            thr.Join()
+            Do While thr.IsAlive : Application.DoEvents() : Loop
         End If
         M_AppSett.SaveSetting(TenSoRPrefs.OpenImportFontSize, vFontSize.Value)
         M_AppSett.SaveSetting(TenSoRPrefs.ImportFileColumnSizes, GetColumnWidthStringForSettings)

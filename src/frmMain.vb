@@ -795,9 +795,9 @@ Public Class frmMain
             mnusRatesChange.Enabled = False        ' jobs feature
         End If
         Dim cmdDefine As String = M_AppSett.GetSetting(TenSoRPrefs.ReopenLastFile)
-        ' The last job is reopened only when the option reads "True", the schedule has CodeParent
-        ' and Tools is enabled.
-        If cmdDefine = True.ToString AndAlso _
+        ' The last job is reopened only when the option reads "True", the schedule is connected
+        ' and has CodeParent, and Tools is enabled.
+        If cmdDefine = True.ToString AndAlso t.IsConnected AndAlso _
             t.dsTenSoR.Tables("TheBigTable").Columns.Contains("CodeParent") AndAlso mnumTools.Enabled Then
             OpenJob()
         End If
@@ -883,7 +883,7 @@ Public Class frmMain
                 tAud.Connect(WhichTensor.AuditFile)
             Catch ex As Exception
                 MessageBox.Show("Error:TC003 with Audit MDB. Please contact GARRADEX for guidance.", "TenSoR", MessageBoxButtons.OK)
-                Close()
+                BeginInvoke(New MethodInvoker(AddressOf Close))
                 Exit Sub
             End Try
         End If
@@ -894,7 +894,7 @@ Public Class frmMain
                 tAud.Connect(WhichTensor.AuditFile)
             Catch ex As Exception
                 MessageBox.Show("Error:TC004 with Audit MDB. Please contact GARRADEX for guidance.", "TenSoR", MessageBoxButtons.OK)
-                Close()
+                BeginInvoke(New MethodInvoker(AddressOf Close))
                 Exit Sub
             End Try
         End If
@@ -907,7 +907,7 @@ Public Class frmMain
                 tAud.Connect(WhichTensor.AuditFile)
             Catch ex As Exception
                 MessageBox.Show("Error:AAT070228 with Audit MDB. Please contact GARRADEX for guidance.", "TenSoR", MessageBoxButtons.OK)
-                Close()
+                BeginInvoke(New MethodInvoker(AddressOf Close))
                 Exit Sub
             End Try
         End If
@@ -920,7 +920,7 @@ Public Class frmMain
                 tAud.Connect(WhichTensor.AuditFile)
             Catch ex As Exception
                 MessageBox.Show("Error:AAT130402 with Audit MDB. Please contact GARRADEX for guidance.", "TenSoR", MessageBoxButtons.OK)
-                Close()
+                BeginInvoke(New MethodInvoker(AddressOf Close))
                 Exit Sub
             End Try
         End If
@@ -1105,7 +1105,7 @@ Public Class frmMain
                 ' Version 6 missing from VersDates triggers removal of schedule rows tagged 'þ6'.
                 If t.dsTenSoR.Tables("VersDates").Select("Vers = 6").GetLength(0) = 0 Then
                     Dim newbReload As Boolean = ModifyTheBigTable8(t.dbcMain)
-                    bReload = bReload And newbReload
+                    bReload = bReload Or newbReload
                 End If
 
                 sSplashText = "New Version Handling"
@@ -1389,11 +1389,11 @@ Public Class frmMain
         If pConn.State <> ConnectionState.Open Then pConn.Open()
         HelperProcessSQL("ALTER TABLE TheBigTable ADD COLUMN rcdCreationDate DATETIME;", pConn)
         t.iRecRead += 100
-        HelperProcessSQL("UPDATE TheBigTable SET TheBigTable.rcdCreationDate = #31/08/2004 12:00:00# WHERE TheBigTable.Notes LIKE 'þ3*'", pConn)
+        HelperProcessSQL("UPDATE TheBigTable SET TheBigTable.rcdCreationDate = #31/08/2004 12:00:00# WHERE TheBigTable.Notes LIKE 'þ3%'", pConn)
         t.iRecRead += 100
-        HelperProcessSQL("UPDATE TheBigTable SET TheBigTable.rcdCreationDate = #13/08/2003 12:00:00# WHERE TheBigTable.Notes LIKE 'þ2*'", pConn)
+        HelperProcessSQL("UPDATE TheBigTable SET TheBigTable.rcdCreationDate = #13/08/2003 12:00:00# WHERE TheBigTable.Notes LIKE 'þ2%'", pConn)
         t.iRecRead += 100
-        HelperProcessSQL("UPDATE TheBigTable SET TheBigTable.rcdCreationDate = #31/08/2002 12:00:00# WHERE TheBigTable.Notes LIKE 'þ1*'", pConn)
+        HelperProcessSQL("UPDATE TheBigTable SET TheBigTable.rcdCreationDate = #31/08/2002 12:00:00# WHERE TheBigTable.Notes LIKE 'þ1%'", pConn)
         t.iRecRead += 100
     End Sub
 

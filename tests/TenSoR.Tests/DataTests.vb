@@ -4,7 +4,7 @@ Imports TenSoR
 
 Public Class DataTests
 
-    ''' <summary>The loader thread of frmMain_Load, on the shipped files: tender and audit databases with keys and sizes, no upgrade.</summary>
+    ''' <summary>The loader thread of frmMain_Load, on the shipped files: tender and audit databases with keys and sizes, no upgrade; a schedule lacking a table is upgraded and read again; a broken settings file is made afresh.</summary>
     <Fact>
     Public Sub StartUpLoadsTheShippedTenderAndAuditDatabases()
         OnOwnThread(AddressOf StartUpLoadsTheShippedTenderAndAuditDatabasesOnItsThread)
@@ -13,6 +13,12 @@ Public Class DataTests
     Private Sub StartUpLoadsTheShippedTenderAndAuditDatabasesOnItsThread()
         Dim root As String = NewTenderFolders()
         Dim before As Date = File.GetLastWriteTime(Path.Combine(root, "Tenders", "ContTenders.mde"))
+        ' A settings file cut short is made afresh when read, not read again for ever.
+        Dim aps As New AppSettings(AppSettings.Config.PrivateFile)
+        File.WriteAllText(CStr(GetType(AppSettings).GetField("_configFileName", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(aps)), "<configuration><appSettings>")
+        Dim read As Threading.Tasks.Task(Of String) = Threading.Tasks.Task.Run(Function() aps.GetSetting(TenSoRPrefs.TenderPath))
+        Assert.True(read.Wait(10000))
+        Assert.Null(read.Result)
         StartUp(root)
         Assert.True(frmMain.bIsFinishedLoading)
         Dim ds As DataSet = frmMain.t.dsTenSoR
@@ -26,6 +32,15 @@ Public Class DataTests
         Assert.True(frmMain.tAud.dsTenSoR.Tables("UserInfo").Rows.Count > 0)
         Assert.Equal("2006/2007", frmMain.t.GetVersionText(Now))
         Assert.Equal(before, File.GetLastWriteTime(Path.Combine(root, "Tenders", "ContTenders.mde")))
+        ' A schedule from before TBTChanges: the table is made, and the schedule read again with it.
+        If frmMain.t.dbcMain.State <> ConnectionState.Open Then frmMain.t.dbcMain.Open()
+        With frmMain.t.dbcMain.CreateCommand()
+            .CommandText = "DROP TABLE TBTChanges"
+            .ExecuteNonQuery()
+        End With
+        frmMain.t.dbcMain.Close()
+        StartUp(root)
+        Assert.True(frmMain.t.dsTenSoR.Tables.Contains("TBTChanges"))
     End Sub
 
     ''' <summary>A new job file is created, opened in a job window, changed and saved there, and reopened with the change.</summary>

@@ -77,7 +77,7 @@ Public Class MainWindowTests
         End Using
     End Sub
 
-    ''' <summary>File > Import Previous Version Job: an older job is listed, copied into a new file at today's version, opened, and marked converted.</summary>
+    ''' <summary>File > Import Previous Version Job: older jobs are listed, one too old to carry a version too; with the new name cancelled nothing is made; an older job is copied into a new file at today's version, opened, and marked converted.</summary>
     <Fact>
     Public Sub PreviousVersionJobIsImportedAndConverted()
         OnOwnThread(AddressOf PreviousVersionJobIsImportedAndConvertedOnItsThread)
@@ -98,7 +98,22 @@ Public Class MainWindowTests
         old.dsTenSoR.Tables("SubSites").Rows.Add("SSITE-1", "East", "SITE-1", Now)
         old.dsTenSoR.Tables("JobSheet").Rows.Add("RATE-1", 1101001.0, "kerbs", 12.5, "SSITE-1", DBNull.Value, DBNull.Value, DBNull.Value, Now)
         old.Update()
+        Assert.True(frmMain.t.CreateAccessDatabase(jobs, "OLDER001.mdb"))
+        Dim older As New Global.TenSoR.TenSoR With {.DataPath = jobs, .JobFile = "OLDER001.mdb"}
+        older.Connect(WhichTensor.JobFile)
+        If older.dbcJob.State <> ConnectionState.Open Then older.dbcJob.Open()
+        With older.dbcJob.CreateCommand()
+            .CommandText = "ALTER TABLE JobDetails DROP COLUMN JobVersion"
+            .ExecuteNonQuery()
+        End With
+        older.Disconnect()
         Using main As frmMain = NewMain()
+            ' A job too old to carry a version is listed too; cancelling the new file's name imports nothing.
+            Using New ModalAnswers(ModalAnswers.Pick("OLDER001.mdb", "Import and Open"), ModalAnswers.Press("Cancel"))
+                Click(main, "mnusImportJob_Click")
+            End Using
+            Assert.Empty(main.MdiChildren)
+            Assert.Equal(2, Directory.GetFiles(jobs).Length)
             Using New ModalAnswers(ModalAnswers.Pick("OLD00004.mdb", "Import and Open"), ModalAnswers.Type("NEW00004"), ModalAnswers.Press("No"))
                 Click(main, "mnusImportJob_Click")
             End Using
@@ -407,7 +422,7 @@ Public Class MainWindowTests
         Assert.Equal("#15þ3", tender.dsTenSoR.Tables("Contractors").Select("ContName='Alpha'")(0)("Rankings"))
     End Sub
 
-    ''' <summary>A stored Audit folder that is gone: start-up asks the file manager to show it and says so, instead of stopping.</summary>
+    ''' <summary>A stored Audit folder that is gone: start-up asks the file manager to show it and says so, instead of stopping, also when set to reopen the last job.</summary>
     <Fact>
     Public Sub MissingAuditFolderIsShownAndReported()
         Dim root As String = NewTenderFolders()
@@ -435,6 +450,13 @@ Public Class MainWindowTests
                 Threading.Thread.Sleep(100)
             Loop
             Assert.Contains("explorer.exe: " & gone, File.ReadAllText(shown))
+            ' Set to reopen the last job, the window still opens, with the schedule never connected.
+            Call New AppSettings(AppSettings.Config.PrivateFile).SaveSetting(TenSoRPrefs.ReopenLastFile, True.ToString)
+            frmMain.t = New Global.TenSoR.TenSoR
+            Using main As New frmMain, answers As New ModalAnswers(ModalAnswers.Press("OK"), ModalAnswers.Press("OK"))
+                main.Show()
+                Assert.True(main.Visible)
+            End Using
         Finally
             frmMain.sMessageToShowAfterThread = String.Empty
             frmMain.bNeedsPathInfo = False
