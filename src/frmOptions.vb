@@ -72,7 +72,6 @@ Public Class frmOptions
                 M_AppSett.SaveSetting(TenSoRPrefs.TenderPath, txtTenders.Text & IIf(txtTenders.Text.EndsWith("\"), "", "\"))
                 OKToClose = OKToClose And FuncRetTrue
                 Me.Refresh()
-                OKToClose = True
                 ' The restart is offered only when Apply was reached from OK.
                 If WantedToClose Then
                     btnApply.Enabled = False

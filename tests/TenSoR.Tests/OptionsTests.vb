@@ -44,7 +44,7 @@ Public Class OptionsTests
         Assert.Equal(Path.Combine(other, "Jobs") & "\", Setting(TenSoRPrefs.JobPath))
     End Sub
 
-    ''' <summary>A folder that doesn't exist is refused with the dialog's message, and the setting kept.</summary>
+    ''' <summary>A folder that doesn't exist is refused with the dialog's message, and the setting kept, also when OK saves a new Tenders folder with it.</summary>
     <Fact>
     Public Sub MissingFolderIsRefused()
         OnOwnThread(AddressOf MissingFolderIsRefusedOnItsThread)
@@ -60,6 +60,18 @@ Public Class OptionsTests
                 f.btnApply.PerformClick()
             End Using
             Assert.Single(answers.Seen)
+            Assert.True(f.Visible)
+            ' A new Tenders folder as well: OK, the restart declined, leaves the dialog open on the missing Jobs folder.
+            Dim tenders As String = Path.Combine(root, "Elsewhere", "Tenders")
+            Directory.CreateDirectory(tenders)
+            Using New ModalAnswers(ModalAnswers.Folder(tenders))
+                f.btnTendersFolder.PerformClick()
+            End Using
+            answers = New ModalAnswers(ModalAnswers.Press("OK"), ModalAnswers.Press("Cancel"))
+            Using answers
+                f.btnOK.PerformClick()
+            End Using
+            Assert.StartsWith("TenSoR will now re-start", answers.Seen(1))
             Assert.True(f.Visible)
         End Using
         Assert.Equal(Path.Combine(root, "Jobs") & "/", Setting(TenSoRPrefs.JobPath))
