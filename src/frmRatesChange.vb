@@ -645,7 +645,7 @@ btnImportSpread.Click
             Console.WriteLine("Didnt manage to create:" & sNewDBName)
             bCreated = False
         Finally
-            CType(cat.ActiveConnection, ADODB.Connection).Close()
+            If cat.ActiveConnection IsNot Nothing Then CType(cat.ActiveConnection, ADODB.Connection).Close()
             cat.ActiveConnection = Nothing
             cat = Nothing
             Console.WriteLine("cat disposed")

@@ -164,9 +164,9 @@ Public Class frmMivolinExport
                     Return
                 End If
             Finally
-                ' The ADOX connection is closed so the file is released before the OleDb
-                ' connection opens it.
-                CType(cat.ActiveConnection, ADODB.Connection).Close()
+                ' The ADOX connection, when Create made one, is closed so the file is released
+                ' before the OleDb connection opens it.
+                If cat.ActiveConnection IsNot Nothing Then CType(cat.ActiveConnection, ADODB.Connection).Close()
                 cat.ActiveConnection = Nothing
 
                 cat = Nothing
