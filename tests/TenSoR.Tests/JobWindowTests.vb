@@ -299,14 +299,7 @@ Public Class JobWindowTests
         Dim report As TenSoRTenderByRateReport = Nothing
         Using main As frmMain = ShownMainWithJob(root, Nothing)
             Dim f As New frmJobs
-            Dim t As Global.TenSoR.TenSoR = frmMain.t
-            t.dsTenSoR.Tables("VersDates").Rows.Add(15, "2026/2027", New Date(2026, 9, 1))
-            CalcTests.AddItem(t, 15, 1000000, "S", "Series 1", 0)
-            CalcTests.AddItem(t, 15, 1000100, "", "Kerb", 1000000, "A", Nothing, "1>")
-            CalcTests.AddItem(t, 15, 1000500, "", "Site markup", 1000000, "D", 1, "", "S")
-            CalcTests.AddContractors(t, 15, {1000100, 1000500}, New Dictionary(Of String, Double()) From {{"Alpha", {10, 500}}})
-            Dim ss() As String = CalcTests.OpenJobWithSite(f, main, root)
-            CalcTests.PriceJob(f, New Dictionary(Of Double, Object()) From {{1000100, {ss(0), 10}}, {1000500, {ss(1), 1}}})
+            MarkedUpJob(root, main, f)
             Dim job As Global.TenSoR.TenSoR = f.myTenSorJobs
             CalcTests.Invoke(f, "CreateSite", "St John's Road")
             Dim siteID As String = CStr(job.dsTenSoR.Tables("Sites").Select("SiteName='St John''s Road'")(0)("SiteID"))
@@ -318,8 +311,8 @@ Public Class JobWindowTests
                 f.mnusRptTenderByRate_Click(f.mnusRptTenderByRate, EventArgs.Empty)
             End Using
         End Using
-        ' Kerb 10 x 10 in each site, 200; each site's mark-up 500/10000 of its kerb, 5 and 5.
-        Assert.Equal(210.0, CDbl(GetType(TenSoRTenderByRateReport).GetField("mJobSum", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(report)))
+        ' For Bravo, ranked first: kerb 10 x 12 in each site, 240; each site's mark-up 1000/10000 of its kerb, 12 and 12.
+        Assert.Equal(264.0, CDbl(GetType(TenSoRTenderByRateReport).GetField("mJobSum", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(report)))
     End Sub
 
     ''' <summary>Reports > Ranked Summary: the contractors in rank order with their prices and missing rates, previewed and printed to the PDF printer.</summary>

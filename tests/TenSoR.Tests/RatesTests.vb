@@ -136,6 +136,18 @@ Public Class RatesTests
         End Using
     End Sub
 
+    ''' <summary>Schedule Actions > Create New Version, copying the version pBase under the description pDescr.</summary>
+    Private Shared Sub CreateNewVersion(ByVal f As frmSoR, ByVal pDescr As String, ByVal pBase As String)
+        Using New ModalAnswers(ModalAnswers.Press("Create New Version"), Sub(d)
+                                                                              Dim nv As frmDLGNewSoRVersion = CType(d, frmDLGNewSoRVersion)
+                                                                              nv.txtVersionDescr.Text = pDescr
+                                                                              nv.cboPrevVersions.SelectedIndex = nv.cboPrevVersions.FindStringExact(pBase)
+                                                                              ModalAnswers.Press("OK")(d)
+                                                                          End Sub)
+            Click(f, "mnusCreateNewVersion_Click")
+        End Using
+    End Sub
+
     ''' <summary>SoR > Create New Version by copying 2006/2007, then Save: the new version and its copied items are in the tender database.</summary>
     <Fact>
     Public Sub NewVersionIsCopiedAndSaved()
@@ -151,14 +163,7 @@ Public Class RatesTests
         t.Update()
         Using main As frmMain = NewMain()
             Dim f As frmSoR = OpenSoR(main)
-            Using New ModalAnswers(ModalAnswers.Press("Create New Version"), Sub(d)
-                                                                                  Dim nv As frmDLGNewSoRVersion = CType(d, frmDLGNewSoRVersion)
-                                                                                  nv.txtVersionDescr.Text = "2027/2028"
-                                                                                  nv.cboPrevVersions.SelectedIndex = nv.cboPrevVersions.FindStringExact("2006/2007")
-                                                                                  ModalAnswers.Press("OK")(d)
-                                                                              End Sub)
-                Click(f, "mnusCreateNewVersion_Click")
-            End Using
+            CreateNewVersion(f, "2027/2028", "2006/2007")
             Click(f, "mnusSaveSoRChanges_Click")
         End Using
         Dim tender As Global.TenSoR.TenSoR = SavedTender(root)
@@ -189,14 +194,7 @@ Public Class RatesTests
             Using answers
                 Click(f, "mnusRemoveVersion_Click")
             End Using
-            Using New ModalAnswers(ModalAnswers.Press("Create New Version"), Sub(d)
-                                                                                  Dim nv As frmDLGNewSoRVersion = CType(d, frmDLGNewSoRVersion)
-                                                                                  nv.txtVersionDescr.Text = "2031/2032"
-                                                                                  nv.cboPrevVersions.SelectedIndex = nv.cboPrevVersions.FindStringExact("2006/2007")
-                                                                                  ModalAnswers.Press("OK")(d)
-                                                                              End Sub)
-                Click(f, "mnusCreateNewVersion_Click")
-            End Using
+            CreateNewVersion(f, "2031/2032", "2006/2007")
             Click(f, "mnusSaveSoRChanges_Click")
         End Using
         Assert.Equal("Removal of '2030/2031' done.", answers.Seen(1))
