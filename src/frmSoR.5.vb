@@ -348,6 +348,8 @@ Partial Public Class frmSoR
     End Sub
 
     Private Sub cboParentFilter()
+        ' Text matching no parent leaves nothing selected, and the filter as it was.
+        If cboParent.SelectedItem Is Nothing Then Exit Sub
         sFiltP = "CodeParent = " & cboParent.SelectedItem.ToString
         If sFiltP.IndexOf(">") > -1 Then sFiltP = sFiltP.Replace("=", "")
         myDV.RowFilter = sFiltV & " AND " & sFiltC & " AND " & sFiltP

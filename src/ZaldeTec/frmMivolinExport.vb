@@ -119,8 +119,8 @@ Public Class frmMivolinExport
 
             'delete MDB and spreadsheet (if required) before we start any actual work!
             Try
-                ' Leftovers from a previous run are removed; a failure is only logged and the
-                ' export carries on.
+                ' Leftovers from a previous run are removed; a failure to remove the database is
+                ' only logged and the export carries on.
                 If System.IO.File.Exists(dbfile) Then
                     System.IO.File.Delete(dbfile)
                 End If
@@ -141,6 +141,9 @@ Public Class frmMivolinExport
                 If ex.InnerException IsNot Nothing Then
                     Console.WriteLine("InnerException (" & ex.InnerException.Message & ")")
                 End If
+                ' The old spreadsheet would be offered as this export's result, so the export stops.
+                Me.Cursor = Cursors.Default
+                Return
             End Try
 
             ' The rates for this version must be loaded before Rates is filtered below.

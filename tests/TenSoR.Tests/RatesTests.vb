@@ -538,7 +538,7 @@ Public Class RatesTests
         End Using
     End Sub
 
-    ''' <summary>Tools > SoR: choosing the version titles the window and lists its rows; typing a parent code and Enter filters to that parent's rows.</summary>
+    ''' <summary>Tools > SoR: choosing the version titles the window and lists its rows; typing a parent code and Enter filters to that parent's rows, and one matching no parent leaves the filter.</summary>
     <Fact>
     Public Sub ScheduleIsBrowsedAndFiltered()
         OnOwnThread(AddressOf ScheduleIsBrowsedAndFilteredOnItsThread)
@@ -567,6 +567,10 @@ Public Class RatesTests
             SelectScheduleRow(f, 2000000)
             Assert.Equal(1, CType(f.DataGrid2.DataSource, DataView).Count)
             f.cboParent.Text = "2000000"
+            f.GetType.GetMethod("cboParent_KeyUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f.cboParent, New KeyEventArgs(Keys.Enter)})
+            Assert.Equal({2010100.0}, codes())
+            ' A code matching no parent keeps the filter as it was.
+            f.cboParent.Text = "9999999"
             f.GetType.GetMethod("cboParent_KeyUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f.cboParent, New KeyEventArgs(Keys.Enter)})
             Assert.Equal({2010100.0}, codes())
         End Using
